@@ -1,0 +1,50 @@
+Partial Class SetupEnvWin
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents RssItemViewOpt As System.Windows.Forms.ComboBox
+    Friend WithEvents Label17 As System.Windows.Forms.Label
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents RSSGetItemCount As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents DownKey As System.Windows.Forms.Button
+    Friend WithEvents UpKey As System.Windows.Forms.Button
+    Friend WithEvents HelpHTMLDLLKey As System.Windows.Forms.Button
+    Friend WithEvents SetupHTMLDLLKey As System.Windows.Forms.Button
+    Friend WithEvents EraseHTMLDLLKey As System.Windows.Forms.Button
+    Friend WithEvents EditHTMLDLLKey As System.Windows.Forms.Button
+    Friend WithEvents AddHTMLDLLKey As System.Windows.Forms.Button
+    Friend WithEvents HTMLDLLList As System.Windows.Forms.ListView
+    Friend WithEvents RemoveSeaHisKey As System.Windows.Forms.Button
+    Friend WithEvents RemoveWebHisKey As System.Windows.Forms.Button
+    Friend WithEvents RemoveLogKey As System.Windows.Forms.Button
+    Friend WithEvents ETCConfig As System.Windows.Forms.GroupBox
+    Friend WithEvents LogOpt As System.Windows.Forms.CheckBox
+    Friend WithEvents ErrorLogOpt As System.Windows.Forms.CheckBox
+    Friend WithEvents FKey As System.Windows.Forms.Button
+    Friend WithEvents LogDir As System.Windows.Forms.TextBox
+    Friend WithEvents Label18 As System.Windows.Forms.Label
+    Friend WithEvents HTMLDLLPathList As System.Windows.Forms.ListView
+    Friend WithEvents CDialog As System.Windows.Forms.ColorDialog
+    Friend WithEvents HelpCtl As System.Windows.Forms.HelpProvider
+    Friend WithEvents FDialog As System.Windows.Forms.FontDialog
+    Friend WithEvents FontName As System.Windows.Forms.ComboBox
+    Friend WithEvents FontSize As System.Windows.Forms.NumericUpDown
+    Friend WithEvents OFDialog As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents FBDialog As System.Windows.Forms.FolderBrowserDialog
+    Friend WithEvents Label19 As System.Windows.Forms.Label
+    Friend WithEvents TransferBufferSizeOpt As System.Windows.Forms.NumericUpDown
+    Friend WithEvents HTTPKeyPanel As System.Windows.Forms.GroupBox
+    Friend WithEvents HTTPKeyList As System.Windows.Forms.ListView
+    Friend WithEvents Label20 As System.Windows.Forms.Label
+    Friend WithEvents Label21 As System.Windows.Forms.Label
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents EtcFavSKey As System.Windows.Forms.Button
+    Friend WithEvents EtcFavPath As System.Windows.Forms.TextBox
+    Friend WithEvents EtcFavType As System.Windows.Forms.ComboBox
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents RSSReadOpt As System.Windows.Forms.CheckBox
+    Friend WithEvents DBProxyOpt As System.Windows.Forms.CheckBox
+    Friend WithEvents ScaleLabel As System.Windows.Forms.Label
+    Friend WithEvents SDProxyOpt As System.Windows.Forms.CheckBox
+    Friend WithEvents ShowFTPServerListKey As System.Windows.Forms.Button
+End Class
