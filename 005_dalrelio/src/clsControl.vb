@@ -192,7 +192,7 @@ Public Class clsControl
 	''' <summary>
 	''' AControl is late-bound and must expose Location and Size.
 	''' </summary>
-	Public Sub Move(ByVal AControl As Object, ByVal X As Integer, ByVal Y As Integer, ByVal Width As Integer, ByVal Height As Integer)
+	Public Sub Move(ByVal AControl As Object, ByVal X As Integer, ByVal Y As Integer, Optional ByVal Width As Integer = -1, Optional ByVal Height As Integer = -1)
 		
 		Dim curloc As New System.Drawing.Point()
 		Dim cursize As New System.Drawing.Size()

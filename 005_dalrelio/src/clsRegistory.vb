@@ -152,6 +152,22 @@ Public Class clsRegistory
         Return strKeyNames
     End Function
 
+    '概要：指定されたキーにある値の名前を取得する
+    '戻り値：値の数（キーが無い場合は0)  KeyNames：値の名前
+    '
+    Public Function Getkeys(ByRef KeyNames() As String) As Integer
+        Dim regfolder As RegistryKey
+
+        regfolder = Registry.CurrentUser.OpenSubKey(mstrSubKey)
+        If regfolder Is Nothing Then
+            KeyNames = New String() {}
+        Else
+            KeyNames = regfolder.GetValueNames
+        End If
+
+        Return KeyNames.Length
+    End Function
+
     '概要     同一セクション内のすべての項目を取得する
     '引数     Section    セクション名
     '         Buffer     項目を格納する文字列
@@ -505,7 +521,7 @@ ErrHandler:
     '         DefValue  デフォルト値
     '         Value     値を格納する変数
     '
-    Public Function GetValue(ByVal KeyName As String, ByVal DefValue As Object, ByRef Value As Object) As Boolean
+    Public Function GetValue(Optional ByVal KeyName As String = "", Optional ByVal DefValue As Object = "", Optional ByRef Value As Object = Nothing) As Boolean
         On Error Resume Next
         Dim strKeyString As String = ""
         ' Value receives the default before any check, so every False return leaves DefValue in
