@@ -33,6 +33,13 @@ Public Class clsRegistory
         HKEY_DYN_DATA
     End Enum
 
+    ' EnvValue.FavSubType, read when FavType is 3 (AUTO): 0 a folder of .url files, 1 and 2 a bookmark file.
+    Enum FAVSubType
+        HMNET
+        IE
+        FIREFOX
+    End Enum
+
     'キーの基となるトップレベルキー
     Dim mhkHKey As REGTOPKEY = 0
 
@@ -119,6 +126,7 @@ Public Class clsRegistory
             strKeyNames(i) = strName
             i = (i + 1)
         Next
+        regfolder.Close()
 
         Return strKeyNames
     End Function
@@ -148,6 +156,7 @@ Public Class clsRegistory
             strKeyNames(i) = strName
             i = (i + 1)
         Next
+        regfolder.Close()
 
         Return strKeyNames
     End Function
@@ -452,6 +461,7 @@ Continue_1:
                     ' Registry value names are case-insensitive, so the match ignores case.
                     If (LCase(strKeyCur) = LCase(strBase(cnt))) Then
                         rk.DeleteValue(strKeyCur)
+                        rk.Close()
                         rk = Nothing
                         ' Success is judged by reading the value back: if GetValue still finds it,
                         ' the delete failed. On Error Resume Next swallows errors from
@@ -500,10 +510,12 @@ Continue_1:
             Case REGTOPKEY.HKEY_LOCAL_MACHINE
                 strKeyString = "HKEY_LOCAL_MACHINE\" & mstrSubKey
         End Select
-        ' Registry.SetValue creates the key path if it is missing and picks the value kind from
-        ' the type of NewValue. The empty path left by other top keys raises an error that lands
-        ' in ErrHandler.
-        My.Computer.Registry.SetValue(strKeyString, KeyName, NewValue)
+        ' CreateSubKey creates the key path if it is missing; SetValue picks the value kind from
+        ' the type of NewValue. The key is closed at once, so that another process reads the new
+        ' value (Mono's Registry.SetValue leaves its keys open and cached).
+        Using rkSet As RegistryKey = If(Me.HKEY = REGTOPKEY.HKEY_LOCAL_MACHINE, Registry.LocalMachine, Registry.CurrentUser).CreateSubKey(mstrSubKey)
+            rkSet.SetValue(KeyName, NewValue)
+        End Using
 
         '正常終了
         SetValue = True
@@ -548,10 +560,13 @@ ErrHandler:
                 strKeyString = "HKEY_LOCAL_MACHINE\" & mstrSubKey
         End Select
 
-        ' Registry.GetValue returns Nothing for a missing key and, through this Nothing default,
-        ' for a missing value. Any other top key leaves the path empty, the call fails under
-        ' Resume Next, and tobject stays Nothing.
-        Dim tobject As Object = My.Computer.Registry.GetValue(strKeyString, KeyName, Nothing)                    'MODIFY 09/10/19     (例外対応）
+        ' A missing key or value leaves tobject Nothing. The key is opened and closed here, so
+        ' that a value another process wrote since is read (Mono's Registry.GetValue keeps its
+        ' keys open and cached).
+        Dim tobject As Object = Nothing
+        Using rkGet As RegistryKey = If(Me.HKEY = REGTOPKEY.HKEY_LOCAL_MACHINE, Registry.LocalMachine, Registry.CurrentUser).OpenSubKey(mstrSubKey)
+            If rkGet IsNot Nothing Then tobject = rkGet.GetValue(KeyName, Nothing)
+        End Using
 
         If tobject Is Nothing Then    'MODIFY 09/10/19     (例外対応）
             Return False

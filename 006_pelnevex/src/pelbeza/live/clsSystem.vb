@@ -29,6 +29,7 @@ Namespace pelbeza.live
             Desktop = 0
             Favorites = 6
             ApplicationData = 26
+            SystemFolder = 37
         End Enum
 
         Public Enum SHEX As Integer
@@ -241,7 +242,11 @@ Namespace pelbeza.live
                 End If
                 ' DoEvents lets the calling form keep handling messages during the pause.
                 Application.DoEvents()
-                Call Sleep(10)
+                Try
+                    Call Sleep(10)
+                Catch ex As DllNotFoundException
+                    System.Threading.Thread.Sleep(10)
+                End Try
             Loop
             Return 0
         End Function
@@ -409,7 +414,7 @@ Namespace pelbeza.live
         ''' <param name="WaitTime">最大待ち時間 </param>
         ''' <returns>VBのShell関数と異なり　プロセスIDを返します失敗時はゼロ</returns>
         ''' <remarks></remarks>
-        Public Function ShellEx(Filename As String, CLine As String, WindowStyle As SHEX, WaitFlg As Boolean, WaitTime As Integer) As Integer
+        Public Function ShellEx(Filename As String, CLine As String, WindowStyle As SHEX, WaitFlg As Boolean, Optional WaitTime As Integer = 0) As Integer
             ' The SHEX values 0 to 3 match ProcessWindowStyle Normal, Hidden, Minimized and
             ' Maximized, which the cast below relies on.
             Dim p As System.Diagnostics.Process = New System.Diagnostics.Process()
@@ -464,8 +469,8 @@ Namespace pelbeza.live
                     Ret = Info.FileName
                 Case GMFI.gmfiPath
                     FullPath = Info.FileName
-                    ' The path is cut before the last backslash, so C:\App\a.exe gives C:\App.
-                    BackSlash = InStrRev(FullPath, "\")
+                    ' The path is cut before the last separator, so C:\App\a.exe gives C:\App.
+                    BackSlash = InStrRev(FullPath, System.IO.Path.DirectorySeparatorChar)
                     FullPath = Left(FullPath, BackSlash - 1)
                     Ret = FullPath
                 Case GMFI.gmfiFullVersion
@@ -488,8 +493,8 @@ Namespace pelbeza.live
         ''' <remarks></remarks>
         Public Function GetSpecialFolder(ByVal FolderType As GSF, Optional CutEndFlg As Boolean = True) As String
             On Error Resume Next
-            ' The GSF values 0, 6 and 26 equal Environment.SpecialFolder Desktop, Favorites and
-            ' ApplicationData, so the cast keeps the folder.
+            ' The GSF values 0, 6, 26 and 37 equal Environment.SpecialFolder Desktop, Favorites,
+            ' ApplicationData and System, so the cast keeps the folder.
             Dim strBuf As String = Environment.GetFolderPath(FolderType)
             ' True drops one trailing backslash. False adds one if absent, for example
             ' C:\Users\x\Desktop becomes C:\Users\x\Desktop\.
