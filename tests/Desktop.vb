@@ -1,13 +1,14 @@
 Imports System.IO
+Imports System.Text
 Imports System.Threading
 Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Test helper: starts the programs of the output folder under Mono on the test display
-''' (xvfb-run), and reads a message box they show with xdotool and xclip (Ctrl+C copies the
-''' text of a message box), then closes it with Enter.
+''' Test helper: runs the programs of the output folder under Mono on the test display
+''' (xvfb-run), reads each message box they show with xdotool and xclip (Ctrl+C copies the text
+''' of a message box) and closes it with Enter.
 ''' </summary>
 Public Module Desktop
     Public ReadOnly OutDir As String = FindOutDir()
@@ -20,7 +21,7 @@ Public Module Desktop
         Return Path.Combine(folder, "out")
     End Function
 
-    Public Function RunTool(name As String, args As String) As String
+    Private Function RunTool(name As String, args As String) As String
         Dim psi As New ProcessStartInfo(name, args) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using p As Process = Process.Start(psi)
             Dim text As String = p.StandardOutput.ReadToEnd()
@@ -29,21 +30,31 @@ Public Module Desktop
         End Using
     End Function
 
-    Public Function StartProgram(exe As String, args As String) As Process
+    ''' <summary>Runs exe to its end; returns what it printed, and adds each message it showed to messages.</summary>
+    Public Function RunProgram(exe As String, args As String, Optional messages As List(Of String) = Nothing) As String
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(OutDir, exe) & """ " & args) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Dim p As Process = Process.Start(psi)
-        p.BeginOutputReadLine()
-        p.BeginErrorReadLine()
-        Return p
+        Dim output As New StringBuilder()
+        Using p As Process = Process.Start(psi)
+            AddHandler p.OutputDataReceived, Sub(s, e) If e.Data IsNot Nothing Then SyncLock output : output.AppendLine(e.Data) : End SyncLock
+            p.BeginOutputReadLine()
+            p.BeginErrorReadLine()
+            Dim watch As Stopwatch = Stopwatch.StartNew()
+            Do Until p.HasExited OrElse watch.ElapsedMilliseconds > 60000
+                Dim text As String = ReadMessageBox(p)
+                If text IsNot Nothing AndAlso messages IsNot Nothing Then messages.Add(text)
+            Loop
+            If Not p.WaitForExit(20000) Then p.Kill()
+            p.WaitForExit()
+        End Using
+        Return output.ToString()
     End Function
 
-    ''' <summary>The message text of the next message box on the display, or Nothing.</summary>
-    Public Function ReadMessageBox(p As Process, Optional timeoutMs As Integer = 30000) As String
-        Dim watch As Stopwatch = Stopwatch.StartNew()
+    ''' <summary>The message text of the next message box on the display, or Nothing once p ends.</summary>
+    Private Function ReadMessageBox(p As Process) As String
         Dim win As String = ""
-        Do While watch.ElapsedMilliseconds < timeoutMs AndAlso Not p.HasExited
+        Do Until p.HasExited
             win = RunTool("xdotool", "search --onlyvisible --name ""^(OK|Yes)$""").Split(ControlChars.Lf)(0)
             If win <> "" Then Exit Do
             Thread.Sleep(250)
@@ -54,17 +65,17 @@ Public Module Desktop
         Thread.Sleep(300)
         Dim text As String = RunTool("xclip", "-o -selection clipboard")
         RunTool("xdotool", "key --window " & win & " Return")
-        Dim lines As String() = text.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None)
+        Thread.Sleep(300)
         ' Copied as: rule, caption, rule, message lines, rule, buttons, rule.
         Dim body As New List(Of String)
         Dim rules As Integer = 0
-        For Each line As String In lines
+        For Each line As String In text.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None)
             If line.StartsWith("-----") Then
                 rules += 1
             ElseIf rules = 2 Then
                 body.Add(line)
             End If
         Next
-        Return String.Join(vbLf, body)
+        Return String.Join(vbLf, body).Trim()
     End Function
 End Module

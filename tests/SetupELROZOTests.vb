@@ -7,9 +7,8 @@ Public Class SetupELROZOTests
     <InlineData("/uninstall", "コマンドラインの指定方法がおかしいです。")>
     <InlineData("/tmp/no-such-module.dll", "/tmp/no-such-module.dll" & vbLf & "指定されたWEB整形モジュールを見つけることが出来ませんでした。")>
     Public Sub CommandLineChecksChooseTheirMessage(args As String, expected As String)
-        Using p As Process = StartProgram("SetupELROZO.exe", args)
-            Assert.Equal(expected, ReadMessageBox(p))
-            Assert.True(p.WaitForExit(20000))
-        End Using
+        Dim messages As New List(Of String)
+        RunProgram("SetupELROZO.exe", args, messages)
+        Assert.Equal({expected}, messages)
     End Sub
 End Class

@@ -85,6 +85,8 @@ Imports System.Windows.Forms
 
         EucToSJis = ""
 
+        strBrowserSourse = TempPath & "\hmnetast.tmp"
+
         'ファイル存在チェック
         If pclsFS.CheckFile(strBrowserSourse) = True Then
             pclsFS.DeleteFile(strBrowserSourse, clsFileSystem.FILEDELETEMODE.NoMessage)
@@ -93,7 +95,7 @@ Imports System.Windows.Forms
         strFile = pclsFS.TextFileReadAll(FileName, clsFileSystem.FILEENCODETYPE.EUC)
         pclsFS.TextFileWrite(strBrowserSourse, strFile, False, clsFileSystem.FILEENCODETYPE.SHIFTJIS)
 
-        EucToSJis = pclsFS.TextFileReadAll(strBrowserSourse, clsFileSystem.FILEENCODETYPE.JIS)
+        EucToSJis = pclsFS.TextFileReadAll(strBrowserSourse, clsFileSystem.FILEENCODETYPE.SHIFTJIS)
 
     End Function
 
@@ -348,7 +350,11 @@ Imports System.Windows.Forms
             Exit Function
         End If
         strSourceHtml = URL
-        strKey = Format$(Now, "YYYYMMDDHHNNSS") & GetTickCount()
+        Try
+            strKey = Format$(Now, "YYYYMMDDHHNNSS") & GetTickCount()
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException Or TypeOf ex Is EntryPointNotFoundException
+            strKey = Format$(Now, "YYYYMMDDHHNNSS") & Environment.TickCount
+        End Try
         strSourceHtml = MakeSYROZOCommandLine(MSCC.HTTP_GET, strSourceHtml, FileName, AgentName, RefURL, strKey, HM_HWnd, False, "")
 
         If 0 <> pclsSYS.IsOpenWindow("", "DALRELIO" & HM_HWnd, "") Then
@@ -356,7 +362,7 @@ Imports System.Windows.Forms
             pclsREG.SubKey = REGSUBKEY_TEMP
             pclsREG.SetValue(HM_HWnd, strSourceHtml)
         Else
-            If 0 >= pclsSYS.ShellEx(pstrMyPath & "\syrozo.exe", strSourceHtml, clsSystem.SHEX.shexWSHidden, False, 0) Then
+            If 0 >= pclsSYS.ShellEx(System.IO.Path.Combine(pstrMyPath, "syrozo.exe"), strSourceHtml, clsSystem.SHEX.shexWSHidden, False, 0) Then
                 Exit Function
             End If
         End If
@@ -374,7 +380,11 @@ Imports System.Windows.Forms
             End If
 
             Application.DoEvents()
-            Sleep(SLEEPTIME)
+            Try
+                Sleep(SLEEPTIME)
+            Catch ex As Exception When TypeOf ex Is DllNotFoundException Or TypeOf ex Is EntryPointNotFoundException
+                System.Threading.Thread.Sleep(SLEEPTIME)
+            End Try
             intMCount = intMCount + 1
         Loop
 

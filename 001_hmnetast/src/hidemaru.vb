@@ -70,7 +70,7 @@ Public Class hidemaru
             pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
             pclsREG.SubKey = REGSUBKEY_HIDEMARU_ENV
 
-            If True = pclsREG.GetValue("", 0, tmp) Then
+            If True = pclsREG.GetValue("DalrelioDetail", 0, tmp) Then
 
                 ' For example, &H2105 masks to &H2000, which maps to 3. Field values &H5000 to
                 ' &H7000 and a failed read give -1.

@@ -18,6 +18,34 @@ Public Class MainWin
 
     Private intPrevActiveWindowHandle As Integer = 0
 
+    ''' <summary>
+    ''' GetClassName and IsWindowVisible of the editor's window. Where user32 is missing, that window
+    ''' cannot be seen from this process: it counts as there and visible while a window of this
+    ''' process other than MainWin is shown (the image viewer), so the helper ends after its job.
+    ''' </summary>
+    Private Function EditorClassName(ByVal hWnd As Integer, ByVal lpClassName As String, ByVal nMaxCount As Integer) As Integer
+        Try
+            Return GetClassName(hWnd, lpClassName, nMaxCount)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException Or TypeOf ex Is EntryPointNotFoundException
+            Return OwnWindowShown()
+        End Try
+    End Function
+
+    Private Function EditorWindowVisible(ByVal hWnd As Integer) As Integer
+        Try
+            Return IsWindowVisible(hWnd)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException Or TypeOf ex Is EntryPointNotFoundException
+            Return OwnWindowShown()
+        End Try
+    End Function
+
+    Private Function OwnWindowShown() As Integer
+        For Each frm As Form In Application.OpenForms
+            If frm IsNot Me AndAlso frm.Visible Then Return 1
+        Next
+        Return 0
+    End Function
+
     '******************************************************
     '  CreateParams をオーバーライド
     ' 　起動時に、最初からウィンドウを持たないモードで起動
@@ -40,7 +68,11 @@ Public Class MainWin
     Private Sub MainWin_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim wstrCommand As String = ""
         'ウィンドウの前面移動
-        intPrevActiveWindowHandle = GetForegroundWindow()
+        Try
+            intPrevActiveWindowHandle = GetForegroundWindow()
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException Or TypeOf ex Is EntryPointNotFoundException
+            ' No user32: no previous window to hand the focus back to.
+        End Try
         pstrCommandLine = ""
         For Each wstrCommand In My.Application.CommandLineArgs
             pstrCommandLine = pstrCommandLine & " " & wstrCommand
@@ -95,14 +127,14 @@ Public Class MainWin
             'デバッグモード時は、自動終了しない。
             '親ウィンドウの有無をチェック
             lpClassName = Space(256)
-            intRet = GetClassName(HM_HWnd, lpClassName, 255)
+            intRet = EditorClassName(HM_HWnd, lpClassName, 255)
             'ウィンドウが存在しない場合、本体を終了
             If intRet = 0 Then
                 Me.Close()
                 End
             End If
             '親ウィンドウが不可視のなら、強制終了（ダイアログが表示されたままであっても、同じ）
-            If IsWindowVisible(HM_HWnd) = 0 Then
+            If EditorWindowVisible(HM_HWnd) = 0 Then
                 ' While pbolRunMethodFlg is set, a hidden editor window does not end the helper.
                 If pbolRunMethodFlg = False Then
                     Me.Close()

@@ -455,7 +455,7 @@ Exit_Function:
     ''' This reads the value named RegKey under Temp. "END" is replaced by "CUT" and "DESTROY" is
     ''' deleted, and both return True. Any other value returns False.
     ''' </summary>
-    Private Function CheckStopFlg(ByVal RegKey As String) As Boolean
+    Friend Function CheckStopFlg(ByVal RegKey As String) As Boolean
 
         Dim REGValue As String = ""
 
@@ -506,7 +506,7 @@ Err_CheckStopFlg:
     ''' <summary>
     ''' Errors are ignored. This writes the same value name that CheckStopFlg polls.
     ''' </summary>
-    Private Sub SaveGHMes(ByVal RegKey As String, _
+    Friend Sub SaveGHMes(ByVal RegKey As String, _
                           ByVal Message As String)
 
         On Error Resume Next
@@ -594,7 +594,12 @@ Err_CheckStopFlg:
         total = 0
         Do While (CookieName(total) <> "")
 
-            InternetSetCookie(HWRCls.ResponseUri.ToString, CookieName(total), CookieData(total))
+            Try
+                InternetSetCookie(HWRCls.ResponseUri.ToString, CookieName(total), CookieData(total))
+            Catch ex As Exception When TypeOf ex Is DllNotFoundException Or TypeOf ex Is EntryPointNotFoundException
+                ' No WinINet cookie store: the cookies stay in this instance's container only.
+                Return False
+            End Try
             total = total + 1
         Loop
 
@@ -620,7 +625,12 @@ Err_CheckStopFlg:
         CookieBuffer = New String(" ", 4096)
         Len1 = Len(CookieBuffer)
 
-        InternetGetCookie(URL, 1, CookieBuffer, Len1 + 1024)
+        Try
+            InternetGetCookie(URL, 1, CookieBuffer, Len1 + 1024)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException Or TypeOf ex Is EntryPointNotFoundException
+            ' No WinINet cookie store: nothing is stored for the URL.
+            Return ""
+        End Try
         If Not (InternetGetCookie(URL, 1, CookieBuffer, Len1 + 1024)) Then
 
             Return ""
@@ -646,7 +656,7 @@ Err_CheckStopFlg:
     ''' Returns True when no Last-Modified is stored for the URL, or when it equals the stored one,
     ''' and then stores it. If it differs, it returns False and keeps the old value.
     ''' </summary>
-    Private Function IsLastModified(ByVal HWRCls As System.Net.HttpWebResponse) As Boolean
+    Friend Function IsLastModified(ByVal HWRCls As System.Net.HttpWebResponse) As Boolean
 
         Dim LastModified As Date = HWRCls.LastModified
         Dim WLastModify As String = LastModified.ToString

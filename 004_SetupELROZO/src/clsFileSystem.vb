@@ -36,7 +36,17 @@ Public Class clsFileSystem
         Length = 1
         FolderName = 2
         Name = 3
+        Attributes = 4
     End Enum
+
+    ' Why the last TextFileWrite failed (ErrorNo; 0 when it did not).
+    Public Enum ERRORINDEX As Integer
+        FILENOTSTRING = 1
+        FILELONGLENGTH = 2
+        OTHER = 3
+    End Enum
+    Public ErrorNo As ERRORINDEX = 0
+    Public ErrorMessage As String = ""
 
     Public Enum GFVIII As Integer
         FileVersion = 0
@@ -509,6 +519,7 @@ L1:
                                   ByVal EncodeType As FILEENCODETYPE) As Boolean
 
         On Error GoTo L0
+        ErrorNo = 0 : ErrorMessage = ""
 
         ' EncodeType is cast to its code page number, and an unsupported number throws and yields
         ' False. With IsAppendMode False an existing file is replaced.
@@ -524,6 +535,15 @@ L1:
         Exit Function
 L0:
         TextFileWrite = False ''失敗
+        ErrorMessage = Err.Description
+        Select Case True
+            Case TypeOf Err.GetException() Is System.IO.PathTooLongException
+                ErrorNo = ERRORINDEX.FILELONGLENGTH
+            Case TypeOf Err.GetException() Is ArgumentException, TypeOf Err.GetException() Is NotSupportedException
+                ErrorNo = ERRORINDEX.FILENOTSTRING
+            Case Else
+                ErrorNo = ERRORINDEX.OTHER
+        End Select
 
     End Function
 
@@ -628,6 +648,32 @@ L0:
                 GetFileInfo = FI.DirectoryName
             Case GFIII.Name
                 GetFileInfo = FI.Name
+            Case GFIII.Attributes
+                GetFileInfo = FI.Attributes
+        End Select
+
+    End Function
+
+    '----------------------------------------------------------------
+    'フォルダ情報の取得(DirectoryInfo)：GetFileInfo のフォルダ版
+    '     :InfoIndex  GFIII.FolderName 親フォルダ名称 / LastWriteTime / Name / Attributes
+    '----------------------------------------------------------------
+    Public Function GetFolderInfo(ByVal FolderName As String, _
+                        ByVal InfoIndex As GFIII _
+                        ) As Object
+        On Error Resume Next
+
+        Dim DI As System.IO.DirectoryInfo = My.Computer.FileSystem.GetDirectoryInfo(FolderName)
+
+        Select Case InfoIndex
+            Case GFIII.LastWriteTime
+                GetFolderInfo = DI.LastWriteTime
+            Case GFIII.FolderName
+                GetFolderInfo = DI.Parent.FullName
+            Case GFIII.Name
+                GetFolderInfo = DI.Name
+            Case GFIII.Attributes
+                GetFolderInfo = DI.Attributes
         End Select
 
     End Function

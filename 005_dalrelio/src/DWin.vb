@@ -10,9 +10,6 @@ Partial Public Class DWin
 
     Public Sub New()
         InitializeComponent()
-        ' Attached here once; adding a Handles clause as well would run the handler twice per
-        ' tick.
-        AddHandler Timer1.Tick, AddressOf Timer1_Tick
     End Sub
 
     Protected Overrides ReadOnly Property CreateParams() As _
@@ -152,8 +149,8 @@ Partial Public Class DWin
         ' Only counted while the editor is foreground; a negative GetKeyState value means the key
         ' is down.
         If (HM_HWnd = GetForegroundWindow) Then
-            If (GetKeyState(clsKEYCODE.VK_MENU) < 0) Then
-                If (GetKeyState(clsKEYCODE.VK_F4) < 0) Then
+            If (GetKeyState(Keys.Menu) < 0) Then
+                If (GetKeyState(Keys.F4) < 0) Then
                     CheckAltF4 = True
                 Else
                     CheckAltF4 = False

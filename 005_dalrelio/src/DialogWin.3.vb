@@ -261,7 +261,11 @@ Partial Public Class DialogWin
         If mintHMWindowMode = 1 Then
             Call pclsHM.SetDialogShowMode(HM_HWnd, Handle.ToInt32(), False)
         End If
-        Call ApiSetFocus(HM_HWnd)
+        ' user32 is missing off Windows; the focus goes back to the editor there as it will.
+        Try
+            Call ApiSetFocus(HM_HWnd)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+        End Try
     End Sub
 
     Private Sub DialogWin_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
@@ -524,6 +528,526 @@ Partial Public Class DialogWin
         ' Closing raises DialogWin_FormClosing, which disconnects and saves the layout.
         Me.Close()
         Exit Sub
+    End Sub
+
+    ' Runs one FTPRefWin list mode (modal progress window) on the dialog's views.
+    Private Sub ShowRefWin(ByVal Mode As FTPRefWin.REFMODE, Optional ByVal ANode As TreeNode = Nothing)
+        pfrmFTPRefWin = Nothing
+        pfrmFTPRefWin = New FTPRefWin
+        pfrmFTPRefWin.Mode = Mode
+        pfrmFTPRefWin.ANode = ANode
+        pfrmFTPRefWin.ShowDialog()
+    End Sub
+
+    ' In tree view the selected node is the folder whose files are shown; expanding another node
+    ' moves the engine's folder, so it is set back before working on files.
+    Private Sub SetTreeFolder()
+        If DirTree.Visible AndAlso DirTree.SelectedNode IsNot Nothing Then
+            pclsTKFP.CurrentFolder = DirTree.SelectedNode.Name
+        End If
+    End Sub
+
+    ' The folder chosen for delete, rename and permission: the selected list item other than the
+    ' up entry (index 0), or the selected tree node other than the root. Nothing when none.
+    Private Function GetTargetFolder(ByRef FolderName As String, ByRef ParentFolder As String) As String
+        GetTargetFolder = Nothing
+        If pclsTKFP.IsConnected = False Then Exit Function
+        If DirView.Visible Then
+            Dim intIdx As Integer = pclsCONTROL.GetListViewSelectIndex(DirView)
+            If intIdx <= 0 Then Exit Function
+            FolderName = DirView.Items(intIdx).Text
+            ParentFolder = pclsTKFP.CurrentFolder
+            GetTargetFolder = DirView.Items(intIdx).Name
+        Else
+            If DirTree.SelectedNode Is Nothing Then Exit Function
+            If DirTree.SelectedNode.Parent Is Nothing Then Exit Function
+            FolderName = DirTree.SelectedNode.Text
+            ParentFolder = DirTree.SelectedNode.Parent.Name
+            GetTargetFolder = DirTree.SelectedNode.Name
+        End If
+    End Function
+
+    ' Lists the folders again after a change in ParentFolder and selects the item or node Key.
+    Private Sub ReloadFolders(ByVal ParentFolder As String, ByVal Key As String)
+        Call basFTP.DeleteCache(pclsTKFP.Title, ParentFolder)
+        If DirView.Visible Then
+            Call ShowRefWin(FTPRefWin.REFMODE.DVRF)
+            Dim itmX As ListViewItem = DirView.Items(Key)
+            If itmX IsNot Nothing Then
+                itmX.Selected = True
+                DirView.FocusedItem = itmX
+                DirView.EnsureVisible(itmX.Index)
+            End If
+        Else
+            Dim arrNode() As TreeNode = DirTree.Nodes.Find(ParentFolder, True)
+            If arrNode.Length = 0 Then Exit Sub
+            Dim na As TreeNode = arrNode(0)
+            pclsTKFP.CurrentFolder = na.Name
+            pclsTKFP.RefreshFolderList()
+            Call ShowRefWin(FTPRefWin.REFMODE.DTBE, na)
+            pbolNotClearNode = True
+            na.Expand()
+            pbolNotClearNode = False
+            Dim nb As TreeNode = na.Nodes(Key)
+            DirTree.SelectedNode = If(nb, na)
+        End If
+    End Sub
+
+    Private Sub HelpKey_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpKey.Click
+        Help.ShowHelp(New Control(), pstrHTMLHelpPath, HelpNavigator.Topic, "/html/HELPC_DIALOGWIN.html")
+    End Sub
+
+    Private Sub DPM_Reload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DPM_Reload.Click
+        If pclsTKFP.IsConnected = False Then Exit Sub
+        If DirView.Visible Then
+            Call basFTP.DeleteCache(pclsTKFP.Title, pclsTKFP.CurrentFolder)
+            Call ShowRefWin(FTPRefWin.REFMODE.DVRL)
+        ElseIf DirTree.SelectedNode IsNot Nothing Then
+            Call ReloadFolders(DirTree.SelectedNode.Name, "")
+        End If
+        Call RefreshInfoPanel()
+    End Sub
+
+    Private Sub FPM_Reload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FPM_Reload.Click
+        If pclsTKFP.IsConnected = False Then Exit Sub
+        Call SetTreeFolder()
+        Call basFTP.DeleteCache(pclsTKFP.Title, pclsTKFP.CurrentFolder)
+        Call ShowRefWin(FTPRefWin.REFMODE.FLRL)
+        Call RefreshInfoPanel()
+    End Sub
+
+    ''' <summary>
+    ''' Opens the server settings and rebuilds the server list as Load does. A server chosen there
+    ''' with Connect is selected and connected.
+    ''' </summary>
+    Private Sub ShowProKey_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShowProKey.Click
+        Dim strBack As String = SList.Text
+        Dim strBuff As String = ""
+        Dim bolBackMode As Boolean = pbolFTPClientMode
+
+        pstrFSWTitle = ""
+        pbolFTPClientMode = True
+        pfrmFTPSetupWin = Nothing
+        pfrmFTPSetupWin = New FTPSetupWin
+        pfrmFTPSetupWin.OpenMode = 0
+        pfrmFTPSetupWin.ShowDialog()
+        pbolFTPClientMode = bolBackMode
+        If pstrFSWTitle <> "" Then strBack = pstrFSWTitle
+
+        SList.Items.Clear()
+        pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
+        pclsREG.SubKey = "Software\Evdeza\DalreLio\FTP"
+        For Each strName As String In pclsREG.GetKeyNames
+            If strName Is Nothing OrElse strName = "" Then Exit For
+            If "_" <> Mid(strName, 1, 1) Then SList.Items.Add(strName)
+        Next
+        ReDim marrstrFTPServerList(SList.Items.Count)
+        For ii As Integer = 0 To SList.Items.Count - 1
+            pclsREG.SubKey = "Software\Evdeza\DalreLio\FTP\" & SList.Items(ii).ToString
+            Call pclsREG.GetValue("HostAddress", "", strBuff)
+            If strBuff = "" Then
+                strBuff = SList.Items(ii).ToString
+                pclsREG.SetValue("HostAddress", strBuff)
+            End If
+            marrstrFTPServerList(ii) = strBuff
+            If LCase(SList.Items(ii).ToString) = LCase(strBack) Then SList.SelectedIndex = ii
+        Next
+        If SList.SelectedIndex = -1 AndAlso SList.Items.Count <> 0 Then SList.SelectedIndex = 0
+        ConnectKey.Enabled = (SList.Items.Count <> 0)
+
+        If pstrFSWTitle <> "" AndAlso ConnectKey.Text = "接続(&C)" Then
+            Call ConnectKey_Click(Me, New System.EventArgs)
+        End If
+    End Sub
+
+    Private Sub DPM_MakeNewFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DPM_MakeNewFolder.Click
+        If pclsTKFP.IsConnected = False Then Exit Sub
+        Call SetTreeFolder()
+        pintIWInputMode = 2001
+        pstrIWCFolder = pclsTKFP.CurrentFolder
+        pintIWKeyCode = 0
+        pfrmInputWin = Nothing
+        pfrmInputWin = New InputWin
+        pfrmInputWin.ShowDialog()
+        If pintIWKeyCode = 0 Then Exit Sub
+        If pbolIWReturnCode = False Then
+            MsgBox(pclsTKFP.ErrorMessage, MsgBoxStyle.Critical, pstrMyName)
+            Exit Sub
+        End If
+        Call ReloadFolders(pstrIWCFolder, pstrIWInputString & "/")
+        Call RefreshInfoPanel()
+    End Sub
+
+    Private Sub DPM_DeleteFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DPM_DeleteFolder.Click
+        Dim strName As String = "", strParent As String = ""
+        Dim strTarget As String = GetTargetFolder(strName, strParent)
+        If strTarget Is Nothing Then
+            If pclsTKFP.IsConnected Then MsgBox("指定のフォルダは削除する事が出来ません。", MsgBoxStyle.Critical, pstrMyName)
+            Exit Sub
+        End If
+        If MsgBoxResult.No = MsgBox(strName & " を削除しますか？", MsgBoxStyle.Question + MsgBoxStyle.YesNo, pstrMyName) Then Exit Sub
+        If MsgBoxResult.Yes <> MsgBox("フォルダに含まれるファイルとサブフォルダもすべて削除されますがよろしいですか？", MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel, pstrMyName) Then Exit Sub
+        Cursor.Current = Cursors.WaitCursor
+        If pclsTKFP.DeleteFolder(strTarget) = False Then
+            Cursor.Current = Cursors.Default
+            MsgBox(pclsTKFP.ErrorMessage, MsgBoxStyle.Critical, pstrMyName)
+            Exit Sub
+        End If
+        Call basFTP.DeleteCache(pclsTKFP.Title, strTarget)
+        Call ReloadFolders(strParent, "")
+        Cursor.Current = Cursors.Default
+        Call RefreshInfoPanel()
+    End Sub
+
+    Private Sub DPM_RenameFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DPM_RenameFolder.Click
+        Dim strName As String = "", strParent As String = ""
+        If GetTargetFolder(strName, strParent) Is Nothing Then Exit Sub
+        pintIWInputMode = 2005
+        pstrIWCFolder = strParent
+        pstrIWInputString = strName
+        pintIWKeyCode = 0
+        pfrmInputWin = Nothing
+        pfrmInputWin = New InputWin
+        pfrmInputWin.ShowDialog()
+        If pintIWKeyCode = 0 Then Exit Sub
+        If pbolIWReturnCode = False Then
+            MsgBox(pclsTKFP.ErrorMessage, MsgBoxStyle.Critical, pstrMyName)
+            Exit Sub
+        End If
+        Call ReloadFolders(strParent, pstrIWInputString & "/")
+        Call RefreshInfoPanel()
+    End Sub
+
+    Private Sub FPM_Delete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FPM_Delete.Click
+        If pclsTKFP.IsConnected = False Then Exit Sub
+        Dim intIdx As Integer = pclsCONTROL.GetListViewSelectIndex(FileView)
+        If intIdx < 0 Then Exit Sub
+        Dim itmX As ListViewItem = FileView.Items(intIdx)
+        If MsgBoxResult.No = MsgBox(itmX.Text & " を削除しますか？", MsgBoxStyle.Question + MsgBoxStyle.YesNo, pstrMyName) Then Exit Sub
+        Call SetTreeFolder()
+        Cursor.Current = Cursors.WaitCursor
+        If pclsTKFP.DeleteFile(itmX.Name) = False Then
+            Cursor.Current = Cursors.Default
+            MsgBox(pclsTKFP.ErrorMessage, MsgBoxStyle.Critical, pstrMyName)
+            Exit Sub
+        End If
+        Call basFTP.DeleteCache(pclsTKFP.Title, pclsTKFP.CurrentFolder)
+        Call ShowRefWin(FTPRefWin.REFMODE.FLDF)
+        Cursor.Current = Cursors.Default
+        Call RefreshInfoPanel()
+    End Sub
+
+    Private Sub FPM_Rename_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FPM_Rename.Click
+        If pclsTKFP.IsConnected = False Then Exit Sub
+        Dim intIdx As Integer = pclsCONTROL.GetListViewSelectIndex(FileView)
+        If intIdx < 0 Then Exit Sub
+        Call SetTreeFolder()
+        pintIWInputMode = 2007
+        pstrIWCFolder = pclsTKFP.CurrentFolder
+        pstrIWInputString = FileView.Items(intIdx).Text
+        pintIWKeyCode = 0
+        pfrmInputWin = Nothing
+        pfrmInputWin = New InputWin
+        pfrmInputWin.ShowDialog()
+        If pintIWKeyCode = 0 Then Exit Sub
+        If pbolIWReturnCode = False Then
+            MsgBox(pclsTKFP.ErrorMessage, MsgBoxStyle.Critical, pstrMyName)
+            Exit Sub
+        End If
+        Call basFTP.DeleteCache(pclsTKFP.Title, pclsTKFP.CurrentFolder)
+        Call ShowRefWin(FTPRefWin.REFMODE.FLRF)
+        Dim itmX As ListViewItem = FileView.Items(pstrIWInputString)
+        If itmX IsNot Nothing Then
+            itmX.Selected = True
+            FileView.FocusedItem = itmX
+            FileView.EnsureVisible(itmX.Index)
+        End If
+        Call RefreshInfoPanel()
+    End Sub
+
+    ' Opens FTPPermissionWin on Target (full path, shown as Name) and sends SITE CHMOD with the
+    ' chosen code.
+    Private Function ChangePermission(ByVal Target As String, ByVal Name As String, ByVal PermissionCode As String) As Boolean
+        ChangePermission = False
+        pfrmFTPPermissionWin = Nothing
+        pfrmFTPPermissionWin = New FTPPermissionWin
+        pfrmFTPPermissionWin.TargetName = Name
+        pfrmFTPPermissionWin.PermissionCode = PermissionCode
+        pfrmFTPPermissionWin.ShowDialog()
+        Dim bolResult As Boolean = pfrmFTPPermissionWin.Result
+        Dim strCode As String = pfrmFTPPermissionWin.PermissionCode
+        pfrmFTPPermissionWin = Nothing
+        If bolResult = False Then Exit Function
+        If pclsTKFP.ChangePermission(Target, strCode) = False Then
+            MsgBox(pclsTKFP.ErrorMessage, MsgBoxStyle.Critical, pstrMyName)
+            Exit Function
+        End If
+        ChangePermission = True
+    End Function
+
+    Private Sub DPM_ChangePermission_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DPM_ChangePermission.Click
+        Dim strName As String = "", strParent As String = "", strCode As String = ""
+        Dim strTarget As String = GetTargetFolder(strName, strParent)
+        If strTarget Is Nothing Then Exit Sub
+        If pclsTKFP.ServerType <> 0 Then Exit Sub
+        If IsArray(parrFolderList) Then
+            For Each objItem As FTPFolderItem In parrFolderList
+                If objItem.FullName = strTarget Then strCode = objItem.PermissionCode
+            Next
+        End If
+        If ChangePermission(strTarget, strName, strCode) = False Then Exit Sub
+        Call ReloadFolders(strParent, strTarget)
+    End Sub
+
+    Private Sub FPM_ChangePermission_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FPM_ChangePermission.Click
+        If pclsTKFP.IsConnected = False Then Exit Sub
+        If pclsTKFP.ServerType <> 0 Then Exit Sub
+        Dim intIdx As Integer = pclsCONTROL.GetListViewSelectIndex(FileView)
+        If intIdx < 0 Then Exit Sub
+        Dim itmX As ListViewItem = FileView.Items(intIdx)
+        Dim strCode As String = ""
+        If IsArray(parrFileList) Then
+            For Each objItem As FTPFileItem In parrFileList
+                If objItem.FullName = itmX.Name Then strCode = objItem.PermissionCode
+            Next
+        End If
+        If ChangePermission(itmX.Name, itmX.Text, strCode) = False Then Exit Sub
+        Call FPM_Reload_Click(Me, New System.EventArgs)
+    End Sub
+
+    Private Sub AutoLoginTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles AutoLoginTimer.Tick
+        AutoLoginTimer.Enabled = False
+        If ConnectKey.Enabled = True AndAlso ConnectKey.Text = "接続(&C)" Then
+            Call ConnectKey_Click(Me, New System.EventArgs)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Builds pstrOpenURL from the current folder and the file name ("ftp://" with the host, or
+    ''' "ftp://&lt;title&gt;" when the site converts its address) and closes with key code 0. Opening
+    ''' needs the file to exist; saving over an existing one asks first. A name holding * or ?
+    ''' filters the file list instead.
+    ''' </summary>
+    Private Sub OKKey_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OKKey.Click
+        Dim strName As String = Trim(FileName.Text)
+        If pclsTKFP.IsConnected = False Then
+            MsgBox("サーバーに接続されていません。", MsgBoxStyle.Critical, pstrMyName)
+            Exit Sub
+        End If
+        If strName = "" Then
+            MsgBox("ファイル名を入力してください。", MsgBoxStyle.Critical, pstrMyName)
+            FileName.Focus()
+            Exit Sub
+        End If
+        If InStr(strName, "*") > 0 Or InStr(strName, "?") > 0 Then
+            Call FPM_Reload_Click(Me, New System.EventArgs)
+            Exit Sub
+        End If
+        Call SetTreeFolder()
+        Dim strPath As String = pclsTKFP.CurrentFolder
+        If Not strPath.EndsWith("/") Then strPath = strPath & "/"
+        strPath = strPath & strName
+        If strName.StartsWith("/") Then strPath = strName
+
+        Cursor.Current = Cursors.WaitCursor
+        Dim bolExists As Boolean = pclsTKFP.ExistsFile(strPath)
+        Cursor.Current = Cursors.Default
+        If pintFTPDWMode = 0 AndAlso bolExists = False Then
+            MsgBox(strName & " が見つかりません。" & vbCrLf & "ファイル名を確認してください。", MsgBoxStyle.Critical, pstrMyName)
+            FileName.Focus()
+            Exit Sub
+        End If
+        If pintFTPDWMode = 1 AndAlso bolExists = True Then
+            If MsgBoxResult.No = MsgBox(strName & " は既に存在します。" & vbCrLf & "上書きしますか？", MsgBoxStyle.Question + MsgBoxStyle.YesNo, pstrMyName) Then Exit Sub
+        End If
+
+        If pclsTKFP.ConvAddressOpt = True Then
+            pstrOpenURL = "ftp://<" & pclsTKFP.Title & ">" & strPath
+        Else
+            pstrOpenURL = "ftp://" & pclsTKFP.Domain & strPath
+        End If
+        ' 1 read-only, 2 binary, as the two options show.
+        pintOpenTypeOpt = 0
+        If OpenTypeOpt1.Checked Then pintOpenTypeOpt = pintOpenTypeOpt Or 1
+        If OpenTypeOpt2.Checked Then pintOpenTypeOpt = pintOpenTypeOpt Or 2
+        mbolOkkeyClick = True
+        pintFTPDWKeyCode = 0
+        Me.Close()
+    End Sub
+
+    Private Sub DirPopupMenu_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles DirPopupMenu.Opening
+        If pclsTKFP.IsConnected = False Then
+            e.Cancel = True
+            Exit Sub
+        End If
+        Dim strName As String = "", strParent As String = ""
+        Dim bolTarget As Boolean = GetTargetFolder(strName, strParent) IsNot Nothing
+        DPM_DeleteFolder.Enabled = bolTarget
+        DPM_RenameFolder.Enabled = bolTarget
+        DPM_ChangePermission.Enabled = bolTarget AndAlso pclsTKFP.ServerType = 0
+    End Sub
+
+    Private Sub FilePopupMenu_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles FilePopupMenu.Opening
+        If pclsTKFP.IsConnected = False Then
+            e.Cancel = True
+            Exit Sub
+        End If
+        Dim bolSel As Boolean = pclsCONTROL.GetListViewSelectIndex(FileView) >= 0
+        FPM_Delete.Enabled = bolSel
+        FPM_Rename.Enabled = bolSel
+        FPM_ChangePermission.Enabled = bolSel AndAlso pclsTKFP.ServerType = 0
+        FPM_ShowRevisions.Enabled = bolSel AndAlso pclsTKFP.ServerType = 1
+        FPM_GetShareLink.Enabled = bolSel AndAlso pclsTKFP.ServerType = 2
+        FPM_DeleteShare.Enabled = bolSel AndAlso pclsTKFP.ServerType = 2
+        FPM_ListView.Checked = (FileView.View = View.List)
+        FPM_ReportView.Checked = (FileView.View = View.Details)
+    End Sub
+
+    Private Sub FPM_ListView_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles FPM_ListView.Click
+        FileView.View = View.List
+    End Sub
+
+    Private Sub FPM_ReportView_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles FPM_ReportView.Click
+        FileView.View = View.Details
+    End Sub
+
+    ' Makes an empty file of the entered name in the current folder.
+    Private Sub FPM_MakeNewFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles FPM_MakeNewFile.Click
+        If pclsTKFP.IsConnected = False Then Exit Sub
+        Call SetTreeFolder()
+        Dim frmInput As New InputWin
+        pintIWInputMode = 2006
+        pintIWKeyCode = 0
+        pfrmInputWin = frmInput
+        frmInput.ShowDialog()
+        If pintIWKeyCode = 0 Then Exit Sub
+        Dim strPath As String = pclsTKFP.CurrentFolder
+        If Not strPath.EndsWith("/") Then strPath = strPath & "/"
+        strPath = strPath & frmInput.FolderName.Text
+        If pclsTKFP.ExistsFile(strPath) = True Then
+            MsgBox(frmInput.FolderName.Text & " は既に存在します。", MsgBoxStyle.Critical, pstrMyName)
+            Exit Sub
+        End If
+        Dim strLocal As String = System.IO.Path.GetTempFileName()
+        Dim bolResult As Boolean = pclsTKFP.PutFile(strPath, strLocal)
+        System.IO.File.Delete(strLocal)
+        If bolResult = False Then
+            MsgBox(pclsTKFP.ErrorMessage, MsgBoxStyle.Critical, pstrMyName)
+            Exit Sub
+        End If
+        Call FPM_Reload_Click(Me, New System.EventArgs)
+    End Sub
+
+    Private Sub DirTree_AfterCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles DirTree.AfterCollapse
+        If e.Node.Parent Is Nothing Then Exit Sub
+        e.Node.ImageKey = mstrCloseIconKey
+        e.Node.SelectedImageKey = mstrCloseIconKey
+    End Sub
+
+    ' The file list follows the selected node after a short pause (ShowFileListTimer), so moving
+    ' through the tree does not list every folder passed.
+    Private Sub DirTree_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles DirTree.AfterSelect
+        ShowFileListTimer.Enabled = False
+        ShowFileListTimer.Enabled = True
+    End Sub
+
+    Private Sub ShowFileListTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShowFileListTimer.Tick
+        ShowFileListTimer.Enabled = False
+        If pclsTKFP.IsConnected = False Then Exit Sub
+        If DirTree.SelectedNode Is Nothing Then Exit Sub
+        If GetFormObject(0, "InfoWin") IsNot Nothing Or GetFormObject(0, "FTPRefWin") IsNot Nothing Then
+            ShowFileListTimer.Enabled = True
+            Exit Sub
+        End If
+        If DirTree.SelectedNode.Name = strPrevNodeKey Then Exit Sub
+        strPrevNodeKey = DirTree.SelectedNode.Name
+        pclsTKFP.CurrentFolder = strPrevNodeKey
+        Call ShowRefWin(FTPRefWin.REFMODE.DTNC, DirTree.SelectedNode)
+        Call RefreshInfoPanel()
+    End Sub
+
+    Private Sub DirTree_BeforeExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles DirTree.BeforeExpand
+        If pbolNotClearNode = True Then Exit Sub
+        Dim na As TreeNode = e.Node
+        Cursor.Current = Cursors.WaitCursor
+        ' While InfoWin is open (connecting) the folder is listed inline.
+        If GetFormObject(0, "InfoWin") Is Nothing Then
+            Call ShowRefWin(FTPRefWin.REFMODE.DTBE, na)
+        Else
+            pclsTKFP.CurrentFolder = na.Name
+            parrFolderList = GetFTPFolderList(EnvValue.CACHE_Flg)
+            Call RefreshFolderView(parrFolderList, na)
+        End If
+        If na.Parent IsNot Nothing Then
+            na.ImageKey = mstrOpenIconKey
+            na.SelectedImageKey = mstrOpenIconKey
+        End If
+        Call SetTreeFolder()
+        Cursor.Current = Cursors.Default
+    End Sub
+
+    Private Sub DirView_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles DirView.DoubleClick
+        If pclsTKFP.IsConnected = False Then Exit Sub
+        If pclsCONTROL.GetListViewSelectIndex(DirView) < 0 Then Exit Sub
+        Call ShowRefWin(FTPRefWin.REFMODE.DVDC)
+        Call RefreshInfoPanel()
+    End Sub
+
+    ' Enter opens the selected folder and Back goes up, so OK is not the accept button here.
+    Private Sub DirView_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles DirView.Enter
+        Me.AcceptButton = Nothing
+    End Sub
+
+    Private Sub DirView_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles DirView.Leave
+        Me.AcceptButton = OKKey
+    End Sub
+
+    Private Sub DirView_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles DirView.KeyDown
+        Select Case e.KeyCode
+            Case Keys.Enter
+                Call DirView_DoubleClick(sender, New System.EventArgs)
+                e.Handled = True
+            Case Keys.Back
+                If DirView.Items.Count = 0 Then Exit Sub
+                DirView.SelectedItems.Clear()
+                DirView.Items(0).Selected = True
+                Call DirView_DoubleClick(sender, New System.EventArgs)
+                e.Handled = True
+        End Select
+    End Sub
+
+    Private Sub DirView_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles DirView.KeyPress
+        ' Enter and Back are done in KeyDown; their characters would only beep.
+        If e.KeyChar = ChrW(13) Or e.KeyChar = ChrW(8) Then e.Handled = True
+    End Sub
+
+    Private Sub FileView_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles FileView.DoubleClick
+        If pclsCONTROL.GetListViewSelectIndex(FileView) < 0 Then Exit Sub
+        Call OKKey_Click(OKKey, New System.EventArgs)
+    End Sub
+
+    Private Sub FileView_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles FileView.GotFocus
+        If FileView.Items.Count <> 0 AndAlso FileView.FocusedItem Is Nothing Then
+            FileView.FocusedItem = FileView.Items(0)
+        End If
+        Call RefreshInfoPanel()
+    End Sub
+
+    Private Sub FileView_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles FileView.SelectedIndexChanged
+        Dim intIdx As Integer = pclsCONTROL.GetListViewSelectIndex(FileView)
+        If intIdx >= 0 Then FileName.Text = FileView.Items(intIdx).Text
+        Call RefreshInfoPanel()
+    End Sub
+
+    Private Sub LogLine_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles LogLine.DoubleClick
+        pfrmFTPLogViewerWin = Nothing
+        pfrmFTPLogViewerWin = New FTPLogViewerWin
+        pfrmFTPLogViewerWin.ShowDialog()
+    End Sub
+
+    ' The log line only shows the engine's log: it keeps no caret, focus goes on to the file name.
+    Private Sub LogLine_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles LogLine.Enter
+        FileName.Focus()
     End Sub
 
 End Class

@@ -36,23 +36,8 @@ Partial Public Class DialogWin
     Dim marrstrFTPServerList() As String = Nothing  '' FTPサーバー一覧
     Dim mbolOkkeyClick As Boolean = False
 
-    Const IDM_CONNECT As Integer = 1001
-    Const IDM_DISCONNECT As Integer = 1002
-    Const IDM_SETUP As Integer = 1003
-    Const IDM_HELP As Integer = 1004
-    Const IDM_ABOUT As Integer = 1005
-    Const IDM_ADDFORDER As Integer = 1006
-    Const IDM_DELETE As Integer = 1007
-    Const IDM_RELOAD As Integer = 1008
-    Const IDM_ICONVIEW As Integer = 1009
-    Const IDM_REPORTVIEW As Integer = 1010
-    Const IDM_RENAME As Integer = 1011
-    Const IDM_PERMISSION As Integer = 1012
     Const IDM_SWDLG As Integer = 1013
     Const IDM_SWDLG_LINE As Integer = 1014
-    Const IDM_VERSIONCHECK As Integer = 1015
-    Const IDM_REVISIONS As Integer = 1016      ''Ver.6.0.0-①
-    Const IDM_SHARELINK As Integer = 1017      ''Ver.6.0.2-③
 
     '--- 定数定義 --------------------------------------------------------------------
     'ダイアログキャプション

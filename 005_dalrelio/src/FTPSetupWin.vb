@@ -132,8 +132,8 @@ Public Class FTPSetupWin
         Dim lngLen As Integer = 0
 
         '25% UP Scale対応
-        If Me.ScaleLabel.Width <> PARAM_WIDTH_60 Then
-            pclsCONTROL.SIZEPARAM = Me.ScaleLabel.Width / PARAM_WIDTH_60  'MOD 2020/09/02 #447
+        If Me.ScaleLabel.Width <> 60 Then
+            pclsCONTROL.SIZEPARAM = Me.ScaleLabel.Width / 60  'MOD 2020/09/02 #447
         End If
 
         If pclsOF.IsTopMost(HM_HWnd) Then

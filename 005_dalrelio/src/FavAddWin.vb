@@ -800,7 +800,7 @@ TYPE_FILE_LIST:
 TYPE_FILE_LIST:
 
         pstrIWCFolder = InputFolderPos
-        pintIWInputMode = INPUT_MODE.NEWFOLDER
+        pintIWInputMode = IWM_FAVMAKEFOLDER
         pfrmInputWin = Nothing  '   これを指定しておかねば、HMの作成が優先
         pfrmInputWin = New InputWin
         pfrmInputWin.ShowDialog()
@@ -843,7 +843,7 @@ TYPE_FILE_LIST:
 TYPE_IE_LIST:
 
         pstrIWCFolder = ""
-        pintIWInputMode = INPUT_MODE.NEWFOLDER
+        pintIWInputMode = IWM_FAVMAKEFOLDER
         pfrmInputWin.ShowDialog()
 
         If pintIWKeyCode = 0 Then
@@ -961,7 +961,7 @@ TYPE_IE_LIST:
 TYPE_FF_LIST:
 
         pstrIWCFolder = ""
-        pintIWInputMode = INPUT_MODE.NEWFOLDER
+        pintIWInputMode = IWM_FAVMAKEFOLDER
         pfrmInputWin.ShowDialog()
 
         If pintIWKeyCode = 0 Then

@@ -1408,7 +1408,7 @@ FTPDIALOGEXIT:
             strBuf = DomainName
             strBuf = Mid(strBuf, 2)
             strBuf = Mid(strBuf, 1, Len(strBuf) - 1)
-            If GetFTPServerValue(strBuf, FTPSERVERVALUES.FSV_HOST, strDomain) = False Then
+            If GetFTPServerValue(strBuf, FTPSERVERVALUES.ServerAddress, strDomain) = False Then
                 HostTitle = ""
                 Return False
             End If
@@ -1416,7 +1416,7 @@ FTPDIALOGEXIT:
                 HostTitle = ""
                 Return False
             End If
-            Call GetFTPServerValue(strBuf, FTPSERVERVALUES.FSV_CENCODE, intCnt)
+            Call GetFTPServerValue(strBuf, FTPSERVERVALUES.ConvAddressOpt, intCnt)
             If intCnt = 0 Then
                 intPos = InStr(1, URL, DomainName, CompareMethod.Text)
                 If intPos Then

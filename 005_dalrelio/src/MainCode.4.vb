@@ -17,7 +17,6 @@ Partial Module MainCode
     'SECTION: Enum
     Public pintFavViewMode As FVM
     'SECTION: Coolapi定数
-    Public Const ENV_HTTPKEY_CTRL_I As Integer = &HD
     'SECTION: オブジェクト
     'SECTION: Boolean
     'SECTION: String

@@ -1,5 +1,3 @@
-Imports HmNetCOM
-Imports HmNetCOM.clsCommonFunc
 Imports Microsoft.Win32
 Imports System.IO
 Imports System.Text
@@ -49,7 +47,7 @@ Partial Module MainCode
         blnChk = False
 
         blnChk = True
-        pclsREG.HKEY = HmNetCOM.clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
+        pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
         pclsREG.SubKey = REGSUBKEY_CONF
         pclsREG.GetValue("CheckRSSDLL", True, blnChk)
 
@@ -71,7 +69,7 @@ RSSDllNothing:
                              & vbCrLf _
                              & "次回起動時もチェックを行いますか？", vbInformation + vbYesNo, pstrMyName)
             If intRet = vbNo Then
-                pclsREG.HKEY = HmNetCOM.clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
+                pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
                 pclsREG.SubKey = REGSUBKEY_CONF
                 pclsREG.SetValue("CheckRSSDLL", False)
             End If
@@ -145,7 +143,7 @@ RSSDllNothing:
         '        \HTMLExpDll\2
         Array.Clear(HEDLL, 0, HEDLL.Length)
         ' This HKEY also applies to the Config reads below, where only SubKey changes.
-        pclsREG.HKEY = HmNetCOM.clsRegistory.REGTOPKEY.HKEY_CURRENT_USER '2002.08.01 Add HKEY_LOCAL_MACHINE変更
+        pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER '2002.08.01 Add HKEY_LOCAL_MACHINE変更
         pclsREG.SubKey = REGSUBKEY_HTMLDll
         lngTmp = 1
         ' Values are named 1, 2, 3 and so on. The first missing or empty one ends the list, so a

@@ -22,8 +22,6 @@ Partial Module MainCode
 	Public Const TB_HTTP_HIST As String = "TB_HTTP_HIST"
 	Public Const TB_HTTP_RSS As String = "TB_HTTP_RSS"
 
-	' ひまわり関連
-	Public Declare Function FindWindowEx Lib "user32" Alias "FindWindowExA" (ByVal hWnd1 As Integer, ByVal hWnd2 As Integer, ByVal lpsz1 As String, ByVal lpsz2 As String) As Integer
 
     ' その他
 

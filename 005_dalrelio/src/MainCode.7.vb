@@ -113,7 +113,7 @@ Partial Module MainCode
 
             .TransferBufferSize = EnvValue.TransferBufferSize
 
-            GetFTPServerValue(HostTitle, FTPSERVERVALUES.ドメイン名と数値の相互変換, intTemp)
+            GetFTPServerValue(HostTitle, FTPSERVERVALUES.ConvAddressOpt, intTemp)
             .ConvAddressOpt = intTemp
         End With
 
@@ -138,21 +138,21 @@ Partial Module MainCode
         Select Case LCase(URL)
             Case "http://", "http:", ""
                 With URLInfo
-                    .Protcol = ProtcolTypeEnum.HTTPProtcol
+                    .Protcol = ACCESS_HTTP
                     .PortNo = 80
                 End With
                 Return False
 
             Case "ftp://", "ftp:"
                 With URLInfo
-                    .Protcol = ProtcolTypeEnum.FTPProtcol
+                    .Protcol = ACCESS_FTP
                     .PortNo = 21
                 End With
                 Return False
 
             Case "https://", "https:"
                 With URLInfo
-                    .Protcol = ProtcolTypeEnum.HTTPSProtcol
+                    .Protcol = ACCESS_HTTPS
                     .PortNo = 443
                 End With
                 Return False
@@ -160,7 +160,7 @@ Partial Module MainCode
 
         If "file://" = LCase(Mid(URL, 1, 7)) Then
             With URLInfo
-                .Protcol = ProtcolTypeEnum.FileProtcol
+                .Protcol = ACCESS_FILE
                 .PortNo = 80
                 .Filename = pclsFS.GetFileInfo(Mid(URL, 8), clsFileSystem.GFIII.Name)
             End With
@@ -168,7 +168,7 @@ Partial Module MainCode
 
         ElseIf LCase(URL) Like "[a-z]:\*" Then
             With URLInfo
-                .Protcol = ProtcolTypeEnum.FileProtcol
+                .Protcol = ACCESS_FILE
                 .PortNo = 80
                 .Filename = pclsFS.GetFileInfo(URL, clsFileSystem.GFIII.Name)
             End With
@@ -180,7 +180,7 @@ Partial Module MainCode
             If intTemp1 = 0 Then
                 'ファイルの可能性あり
                 With URLInfo
-                    .Protcol = ProtcolTypeEnum.FileProtcol
+                    .Protcol = ACCESS_FILE
                     .PortNo = 80
                     .Filename = pclsFS.GetFileInfo(URL, clsFileSystem.GFIII.Name)
                 End With
@@ -190,7 +190,7 @@ Partial Module MainCode
             If LCase(strTemp) Like "[a-z]:\" Then
                 'ドライブ文字そのもの
                 With URLInfo
-                    .Protcol = ProtcolTypeEnum.FileProtcol
+                    .Protcol = ACCESS_FILE
                     .PortNo = 80
                 End With
                 Return True
@@ -246,26 +246,26 @@ On Error GoTo 0
 
         Select Case LCase(objUri.Scheme)
             Case "http"
-                URLInfo.Protcol = ProtcolTypeEnum.HTTPProtcol
+                URLInfo.Protcol = ACCESS_HTTP
                 URLInfo.PortNo = 80
             Case "https"
-                URLInfo.Protcol = ProtcolTypeEnum.HTTPSProtcol
+                URLInfo.Protcol = ACCESS_HTTPS
                 URLInfo.PortNo = 443
             Case "ftp"
-                URLInfo.Protcol = ProtcolTypeEnum.FTPProtcol
+                URLInfo.Protcol = ACCESS_FTP
                 URLInfo.PortNo = 21
             Case "file"
-                URLInfo.Protcol = ProtcolTypeEnum.FileProtcol
+                URLInfo.Protcol = ACCESS_FILE
                 URLInfo.PortNo = 80
                 Return True
             Case "rtsp"
-                URLInfo.Protcol = ProtcolTypeEnum.RTSPProtcol
+                URLInfo.Protcol = ACCESS_RTSP
                 URLInfo.PortNo = 554
             Case "mms"
-                URLInfo.Protcol = ProtcolTypeEnum.MMSProtcol
+                URLInfo.Protcol = ACCESS_MMS
                 URLInfo.PortNo = 1755
             Case Else
-                URLInfo.Protcol = ProtcolTypeEnum.UnknownProtcol
+                URLInfo.Protcol = ACCESS_NONE
                 URLInfo.PortNo = 0
         End Select
 
@@ -294,7 +294,7 @@ On Error GoTo 0
 
         '-------------------------------------
         'パス
-        If URLInfo.Protcol = ProtcolTypeEnum.FTPProtcol Then
+        If URLInfo.Protcol = ACCESS_FTP Then
             'FTP
             If objUri.LocalPath = "" Then
                 URLInfo.RemoteDir = "/"

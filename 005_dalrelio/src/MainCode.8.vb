@@ -60,6 +60,44 @@ Partial Module MainCode
 		RSS
 	End Enum
 
+	' EnvValue.FavType: 0 a folder of .url files, 1 and 2 a bookmark file, 3 by EnvValue.FavSubType.
+	Public Enum FAVTYPE
+		HMNET
+		IE
+		FIREFOX
+		AUTO
+	End Enum
+
+	' GetFormObject's first argument is a window handle; 0 finds the form by its name.
+	Public Enum FORM_TYPE
+		MDICHILD = 0
+	End Enum
+
+	Public Enum WindowsKind
+		NAME_TOOLBARWIN = 0
+	End Enum
+
+	' DWin.Mode while a page is fetched (-1 once loaded).
+	Public Enum DloadMode
+		LOADING = 1
+		CONVERTING = 2
+	End Enum
+
+	' EnvValue.FolderViewOpt: 0 list view, 1 tree.
+	Public Enum FVOPTION
+		LISTVIEW = 0
+	End Enum
+
+	' An FTP host's LoginOpt: 0 user and password, asked for when missing; 1 anonymous.
+	Public Enum LOGINOPT
+		AskPassword = 0
+	End Enum
+
+	' VB6 run-time constants (FormShowConstants, ShiftConstants).
+	Public Const vbModeless As Integer = 0
+	Public Const vbModal As Integer = 1
+	Public Const vbShiftMask As Integer = 1
+
 	Public Structure HTMLExpDLL
 		Dim UrlType As String
 		Dim DLLPath As String
@@ -72,28 +110,12 @@ Partial Module MainCode
 	End Enum
 
 	'*** WinAPI 構造体・定数定義 ************************
-	Public Structure MSG
-		Dim HWnd As Integer
-		Dim Msg As Integer
-		Dim WParam As Integer
-		Dim LParam As Integer
-		Dim Time As Integer
-		Dim Pt As POINTAPI
-	End Structure
 
 	Public Structure POINTAPI
 		Dim x As Integer
 		Dim y As Integer
 	End Structure
 
-	'PeekMessage
-	Public Enum PeekMsgOption
-		''' <summary>
-		''' PM_NOREMOVE (0) leaves the message in the queue; PM_REMOVE takes it out.
-		''' </summary>
-		PM_NOREMOVE
-		PM_REMOVE = &H1
-	End Enum
 
 	Public Enum CPCM                                               'Encode/Decode
 		ENCODE

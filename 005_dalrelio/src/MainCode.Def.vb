@@ -209,10 +209,6 @@ Partial Module MainCode
     Public pintSelectForeColor2 As Integer = 0
 
 #Region "HTMLExpDll定義"
-    Public Structure HTMLExpDLL
-        Dim FileName As String
-        Dim FileExtent As String
-    End Structure
     Public HEDLL(1000) As HTMLExpDLL
 #End Region
 

@@ -5,7 +5,7 @@ Partial Public Class SetupEnvWin
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Validates the form, then writes each setting under HKCU and reads it straight back into
+    ''' Writes each setting under HKCU and reads it straight back into
     ''' EnvValue. The in-memory value therefore always comes from the registry with its default and
     ''' limits applied. Afterwards the open folder and bookmark windows are updated and the dialog
     ''' closes.
@@ -18,9 +18,6 @@ Partial Public Class SetupEnvWin
         Dim iLoop As Integer
         Dim varHTTPKeyValue As String
         Dim ArrHTTPKeyValue() As String
-
-        ' On failed validation nothing is written and the dialog stays open.
-        If CheckSetupValue() = False Then Exit Sub
 
         ' pclsREG keeps HKEY and SubKey as state, so every SetValue, GetValue and DeleteKey below
         ' acts on whichever subkey was set last. Later reassignments switch the target, so the

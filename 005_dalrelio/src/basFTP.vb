@@ -367,6 +367,60 @@ Module basFTP
         sREG = Nothing
     End Sub
 
+    ''' <summary>
+    ''' The folders of pclsTKFP.CurrentFolder in the stored sort order. With UseCache the listing
+    ''' kept under the host's DirCache is used when there is one; otherwise the engine's listing is
+    ''' taken and kept there. (FTP only: Dropbox and OneDrive listings are not handed on here.)
+    ''' </summary>
+    Public Function GetFTPFolderList(ByVal UseCache As Boolean) As FTPFolderItem()
+        Dim arrItems() As String = GetFTPListing("DirCache", UseCache)
+        Dim arrResult(arrItems.Length - 1) As FTPFolderItem
+        For sI As Integer = 0 To arrItems.Length - 1
+            Dim strF() As String = Split(arrItems(sI), vbTab)
+            arrResult(sI) = New FTPFolderItem With {.Name = strF(0), .FullName = strF(1), .LastDate = New Date(CLng(strF(3))), .PermissionCode = strF(4), .PermissionChar = strF(5)}
+        Next
+        SortFolderList(-1, arrResult)
+        Return arrResult
+    End Function
+
+    ''' <summary>
+    ''' Like GetFTPFolderList for the files, kept under FileCache. A NameFilter holding * or ? keeps
+    ''' only the names that match it, case ignored.
+    ''' </summary>
+    Public Function GetFTPFileList(ByVal UseCache As Boolean, ByVal NameFilter As String) As FTPFileItem()
+        Dim lstResult As New List(Of FTPFileItem)
+        Dim bolFilter As Boolean = (InStr(NameFilter, "*") > 0 Or InStr(NameFilter, "?") > 0)
+        For Each strItem As String In GetFTPListing("FileCache", UseCache)
+            Dim strF() As String = Split(strItem, vbTab)
+            If bolFilter AndAlso Not (LCase(strF(0)) Like LCase(NameFilter)) Then Continue For
+            lstResult.Add(New FTPFileItem With {.Name = strF(0), .FullName = strF(1), .Size = CLng(strF(2)), .LastDate = New Date(CLng(strF(3))), .PermissionCode = strF(4), .PermissionChar = strF(5)})
+        Next
+        Dim arrResult() As FTPFileItem = lstResult.ToArray()
+        SortFileList(-1, arrResult)
+        Return arrResult
+    End Function
+
+    ' One line per entry (name, full name, size, date ticks, permission code and text, tab
+    ' separated), from the cache value named by the Base64 of the UTF-8 folder, as DeleteCache
+    ' removes it, or from the engine, whose listing is then stored there as Base64 of UTF-8.
+    Private Function GetFTPListing(ByVal CacheName As String, ByVal UseCache As Boolean) As String()
+        Dim strValue As String = ""
+        Dim strKey As String = pclsSYS.Base64Encode(pclsSYS.StringToBytes(pclsTKFP.CurrentFolder, clsSystem.STRINGENCODETYPE.UTF8))
+        pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
+        pclsREG.SubKey = "Software\Evdeza\DalreLio\FTP\" & pclsTKFP.Title & "\" & CacheName
+        If UseCache Then pclsREG.GetValue(strKey, "", strValue)
+        If strValue = "" Then
+            Dim lstLines As New List(Of String)
+            For Each objItem As TKFP.FTPItem In If(CacheName = "DirCache", pclsTKFP.FolderList, pclsTKFP.FileList)
+                lstLines.Add(objItem.Name & vbTab & objItem.FullName & vbTab & objItem.Size & vbTab & objItem.LastDate.Ticks & vbTab & objItem.PermissionCode & vbTab & objItem.PermissionChar)
+            Next
+            If lstLines.Count = 0 Then Return New String() {}
+            strValue = Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(Join(lstLines.ToArray(), vbLf)))
+            pclsREG.SetValue(strKey, strValue)
+        End If
+        Return Split(System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(strValue)), vbLf)
+    End Function
+
     Public Sub MakeFolderTree(ByVal TargetFolder As String)
         Dim strTempFolder As String
         Dim sRootFolder As TreeNode = Nothing

@@ -90,7 +90,7 @@ Public Class clsDropbox
         Dim request As Net.HttpWebRequest
         mstrErrorMessage = ""
 
-        request = PrepareRequestSub("https://api.dropboxapi.com/2/files/restore")
+        request = PrepareRequestSub(DropboxURL("api.dropboxapi.com") & "/2/files/restore")
         Dim strJsonInput As String
         strJsonInput = "{""path"":" & """" & EncodeJsonYen(FileName) & """" & _
                 "," & """rev"":" & """" & Rev & """" & _
@@ -99,6 +99,7 @@ Public Class clsDropbox
         Dim resp As Net.HttpWebResponse
         resp = GetResponseSub(request)
         If resp Is Nothing Then Return False
+        resp.Close()
 
         Return True
 
@@ -116,7 +117,7 @@ Public Class clsDropbox
         Dim request As Net.HttpWebRequest
         mstrErrorMessage = ""
 
-        request = PrepareRequestSub("https://api.dropboxapi.com/2/files/list_revisions")
+        request = PrepareRequestSub(DropboxURL("api.dropboxapi.com") & "/2/files/list_revisions")
         Dim strJsonInput As String
         strJsonInput = "{""path"":" & """" & EncodeJsonYen(FileName) & """" & _
                 "}"
@@ -283,7 +284,7 @@ Public Class clsDropbox
 
 
         ' token_access_type=offline asks for a refresh token along with the access token.
-        Dim siteUrl As New System.Uri("https://www.dropbox.com/oauth2/authorize?response_type=code&client_id=" & AccessConsumerKey & "&token_access_type=offline")
+        Dim siteUrl As New System.Uri(DropboxURL("www.dropbox.com") & "/oauth2/authorize?response_type=code&client_id=" & AccessConsumerKey & "&token_access_type=offline")
         Dim dlg As New OAuthManual
         dlg.AuthorizationURL = siteUrl
         dlg.ShowDialog()
@@ -294,13 +295,15 @@ Public Class clsDropbox
         If OAuthToken = "" Then Return False
 
         Dim request As Net.HttpWebRequest
-        request = DirectCast(Net.HttpWebRequest.Create("https://api.dropboxapi.com/oauth2/token?" _
+        request = DirectCast(Net.HttpWebRequest.Create(DropboxURL("api.dropboxapi.com") & "/oauth2/token?" _
                             & "client_id=" & AccessConsumerKey _
                             & "&client_secret=" & AccessSecretConsumerKey _
                             & "&code=" & OAuthToken _
                             & "&grant_type=authorization_code"), _
                             System.Net.HttpWebRequest)
         request.Method = "POST"
+        ' The body is empty; Mono, unlike .NET Framework, sends no Content-Length for one unless set.
+        request.ContentLength = 0
 
         mclsOAuth.SetProxy(request)
 
@@ -367,13 +370,14 @@ Public Class clsDropbox
         End If
 
         Dim request As Net.HttpWebRequest
-        request = DirectCast(Net.HttpWebRequest.Create("https://api.dropboxapi.com/oauth2/token?" _
+        request = DirectCast(Net.HttpWebRequest.Create(DropboxURL("api.dropboxapi.com") & "/oauth2/token?" _
                             & "client_id=" & AccessConsumerKey _
                             & "&client_secret=" & AccessSecretConsumerKey _
                             & "&grant_type=refresh_token" _
                             & "&refresh_token=" & OAuthRefreshToken), _
                             System.Net.HttpWebRequest)
         request.Method = "POST"
+        request.ContentLength = 0
 
         mclsOAuth.SetProxy(request)
 
@@ -611,7 +615,7 @@ Public Class clsDropbox
 
     ''' <summary>
     ''' Sends the request and returns the response, or returns Nothing with mstrErrorMessage set.
-    ''' Callers test only for Nothing.
+    ''' Callers test only for Nothing, and close the response: an open one holds a connection.
     ''' </summary>
     Private Function GetResponseSub(ByVal request As Net.HttpWebRequest) As Net.HttpWebResponse
         Dim resp As Net.HttpWebResponse
@@ -639,6 +643,7 @@ Public Class clsDropbox
             Dim buffer(511) As Char
             Dim ret As Integer = reader.Read(buffer, 0, 512)
             Dim strResult As String = New String(buffer, 0, ret)
+            exWeb.Response.Close()
             mstrErrorMessage = "Dropboxからエラーが返りました。" & vbCrLf & strResult
             Return Nothing
         Catch ex As Exception
@@ -648,6 +653,15 @@ Public Class clsDropbox
 
         Return resp
 
+    End Function
+
+    ''' <summary>
+    ''' The address of a Dropbox host: https://Host, unless a value named Host under
+    ''' HKEY_CURRENT_USER\Software\Evdeza\DalreLio\Config names another (such as http://127.0.0.1:PORT
+    ''' of a stand-in).
+    ''' </summary>
+    Private Function DropboxURL(ByVal Host As String) As String
+        Return If(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\" & REGSUBKEY_CONF, Host, Nothing), "https://" & Host)
     End Function
 
     ''' <summary>
@@ -722,7 +736,7 @@ Public Class clsDropbox
         Dim request As Net.HttpWebRequest
         mstrErrorMessage = ""
 
-        request = PrepareRequestSub("https://api.dropboxapi.com/2/files/move")
+        request = PrepareRequestSub(DropboxURL("api.dropboxapi.com") & "/2/files/move")
         Dim strJsonInput As String
         strJsonInput = "{""from_path"":" & """" & EncodeJsonYen(TargetPath) & """" & _
                 "," & """to_path"":" & """" & EncodeJsonYen(NewPath) & """" & _
@@ -731,6 +745,7 @@ Public Class clsDropbox
         Dim resp As Net.HttpWebResponse
         resp = GetResponseSub(request)
         If resp Is Nothing Then Return False
+        resp.Close()
 
         Return True
 
@@ -747,7 +762,7 @@ Public Class clsDropbox
         If TargetPath.Length > 1 AndAlso Microsoft.VisualBasic.Right(TargetPath, 1) = "/" Then
             TargetPath = Left(TargetPath, TargetPath.Length - 1)
         End If
-        request = PrepareRequestSub("https://api.dropboxapi.com/2/files/delete")
+        request = PrepareRequestSub(DropboxURL("api.dropboxapi.com") & "/2/files/delete")
         Dim strJsonInput As String
         strJsonInput = "{""path"":" & """" & EncodeJsonYen(TargetPath) & """" & _
                 "}"
@@ -755,6 +770,7 @@ Public Class clsDropbox
         Dim resp As Net.HttpWebResponse
         resp = GetResponseSub(request)
         If resp Is Nothing Then Return False
+        resp.Close()
 
         Return True
 
@@ -766,7 +782,7 @@ Public Class clsDropbox
         Dim request As Net.HttpWebRequest
         mstrErrorMessage = ""
 
-        request = PrepareRequestSub("https://api.dropboxapi.com/2/files/create_folder")
+        request = PrepareRequestSub(DropboxURL("api.dropboxapi.com") & "/2/files/create_folder")
         Dim strJsonInput As String
         strJsonInput = "{""path"":" & """" & EncodeJsonYen(NewFolderName) & """" & _
                 ",""autorename"":false}"
@@ -774,6 +790,7 @@ Public Class clsDropbox
         Dim resp As Net.HttpWebResponse
         resp = GetResponseSub(request)
         If resp Is Nothing Then Return False
+        resp.Close()
 
         Return True
 
@@ -791,7 +808,7 @@ Public Class clsDropbox
         Dim request As Net.HttpWebRequest
         mstrErrorMessage = ""
 
-        request = PrepareRequestSub("https://content.dropboxapi.com/2/files/upload")
+        request = PrepareRequestSub(DropboxURL("content.dropboxapi.com") & "/2/files/upload")
         Dim strJsonInput As String
         strJsonInput = "{""path"":" & """" & EncodeJsonYen(FileName) & """" & _
                 ",""mode"":{"".tag"":""overwrite""}" & _
@@ -825,6 +842,7 @@ Public Class clsDropbox
         resp = GetResponseSub(request)
         lngTransferDataSize = 0
         If resp Is Nothing Then Return False
+        resp.Close()
 
         Return True
 
@@ -842,8 +860,9 @@ Public Class clsDropbox
         Dim request As Net.HttpWebRequest
         mstrErrorMessage = ""
 
-        request = PrepareRequestSub("https://content.dropboxapi.com/2/files/download")
+        request = PrepareRequestSub(DropboxURL("content.dropboxapi.com") & "/2/files/download")
         request.Headers.Add("Dropbox-API-Arg", "{ ""path"": """ & EncodeJsonYen(FileName) & """" & " }")
+        request.ContentLength = 0
 
         Dim resp As Net.HttpWebResponse
         resp = GetResponseSub(request)
@@ -975,7 +994,7 @@ Public Class clsDropbox
         ' If the first account request fails, ProxyOpt is set to True and the request is tried
         ' once more. The flag stays True afterwards, and a second failure returns False.
         Do
-            request = PrepareRequestSub("https://api.dropbox.com/2/users/get_current_account")
+            request = PrepareRequestSub(DropboxURL("api.dropbox.com") & "/2/users/get_current_account")
             SetJsonInputContent(request, "null")
             resp = GetResponseSub(request)
             If resp Is Nothing = False Then Exit Do
@@ -1011,7 +1030,7 @@ Public Class clsDropbox
 
         Next
 
-        request = PrepareRequestSub("https://api.dropbox.com/2/users/get_space_usage")
+        request = PrepareRequestSub(DropboxURL("api.dropbox.com") & "/2/users/get_space_usage")
         SetJsonInputContent(request, "null")
         resp = GetResponseSub(request)
         If resp Is Nothing Then Return False
@@ -1106,9 +1125,9 @@ Public Class clsDropbox
         ' has_more is "true". indDI and indFI carry across pages, so all pages land in one list.
         Do
             If hasMore = True Then
-                request = PrepareRequestSub("https://api.dropbox.com/2/files/list_folder/continue")
+                request = PrepareRequestSub(DropboxURL("api.dropbox.com") & "/2/files/list_folder/continue")
             Else
-                request = PrepareRequestSub("https://api.dropbox.com/2/files/list_folder")
+                request = PrepareRequestSub(DropboxURL("api.dropbox.com") & "/2/files/list_folder")
             End If
 
             Dim strJsonInput As String

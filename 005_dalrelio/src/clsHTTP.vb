@@ -54,6 +54,82 @@ Public Class clsHTTP
     End Sub
 
     '------------------------------------------------------------------
+    Public Function GetFile() As String
+        '------------------------------------------------------------------
+        ' syrozo.exe fetches URL into SaveFileName (AccessMode 4 posts QueryString, read from
+        ' <temp>\<key>.sdf) and answers "url,ctype,IsLM,ok,SaveFlg,cachefile" in the registry value
+        ' <key>. Returns the final URL, "END" when BreakLoadFile stopped the request.
+        '------------------------------------------------------------------
+        Dim strKey As String = Format(Now, "yyyyMMddHHmmss") & Environment.TickCount
+        Dim strCmd As String = ""
+        Dim strBuf As String = ""
+        Dim strVal() As String
+        Dim intCode As Integer = 0
+        Dim intWait As Integer = 0
+        Dim intPID As Integer = 0
+        Dim prcSyroZo As Process = Nothing
+
+        pstrHMSKey = strKey
+        If AccessMode = 4 Then
+            pclsFS.TextFileWrite(pstrTempDir & "\" & strKey & ".sdf", QueryString, False, clsFileSystem.FILEENCODETYPE.ASCII)
+            strCmd = MakeSYROZOCommandLine(MSCC.HTTP_POST, URL, SaveFileName, pstrUserAgentName, pstrReferer, strKey, HM_HWnd, False, QueryString)
+        Else
+            strCmd = MakeSYROZOCommandLine(MSCC.HTTP_GET, URL, SaveFileName, pstrUserAgentName, pstrReferer, strKey, HM_HWnd, pbolRSSLoad, "")
+        End If
+        Try
+            intPID = pclsSYS.ShellEx(pstrMyPath & "\syrozo.exe", strCmd, clsSystem.SHEX.shexWSHidden, False, 0)
+            prcSyroZo = Process.GetProcessById(intPID)
+        Catch ex As Exception
+            ' A failed start leaves intPID 0; a syrozo.exe that already ended is judged by its answer.
+        End Try
+        If intPID <= 0 Then
+            strBuf = DestroyCode(strKey, 4, SaveFileName)
+            pstrHMSKey = ""
+            Return strBuf
+        End If
+
+        Do
+            strBuf = ""
+            pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
+            pclsREG.SubKey = "Software\Evdeza\DalreLio\Temp"
+            pclsREG.GetValue(strKey, "", strBuf)
+            If strBuf = "END" Or strBuf = "CUT" Then
+                ' BreakLoadFile wrote END (syrozo answers it with CUT): DESTROY acknowledges it.
+                DestroyCode(strKey, 0, SaveFileName)
+                pstrHMSKey = ""
+                Return "END"
+            End If
+            If strBuf <> "" And strBuf <> "DESTROY" Then Exit Do
+            If IsCancelAction(intCode) Then
+                strBuf = DestroyCode(strKey, intCode, SaveFileName)
+                pstrHMSKey = ""
+                Return strBuf
+            End If
+            ' syrozo.exe has ended without an answer: a second for it to arrive, then a timeout.
+            If prcSyroZo Is Nothing OrElse prcSyroZo.HasExited Then
+                intWait = intWait + 1
+                If intWait > 100 Then
+                    strBuf = DestroyCode(strKey, 3, SaveFileName)
+                    pstrHMSKey = ""
+                    Return strBuf
+                End If
+            End If
+            System.Threading.Thread.Sleep(10)
+        Loop
+
+        pclsREG.DeleteKey(strKey)
+        pstrHMSKey = ""
+        strVal = Split(strBuf, ",")
+        strBuf = ConvMacro(strVal(0), Chr(1), ",")
+        ContentType = strVal(1)
+        Analysis = (Val(strVal(2)) <> 0)
+        ResultCode = (Val(strVal(3)) <> 0)
+        ' The page and its URL are kept for ShowForm (HET/HEU files).
+        TempFileFunction(SaveFileName, strBuf)
+        Return strBuf
+    End Function
+
+    '------------------------------------------------------------------
     Private Function DestroyCode(ByVal Key As String, ByVal DestroyCodeFlg As Integer, ByVal Filename As String) As String
         '------------------------------------------------------------------
         Dim strURL As String = ""
@@ -124,8 +200,7 @@ Public Class clsHTTP
                 ' between tries. After the 20th failure it stops without a page, but the URL is
                 ' still returned.
                 Do
-                    pclsFS.TextFileWrite(Filename, strCode, False, clsFileSystem.FILEENCODETYPE.UTF8)
-                    If pclsFS.ErrorMessage = "" Then
+                    If pclsFS.TextFileWrite(Filename, strCode, False, clsFileSystem.FILEENCODETYPE.UTF8) Then
                         Exit Do
                     End If
                     System.Windows.Forms.Application.DoEvents()
@@ -138,7 +213,7 @@ Public Class clsHTTP
             Case 4
                 InfoErrorLog("DW:T1T(SyroZo.exeの起動に失敗しました)")
                 strURL = URL
-                pclsFTP.ContentType = "text/html"
+                ContentType = "text/html"
                 Analysis = False
                 strCode = ""
                 strCode = "<HTML><BODY BGCOLOR=#FFFFFF TEXT=#FFFFFF>" & vbCrLf
@@ -169,6 +244,7 @@ Public Class clsHTTP
         ' gives "DALRELIO1234". Retitling it before WM_QUIT keeps the next search from finding the
         ' same window. The loop ends when no match remains or after 50 tries, about 5 seconds.
         strCaption = "DALRELIO" & AHwnd
+        Try
         For intLoopCnt As Integer = 0 To 49
             AHwndSub = pclsSYS.IsOpenWindow("", strCaption, "")
             If AHwndSub <> 0 Then
@@ -182,6 +258,9 @@ Public Class clsHTTP
                 Exit For
             End If
         Next
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException Or TypeOf ex Is EntryPointNotFoundException
+            ' No user32/kernel32: syrozo.exe stops by itself on the DESTROY written before this.
+        End Try
     End Sub
     '------------------------------------------------------------------
     Private Function IsCancelAction(ByRef ResultCode As Integer) As Boolean
@@ -200,13 +279,6 @@ Public Class clsHTTP
             '定期的にフォーカスを奪うようにする
             pfrmToolbarWin.FBox.Focus()
         End If
-        ' Climbs to the top-level window, because the key messages are peeked on that handle.
-        HMWnd = HM_HWnd
-        Do
-            ParentHWND = GetParent(HMWnd)
-            If ParentHWND = 0 Then Exit Do
-            HMWnd = ParentHWND
-        Loop
         'メッセージキューにメッセージがあるか調べる
         System.Windows.Forms.Application.DoEvents()
         '停止フラグが立っている？
@@ -216,6 +288,14 @@ Public Class clsHTTP
             ResultCode = 0
             Return True
         End If
+        Try
+        ' Climbs to the top-level window, because the key messages are peeked on that handle.
+        HMWnd = HM_HWnd
+        Do
+            ParentHWND = GetParent(HMWnd)
+            If ParentHWND = 0 Then Exit Do
+            HMWnd = ParentHWND
+        Loop
         ' Removes at most one WM_KEYDOWN per call. A key other than Esc (27) taken here is
         ' discarded.
         blnRet = (PeekMessage(typMsg, HMWnd, &H100, &H100, PeekMsgOption.PM_REMOVE))   'WM_KEYDOWN
@@ -239,6 +319,10 @@ Public Class clsHTTP
         Else
             IsCancelAction = False
         End If
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException Or TypeOf ex Is EntryPointNotFoundException
+            ' No user32: the editor's keys cannot be read, only the stop flag above counts.
+            IsCancelAction = False
+        End Try
     End Function
     '------------------------------------------------------------------
     Private Function CheckAltF4() As Boolean
@@ -282,7 +366,7 @@ Public Class clsHTTP
             pclsFS.DeleteFile(strHETFilename, clsFileSystem.FILEDELETEMODE.NoMessage)
         End If
         If pclsFS.CheckFile(strHEUFilename) Then
-            SetAttr(strHETFilename, vbNormal)
+            SetAttr(strHEUFilename, vbNormal)
             pclsFS.DeleteFile(strHEUFilename, clsFileSystem.FILEDELETEMODE.NoMessage)
         End If
 

@@ -293,7 +293,11 @@ Public Class clsHidemaru
             End If
         Else
             If DialogHwnd <> 0 Then
-                SetWindowLong(DialogHwnd, GWL_HWNDPARENT, HidemaruHwnd)
+                ' Off Windows user32 is missing: the editor is another process, so no owner is set.
+                Try
+                    SetWindowLong(DialogHwnd, GWL_HWNDPARENT, HidemaruHwnd)
+                Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+                End Try
             End If
         End If
 

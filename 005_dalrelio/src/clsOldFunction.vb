@@ -139,7 +139,14 @@ Public Class clsOldFunction
 
         Buf = Space(255)
         '実行ファイル名の取得
-        Ret = GetModuleFileName(GetWindowWord(hwnd, GWW_HINSTANCE), Buf, Len(Buf))
+        Try
+            Ret = GetModuleFileName(GetWindowWord(hwnd, GWW_HINSTANCE), Buf, Len(Buf))
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' Without user32/kernel32, only a window of this process is known: its exe is this
+            ' program's.
+            If Control.FromHandle(New IntPtr(hwnd)) Is Nothing OrElse Reflection.Assembly.GetEntryAssembly() Is Nothing Then Return ""
+            Return Reflection.Assembly.GetEntryAssembly().Location
+        End Try
         ' A return of 0 means the lookup failed, and the caller gets an empty string.
         If Ret = 0 Then
             Return ""
@@ -225,7 +232,7 @@ Public Class clsOldFunction
             Case UTM.ENCODE
                 ' Turns a seconds count back into a date string. For example, "86400" gives
                 ' "1970/01/02 00:00:00".
-                UnixTime = Format(DateAdd(DateInterval.Second, NowTime, ParseDateTimeExact("1970/01/01 00:00:00")), "yyyy/MM/dd HH:mm:ss")
+                UnixTime = Format(DateAdd(DateInterval.Second, CDbl(NowTime), ParseDateTimeExact("1970/01/01 00:00:00")), "yyyy/MM/dd HH:mm:ss")
         End Select
 
     End Function

@@ -137,11 +137,11 @@ Public Class clsTuruKame
         mCHeck = IsWindowEnabled(HidemaruHwnd)
         If SetMode = True Then
             If mCHeck <> 0 Then
-                If DialogHwnd <> 0 Then SetWindowLong(DialogHwnd, GWLIII.GWLII_HWNDPARENT, HidemaruHwnd)
+                If DialogHwnd <> 0 Then SetWindowLong(DialogHwnd, GWL_HWNDPARENT, HidemaruHwnd)
                 Call EnableWindow(HidemaruHwnd, 0)
                 Return mCHeck
             Else
-                If DialogHwnd <> 0 Then SetWindowLong(DialogHwnd, GWLIII.GWLII_HWNDPARENT, HidemaruHwnd)
+                If DialogHwnd <> 0 Then SetWindowLong(DialogHwnd, GWL_HWNDPARENT, HidemaruHwnd)
                 Return -1
             End If
         Else

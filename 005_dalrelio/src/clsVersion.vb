@@ -7,6 +7,12 @@ Public Class clsVersion
     Const VERSION_NOT_OK As Integer = 0     '何かエラーがあるときはこれ
     Const VERSION_DOWNLOAD As Integer = 1   'だうんろーどしてねー
     Const VERSION_CANCEL As Integer = 2     'キャンセルが押されたよ
+    ' Version states that ToolbarWin names; CheckNewVersion returns the VERSION_* codes above.
+    Public Enum VERSIONRESULT
+        ResultLatest = 3
+        ResultNodata
+        ResultOlder
+    End Enum
 
     Public VersionCheckScriptPath As String = ""    '最新バージョンかのチェックするスクリプトのパス
     Public SoftwareTitle As String = ""             'ソフトウェア名

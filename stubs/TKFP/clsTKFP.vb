@@ -261,6 +261,18 @@ Public Class clsTKFP
         End Try
     End Function
 
+    ''' <summary>Sends SITE CHMOD with a code such as "755" for a file or folder.</summary>
+    Public Function ChangePermission(RemotePath As String, PermissionCode As String) As Boolean
+        If Not CheckConnected() Then Return False
+        Try
+            Dim objReply As FtpReply = mobjFTP.Execute("SITE CHMOD " & PermissionCode & " " & Trail(RemotePath))
+            If objReply.Success Then Return True
+            Return Fail(objReply.ErrorMessage)
+        Catch ex As Exception
+            Return Fail(ex)
+        End Try
+    End Function
+
     Public Function ExistsFolder(RemoteFolder As String) As Boolean
         If Not CheckConnected() Then Return False
         Try

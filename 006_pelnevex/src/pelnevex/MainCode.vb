@@ -33,9 +33,32 @@ Module MainCode
     Public Const STR3 As String = "]"
     Public Const STR4 As String = ","
 
-    'One Drive API接続用URL
-    Public Const LIVEAPIURL As String = "https://graph.microsoft.com/v1.0/"
-    Public Const OAUTH_LOGOUTURL As String = "https://login.live.com/oauth20_logout.srf"
+    'One Drive API接続用URL: values LiveAPIURL, OAuthURL and OAuthLogoutURL under HKCU\REGSUBKEY_BASE,
+    'by default the real addresses
+    Public ReadOnly Property LIVEAPIURL As String
+        Get
+            Return GetBaseSetting("LiveAPIURL", "https://graph.microsoft.com/v1.0/")
+        End Get
+    End Property
+    Public ReadOnly Property OAUTH_URL As String
+        Get
+            Return GetBaseSetting("OAuthURL", "https://login.microsoftonline.com/common/oauth2/v2.0/")
+        End Get
+    End Property
+    Public ReadOnly Property OAUTH_LOGOUTURL As String
+        Get
+            Return GetBaseSetting("OAuthLogoutURL", "https://login.live.com/oauth20_logout.srf")
+        End Get
+    End Property
+
+    Private Function GetBaseSetting(ByVal Name As String, ByVal DefValue As String) As String
+        Dim objValue As Object = DefValue
+        Dim clsREG As New clsRegistory
+        clsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
+        clsREG.SubKey = REGSUBKEY_BASE
+        clsREG.GetValue(Name, DefValue, objValue)
+        Return CStr(objValue)
+    End Function
 
 
     Public pclsREG As New clsRegistory
@@ -171,14 +194,14 @@ Module MainCode
         Dim enc As Encoding
         Dim statusCode As HttpStatusCode
 
-        strURL = "https://login.microsoftonline.com/common/oauth2/v2.0/token"
+        strURL = OAUTH_URL & "token"
 
         dicPostData = New Dictionary(Of String, String)
         Dim strAccessToken As String = ""
         Dim strPostData As String
 
         '認証コード(access_code)からアクセストークンを取得
-        reqHTTP = CType(WebRequest.Create("https://login.microsoftonline.com/common/oauth2/v2.0/token"), HttpWebRequest)
+        reqHTTP = CType(WebRequest.Create(strURL), HttpWebRequest)
         '送信方法をPOST形式に指定
         reqHTTP.Method = "POST"
         ' The timeout is in milliseconds, so 360000 is six minutes.
@@ -341,7 +364,7 @@ Module MainCode
             If LiveParam.OAuthToken = "" Then
                 'ここから手入力画面
                 frmOAuthManual = New OAuthManual
-                uniOAuthURL = New Uri("https://login.microsoftonline.com/common/oauth2/v2.0/authorize?client_id=" & LiveParam.ClientID & "&scope=" & LiveParam.Scope & _
+                uniOAuthURL = New Uri(OAUTH_URL & "authorize?client_id=" & LiveParam.ClientID & "&scope=" & LiveParam.Scope & _
                             "&response_type=code&redirect_uri=" & LiveParam.RedirectURL & _
                             "&login_hint=" & LiveParam.MailAddress)
                 frmOAuthManual.AuthorizationURL = uniOAuthURL

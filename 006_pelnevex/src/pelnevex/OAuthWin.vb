@@ -11,8 +11,7 @@ Public Class OAuthWin
     Private mintHMWindowMode As Integer = 0     '秀丸モードレス状態
 
     '本来のOAuth用URL
-    Private Const OAUTH_AUTHORIZE_URL As String = _
-     "https://login.microsoftonline.com/common/oauth2/v2.0/authorize"
+    Private ReadOnly OAUTH_AUTHORIZE_URL As String = OAUTH_URL & "authorize"
     Private Const DEFTITLE As String = "OneDriveアカウントへのアプリケーションの登録"
 
     Private Sub Timer1_Tick(ByVal sender As System.Object, _

@@ -256,9 +256,9 @@ Public Class SkyDrive
 
         PutErrorLog("SK:DeleteShare4:" & (System.Environment.TickCount - lngStartTime))
 
-        strURL = "https://graph.microsoft.com/v1.0/" & strFileID
+        strURL = LIVEAPIURL & strFileID
         dictReq = New Dictionary(Of String, String)
-        dictReq.Add("Authorization", "Bearer " & LiveParam.AccessToken)
+        dictReq.Add("access_token", LiveParam.AccessToken)
         strJSON_Set = ""
 
         strJSON_Set = "{" & vbCrLf
@@ -299,7 +299,7 @@ Public Class SkyDrive
         strResult = ""
         ' Only the sign-out URL is requested. Local tokens, the registry and the ID cache are left
         ' untouched, and the response status does not reach the caller.
-        strURL = "https://login.live.com/oauth20_logout.srf?client_id=" &
+        strURL = OAUTH_LOGOUTURL & "?client_id=" &
             LiveParam.ClientID & "&redirect_uri=" & LiveParam.RedirectURL
         dictReq = New Dictionary(Of String, String)
         stcCode = pclsNETHTTP.GetContent(New Uri(strURL), dictReq, strResult, "", Nothing)
@@ -360,7 +360,7 @@ Public Class SkyDrive
 
         'サーバーデータを取得
         strPostResult = ""
-        strURL = "https://graph.microsoft.com/v1.0//me/drive/items/" & strFileID & "/createLink"
+        strURL = LIVEAPIURL & "/me/drive/items/" & strFileID & "/createLink"
 
         ' ScopeFlg 0 asks for a read-only link anyone can open. Any other value asks for an
         ' editable link limited to the organization.
@@ -442,7 +442,7 @@ Public Class SkyDrive
 
         'サーバーデータを取得
         strGetResult = ""
-        strURL = "https://graph.microsoft.com/v1.0/me/drive/items/" & strFileID
+        strURL = LIVEAPIURL & "me/drive/items/" & strFileID
 
         stcCode = GetContentV450(strURL, strGetResult)
 
@@ -522,7 +522,7 @@ Public Class SkyDrive
         PutErrorLog("SK:DeleteFile3:" & (System.Environment.TickCount - lngStartTime))
 
         'ファイルID を要求
-        strURL = "https://graph.microsoft.com/v1.0//me/drive/items/" & strFileID
+        strURL = LIVEAPIURL & "/me/drive/items/" & strFileID
         stcCode = 0
         ' This is the same request as DeleteV450, built inline. A non-success status makes
         ' GetResponse throw WebException, which is mapped to 0 and so falls into the failure
@@ -623,7 +623,7 @@ Public Class SkyDrive
             '最終の/位置記録
             intP = InStrRev(strFileName, "/")
 
-            ' For "/a/b.txt", intP is 3, strPath is "/a" and strFolName is "b.txt". For "/b.txt",
+            ' For "/a/b.txt", intP is 3, strPath is "/a/" and strFolName is "b.txt". For "/b.txt",
             ' intP is 1 and strPath is "/".
             If intP = 1 Then
 
@@ -635,8 +635,8 @@ Public Class SkyDrive
 
             Else
 
-                'パスのみ抜き出し
-                strPath = Mid(strFileName, 1, intP - 1)
+                'パスのみ抜き出し (the trailing "/" kept: folder keys of the cache end in "/")
+                strPath = Mid(strFileName, 1, intP)
 
                 'ファイル名取り出し
                 strFolName = Mid(strFileName, intP + 1)
@@ -752,7 +752,7 @@ Public Class SkyDrive
 
         PutErrorLog("SK:RenameFile4:" & (System.Environment.TickCount - lngStartTime))
 
-        strPatchURL = "https://graph.microsoft.com/v1.0//me/drive/items/" & strPatchContent
+        strPatchURL = LIVEAPIURL & "/me/drive/items/" & strPatchContent
 
         strReq = ""
         ' Only the text after the last "/" is sent, so the item keeps its parent folder.
@@ -882,7 +882,7 @@ Public Class SkyDrive
         ' The parent ID plus ":/name:/content" addresses the file by name inside that folder. The
         ' same PUT creates a new file or overwrites an existing one, and the whole file goes in a
         ' single request.
-        strPutURL = "https://graph.microsoft.com/v1.0//me/drive/items/" & strRootPath & _
+        strPutURL = LIVEAPIURL & "/me/drive/items/" & strRootPath & _
             ":/" & strTarget_File & ":/content"
 
         stcCode = UploadFileV450(strPutURL, strPutResult, UpFileName)
@@ -965,7 +965,7 @@ Public Class SkyDrive
         End If
 
         PutErrorLog("SK:GetFile3:" & (System.Environment.TickCount - lngStartTime))
-        strURL = "https://graph.microsoft.com/v1.0//me/drive/items/" & strFID & "/content"
+        strURL = LIVEAPIURL & "/me/drive/items/" & strFID & "/content"
 
         btrData = Nothing
         ' GetFileContentV450 holds the whole file in memory before anything is written to disk.
@@ -1163,7 +1163,7 @@ Public Class SkyDrive
 
         PutErrorLog("SK:DeleteFolder3:" & (System.Environment.TickCount - lngStartTime))
 
-        strURL = "https://graph.microsoft.com/v1.0//me/drive/items/" & strFID
+        strURL = LIVEAPIURL & "/me/drive/items/" & strFID
         stcCode = DeleteV450(strURL)
 
         PutErrorLog("SK:DeleteFolder4:" & (System.Environment.TickCount - lngStartTime))
@@ -1352,7 +1352,7 @@ Public Class SkyDrive
         strReq = Mid(strReq, intP + 1)
 
         strResumeContent = ""
-        strPatchURL = "https://graph.microsoft.com/v1.0//me/drive/items/" & strPatchContent
+        strPatchURL = LIVEAPIURL & "/me/drive/items/" & strPatchContent
         dictReq = New Dictionary(Of String, String)
         dictReq.Add("name", strReq)
         objReq = JsonConvert.SerializeObject(dictReq)
@@ -1483,7 +1483,7 @@ Public Class SkyDrive
 
                 'URL登録
                 strGetURL = ""
-                strGetURL = "https://graph.microsoft.com/v1.0/me/drive/items/" & strParentID & "/children"
+                strGetURL = LIVEAPIURL & "me/drive/items/" & strParentID & "/children"
 
                 'Postするデータを指定
                 dictReq = New Dictionary(Of String, String)
@@ -1579,7 +1579,7 @@ Public Class SkyDrive
         PutErrorLog("SK:GetFiles2:" & (System.Environment.TickCount - lngStartTime))
 
         'サーバーデータを取得
-        strGetURL = "https://graph.microsoft.com/v1.0/me/drive/items/" & strFolderID & "/children"
+        strGetURL = LIVEAPIURL & "me/drive/items/" & strFolderID & "/children"
         stcCode = GetContentV450(strGetURL, strGetResult)
 
         PutErrorLog("SK:GetFiles3:" & (System.Environment.TickCount - lngStartTime))
@@ -1886,7 +1886,7 @@ Public Class SkyDrive
             ' A stale entry costs one GET of the item. On 200 the timestamp is renewed. On any
             ' other result (not found, network error, rejected token) the entry is deleted and ""
             ' is returned, and callers then treat the path as missing.
-            strGetURL = "https://graph.microsoft.com/v1.0/me/drive/items/" & strC
+            strGetURL = LIVEAPIURL & "me/drive/items/" & strC
             strResult = ""
             stcCode = GetContentV450(strGetURL, strResult)
 
@@ -2047,7 +2047,7 @@ Public Class SkyDrive
 
             PutErrorLog("SK:GetRootID5:" & (System.Environment.TickCount - lngStartTime))
 
-            strGetURL = "https://graph.microsoft.com/v1.0/me/drive/root"
+            strGetURL = LIVEAPIURL & "me/drive/root"
             stcCode = GetContentV450(strGetURL, strGetResult)
 
             '成功ではない場合

@@ -335,7 +335,11 @@ Public Sub SetClientFocus(ByVal HMHandle As Integer)
             End If
         Else
             If DialogHwnd <> 0 Then
-                SWL = SetWindowLong(DialogHwnd, GWL_HWNDPARENT, HidemaruHwnd)
+                Try
+                    SWL = SetWindowLong(DialogHwnd, GWL_HWNDPARENT, HidemaruHwnd)
+                Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+                    ' No user32 here (not Windows): the dialog is shown without an owner window.
+                End Try
             End If
         End If
     End Function

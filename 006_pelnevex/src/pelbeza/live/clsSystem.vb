@@ -385,6 +385,11 @@ Namespace pelbeza.live
             ' SHGetFileInfo returns nonzero on success. Param must include SHGFI_ICON for hIcon to
             ' be filled. On any error, hImg stays zero and Nothing is returned.
             Dim hImg As IntPtr = SHGetFileInfo(sFile, dwAttr, shInfo, System.Runtime.InteropServices.Marshal.SizeOf(shInfo), uFlags)
+            ' Without shell32 the framework gives a file's icon, and a folder a new stock icon.
+            If TypeOf Err.GetException() Is DllNotFoundException OrElse TypeOf Err.GetException() Is EntryPointNotFoundException Then
+                If IO.File.Exists(sFile) Then Return Drawing.Icon.ExtractAssociatedIcon(sFile)
+                Return New Drawing.Icon(Drawing.SystemIcons.Application, 16, 16)
+            End If
 
             If Not hImg.Equals(IntPtr.Zero) Then
                 'アイコンのハンドルを渡して、Iconを作成する
@@ -418,7 +423,9 @@ Namespace pelbeza.live
             ' The SHEX values 0 to 3 match ProcessWindowStyle Normal, Hidden, Minimized and
             ' Maximized, which the cast below relies on.
             Dim p As System.Diagnostics.Process = New System.Diagnostics.Process()
-            p.StartInfo.FileName = Filename
+            ' A program is found by its path with this platform's separator, so that it loads the
+            ' assemblies beside it.
+            p.StartInfo.FileName = Filename.Replace("\"c, System.IO.Path.DirectorySeparatorChar)
             p.StartInfo.Arguments = CLine
             p.StartInfo.CreateNoWindow = False
             p.StartInfo.ErrorDialog = True

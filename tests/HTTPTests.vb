@@ -1,0 +1,110 @@
+Imports System.IO
+Imports System.Net
+Imports Xunit
+
+' A page server on 127.0.0.1 (free port): /page, /redir (302 to /page), /post (echoes the body).
+Public Class PageServer
+    Implements IDisposable
+    Public ReadOnly Port As Integer = FreePort()
+    Private ReadOnly mListener As New HttpListener()
+
+    Public Shared Function FreePort() As Integer
+        Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        l.Start() : FreePort = CType(l.LocalEndpoint, IPEndPoint).Port : l.Stop()
+    End Function
+
+    Public Sub New()
+        mListener.Prefixes.Add("http://127.0.0.1:" & Port & "/")
+        mListener.Start()
+        mListener.BeginGetContext(AddressOf Answer, Nothing)
+    End Sub
+
+    Private Sub Answer(ar As IAsyncResult)
+        Dim c As HttpListenerContext
+        Try
+            c = mListener.EndGetContext(ar)
+            mListener.BeginGetContext(AddressOf Answer, Nothing)
+        Catch ex As Exception
+            Return
+        End Try
+        Dim body As String = "<html><title>page</title>page body</html>"
+        If c.Request.Url.AbsolutePath = "/redir" Then
+            c.Response.Redirect("http://127.0.0.1:" & Port & "/page")
+            body = ""
+        ElseIf c.Request.Url.AbsolutePath = "/post" Then
+            body = c.Request.HttpMethod & ":" & New StreamReader(c.Request.InputStream).ReadToEnd()
+        End If
+        c.Response.ContentType = "text/html"
+        Dim b() As Byte = Text.Encoding.ASCII.GetBytes(body)
+        c.Response.OutputStream.Write(b, 0, b.Length)
+        c.Response.Close()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        mListener.Close()
+    End Sub
+End Class
+
+' clsHTTP.GetFile through the built syrozo.exe of the output folder, as LoadFile and HTTPPost call it.
+Public Class HTTPTests
+    Implements IClassFixture(Of PageServer), IDisposable
+    Private ReadOnly S As PageServer
+    Private ReadOnly mFile As String = Path.Combine(Path.GetTempPath(), "httptest-" & Guid.NewGuid().ToString("N") & ".htm")
+    Private mResult As String
+
+    Public Sub New(server As PageServer)
+        S = server
+        ' What MainCode.Main sets: syrozo.exe beside dalrelio.dll, and the temp folder.
+        Dim m As Type = GetType(dalrelio.clsHTTP).Assembly.GetType("dalrelio.MainCode")
+        m.GetField("pstrMyPath").SetValue(Nothing, Desktop.OutDir)
+        m.GetField("pstrTempDir").SetValue(Nothing, Path.GetTempPath().TrimEnd("/"c))
+    End Sub
+
+    Private Function Fetch(url As String, Optional post As String = "") As dalrelio.clsHTTP
+        Dim h As New dalrelio.clsHTTP()
+        h.InitHTTPCls()
+        h.URL = url
+        h.SaveFileName = mFile
+        h.QueryString = post
+        h.AccessMode = If(post = "", 0, 4)
+        mResult = h.GetFile()
+        Return h
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.Delete(mFile)
+    End Sub
+
+    <Fact>
+    Public Sub GetWritesPageAndReturnsItsURL()
+        Dim url As String = "http://127.0.0.1:" & S.Port & "/page"
+        Dim h As dalrelio.clsHTTP = Fetch(url)
+        Assert.Equal(url, mResult)
+        Assert.Equal("<html><title>page</title>page body</html>", File.ReadAllText(mFile))
+        Assert.True(h.ResultCode)
+        Assert.StartsWith("text/html", h.ContentType)
+    End Sub
+
+    <Fact>
+    Public Sub RedirectReturnsFinalURL()
+        Fetch("http://127.0.0.1:" & S.Port & "/redir")
+        Assert.Equal("http://127.0.0.1:" & S.Port & "/page", mResult)
+        Assert.Contains("page body", File.ReadAllText(mFile))
+    End Sub
+
+    <Fact>
+    Public Sub PostSendsTheData()
+        Fetch("http://127.0.0.1:" & S.Port & "/post", "a=1&b=%E3%81%82")
+        Assert.Equal("POST:a=1&b=%E3%81%82", File.ReadAllText(mFile))
+    End Sub
+
+    <Fact>
+    Public Sub RefusedConnectionGivesErrorPage()
+        Dim url As String = "http://127.0.0.1:" & PageServer.FreePort() & "/page"
+        Dim h As dalrelio.clsHTTP = Fetch(url)
+        Assert.Equal(url, mResult)
+        Assert.Contains(url, File.ReadAllText(mFile))
+        Assert.Equal("text/html", h.ContentType)
+        Assert.False(h.Analysis)
+    End Sub
+End Class
