@@ -36,13 +36,15 @@ Public Module Desktop
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         Dim output As New StringBuilder()
+        ' Windows that were on the display before the program started are not its message boxes.
+        Dim before As New HashSet(Of String)(FindButtons())
         Using p As Process = Process.Start(psi)
             AddHandler p.OutputDataReceived, Sub(s, e) If e.Data IsNot Nothing Then SyncLock output : output.AppendLine(e.Data) : End SyncLock
             p.BeginOutputReadLine()
             p.BeginErrorReadLine()
             Dim watch As Stopwatch = Stopwatch.StartNew()
             Do Until p.HasExited OrElse watch.ElapsedMilliseconds > 60000
-                Dim text As String = ReadMessageBox(p)
+                Dim text As String = ReadMessageBox(p, before)
                 If text IsNot Nothing AndAlso messages IsNot Nothing Then messages.Add(text)
             Loop
             If Not p.WaitForExit(20000) Then p.Kill()
@@ -51,11 +53,15 @@ Public Module Desktop
         Return output.ToString()
     End Function
 
+    Private Function FindButtons() As String()
+        Return RunTool("xdotool", "search --onlyvisible --name ""^(OK|Yes)$""").Split(New Char() {ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
     ''' <summary>The message text of the next message box on the display, or Nothing once p ends.</summary>
-    Private Function ReadMessageBox(p As Process) As String
+    Private Function ReadMessageBox(p As Process, before As HashSet(Of String)) As String
         Dim win As String = ""
         Do Until p.HasExited
-            win = RunTool("xdotool", "search --onlyvisible --name ""^(OK|Yes)$""").Split(ControlChars.Lf)(0)
+            win = FindButtons().FirstOrDefault(Function(w) Not before.Contains(w))
             If win <> "" Then Exit Do
             Thread.Sleep(250)
         Loop

@@ -2,7 +2,8 @@ Imports System.IO
 Imports System.Net
 Imports Xunit
 
-' A page server on 127.0.0.1 (free port): /page, /redir (302 to /page), /post (echoes the body).
+' A page server on 127.0.0.1 (free port): /page, /redir (302 to /page), /post (echoes the query and body),
+' /slow (/page after 3 seconds).
 Public Class PageServer
     Implements IDisposable
     Public ReadOnly Port As Integer = FreePort()
@@ -32,12 +33,20 @@ Public Class PageServer
             c.Response.Redirect("http://127.0.0.1:" & Port & "/page")
             body = ""
         ElseIf c.Request.Url.AbsolutePath = "/post" Then
-            body = c.Request.HttpMethod & ":" & New StreamReader(c.Request.InputStream).ReadToEnd()
+            body = c.Request.HttpMethod & ":" & c.Request.Url.Query & New StreamReader(c.Request.InputStream).ReadToEnd()
+        ElseIf c.Request.Url.AbsolutePath = "/feed" Then
+            body = "<?xml version=""1.0""?><rss><channel><title>feed</title><item><title>one</title><link>http://example.com/one</link><pubDate>Thu, 05 Jan 2006 23:42:03 GMT</pubDate></item></channel></rss>"
+        ElseIf c.Request.Url.AbsolutePath = "/slow" Then
+            Threading.Thread.Sleep(3000)
         End If
-        c.Response.ContentType = "text/html"
-        Dim b() As Byte = Text.Encoding.ASCII.GetBytes(body)
-        c.Response.OutputStream.Write(b, 0, b.Length)
-        c.Response.Close()
+        Try
+            c.Response.ContentType = "text/html"
+            Dim b() As Byte = Text.Encoding.ASCII.GetBytes(body)
+            c.Response.OutputStream.Write(b, 0, b.Length)
+            c.Response.Close()
+        Catch ex As Exception
+            ' The caller has gone.
+        End Try
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

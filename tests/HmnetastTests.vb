@@ -8,19 +8,28 @@ Imports Xunit
 Public Class HmnetastTests
     Implements IDisposable
 
-    Private Const CONF As String = "Software\Hidemaruo\DalreLio\Config"
+    Private Const CONF As String = "Software\Evdeza\DalreLio\Config"
     Private Const HM_ENV As String = "Software\Evdeza\Hidemaru\Env"
     Private ReadOnly mstrDir As String = Path.Combine(Path.GetTempPath(), "hmnetast-" & Guid.NewGuid().ToString("N"))
     Private Shared ReadOnly EUC As Encoding = Encoding.GetEncoding(51932)
 
     Public Sub New()
         Directory.CreateDirectory(mstrDir)
-        Registry.CurrentUser.DeleteSubKeyTree(CONF, False)
+        ClearConf()
         Registry.CurrentUser.DeleteSubKeyTree(HM_ENV, False)
     End Sub
 
+    ' 005's settings share the key: only the values these tests read go.
+    Private Shared Sub ClearConf()
+        Using k = Registry.CurrentUser.CreateSubKey(CONF)
+            For Each v In {"DataFolder", "LogDir", "RSSGetItemCount", "ProxyPassword", "CasheOpt"}
+                k.DeleteValue(v, False)
+            Next
+        End Using
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
-        Registry.CurrentUser.DeleteSubKeyTree(CONF, False)
+        ClearConf()
         Registry.CurrentUser.DeleteSubKeyTree(HM_ENV, False)
         Directory.Delete(mstrDir, True)
     End Sub

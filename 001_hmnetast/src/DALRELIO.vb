@@ -31,9 +31,9 @@ Imports System.Windows.Forms
     Const REGSUBKEY_FTP As String = "Software\Hidemaruo\DalreLio\FTP"
     Const REGSUBKEY_HTTP As String = "Software\Hidemaruo\DalreLio\HTTP"
     Const REGSUBKEY_WINSIZE As String = "Software\Hidemaruo\DalreLio\WinSize"
-    Const REGSUBKEY_CONF As String = "Software\Hidemaruo\DalreLio\Config"
-    Const REGSUBKEY_PROC As string = "Software\Hidemaruo\DalreLio\Proc"
-    Const REGSUBKEY_TEMP As String = "Software\Hidemaruo\DalreLio\Temp"
+    Const REGSUBKEY_CONF As String = "Software\Evdeza\DalreLio\Config"
+    Const REGSUBKEY_PROC As string = "Software\Evdeza\DalreLio\Proc"
+    Const REGSUBKEY_TEMP As String = "Software\Evdeza\DalreLio\Temp"
     Const REGSUBKEY_HTMLDll As String = "Software\Hidemaruo\DalreLio\HTMLExpDll"
     Const REGSUBKEY_HM_ENV As String = "Software\Hidemaruo\Hidemaru\Env"
 

@@ -534,7 +534,7 @@ Public Class ImageViewWin
 
         pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
         pclsREG.SubKey = "Software\Evdeza\DalreLio\Config"
-        pclsREG.GetValue("SaveFolder", strFile, My.Application.Info.DirectoryPath)
+        pclsREG.GetValue("SaveFolder", My.Application.Info.DirectoryPath, strFile)
 
         'URLから保存するファイル名を取得する
         '/で区切った一番最後をファイル名にする
@@ -594,7 +594,7 @@ Public Class ImageViewWin
                 End Select
 
                 'パスを記録する
-                intTemp = InStrRev(.FileName, "\", , CompareMethod.Binary)
+                intTemp = InStrRev(.FileName, IO.Path.DirectorySeparatorChar, , CompareMethod.Binary)
                 strSavePath = Mid(.FileName, 1, intTemp - 1)
                 pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
                 pclsREG.SubKey = "Software\Evdeza\DalreLio\Config"

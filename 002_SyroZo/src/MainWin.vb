@@ -146,7 +146,7 @@ Public Class MainWin
         ' Reset so an empty result means nothing was queued.
         lpClassName = ""
         pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
-        pclsREG.SubKey = "Software\Hidemaruo\DalreLio\Temp"
+        pclsREG.SubKey = REGSUBKEY_TEMP
         pclsREG.GetValue(HM_HWnd, "", lpClassName)
         ' Deleted after every read, so each queued command runs once.
         pclsREG.DeleteKey(HM_HWnd)

@@ -307,7 +307,7 @@ ERROR_EXIT:
 
                     '上書き時の確認
                     If vbNo = MsgBox(strMSG, vbYesNo + vbCritical + vbQuestion + vbDefaultButton2, pstrMyName) Then
-                        intCNT = InStrRev(pstrSLWFileName, "\")
+                        intCNT = InStrRev(pstrSLWFileName, IO.Path.DirectorySeparatorChar)
                         If intCNT <> 0 Then
                             ' The dialog reopens in the declined file's folder with the same name.
                             ' Because strSAVEDIR is no longer empty, the stored folder is not read

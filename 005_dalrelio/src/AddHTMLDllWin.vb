@@ -179,7 +179,7 @@ Public Class AddHTMLDllWin
         ' The ProgID is the file name minus its last extension. For example, "C:\m\foo.bar.elrozo"
         ' gives "foo.bar", which is then asked for as "foo.bar.extend".
         strBuf = DLLPath.Text
-        lngIDX = InStrRev(strBuf, "\")
+        lngIDX = InStrRev(Replace(strBuf, "/", "\"), "\")
         strDllFile = Mid(strBuf, lngIDX + 1)
         lngIDX = InStrRev(strDllFile, ".")
         strDllPid = Mid(strDllFile, 1, lngIDX - 1)
@@ -204,7 +204,7 @@ Public Class AddHTMLDllWin
             strMsg = strMsg & "WEB整形モジュール登録用ツールを起動してレジストリへの登録を行いますか？"
             Select Case MsgBox(strMsg, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, pstrMyName)
                 Case MsgBoxResult.Yes
-                    If pclsFS.CheckFile(pstrMyPath & "\setuphee.exe") = False Then
+                    If pclsFS.CheckFile(pstrRegistToolPath) = False Then
                         strMsg = "WEB整形モジュール登録用ツールが見つかりませんでした。"
                         MsgBox(strMsg, MsgBoxStyle.Critical, pstrMyName)
                         ' Clearing the path fires this handler again, and that call stops at the
@@ -213,7 +213,7 @@ Public Class AddHTMLDllWin
                         Exit Sub
                     End If
 
-                    Call pclsSYS.ShellEx(pstrMyPath & "\setuphee.exe", DLLPath.Text, clsSystem.SHEX.shexWSHidden, True, 0)
+                    Call pclsSYS.ShellEx(pstrRegistToolPath, DLLPath.Text, clsSystem.SHEX.shexWSHidden, True, 0)
 
                     objNt = CreateObject(strDllPid & ".extend")
                     If objNt Is Nothing Then
@@ -547,9 +547,9 @@ Public Class AddHTMLDllWin
             Exit Sub
         End If
 
-        ' The text is split at the last backslash. The list column shows only the file name, and
+        ' The text is split at the last backslash or slash. The list column shows only the file name, and
         ' the full path goes to HTMLDLLPathList.
-        lngIDX = InStrRev(DLLPath.Text, "\")
+        lngIDX = InStrRev(Replace(DLLPath.Text, "/", "\"), "\")
         strDllPath = Mid(DLLPath.Text, 1, lngIDX - 1)
         strDllFile = Mid(DLLPath.Text, lngIDX + 1)
 

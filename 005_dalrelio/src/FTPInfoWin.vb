@@ -60,6 +60,9 @@ Public Class FTPInfoWin
             Case Else
                 pbolFTPIWResult = basFTP.GetFTPFile(pstrFTPIWUrl, pstrFTPIWFileName)
         End Select
+        ' A failed transfer is reported with the engine's reason, as the code's other transfers do;
+        ' a file missing from a cached listing is retried by LoadFile first.
+        If pbolFTPIWResult = False And pbolFTPIWNFFlg = False Then MsgBox(pclsTKFP.ErrorMessage, MsgBoxStyle.Critical, pstrMyName)
 
         Close()
 

@@ -61,7 +61,7 @@ Public Class FTPProWin
 
         ' l is True when the title differs, ignoring case, from the list's current text. In edit
         ' mode it decides both the duplicate check and the rename of the registry key at the end.
-        If LCase(Title.Text) <> LCase(pfrmFTPSetupWin.FTPList.Text) Then
+        If pfrmFTPSetupWin Is Nothing OrElse LCase(Title.Text) <> LCase(pfrmFTPSetupWin.FTPList.Text) Then
             l = True
         End If
 
@@ -88,7 +88,8 @@ Public Class FTPProWin
                     Next i
                 End If
             Case 1
-                For i = 0 To pfrmFTPSetupWin.FTPList.Items.Count - 1
+                ' Opened without the setup window (from SaveFile, DeleteFile and the dialogs) there is no list.
+                For i = 0 To If(pfrmFTPSetupWin Is Nothing, -1, pfrmFTPSetupWin.FTPList.Items.Count - 1)
                     If LCase(Title.Text) = LCase(pfrmFTPSetupWin.FTPList.Items(i)) Then
                         MsgBox("登録名「" & Title.Text & "」は既に登録されています。",
                                 MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly,
@@ -334,7 +335,10 @@ Public Class FTPProWin
         ' Runs only when the setup window's ConnectTestOpt is checked. Each branch puts a progress
         ' caption in the title bar. DoEvents lets the caption repaint before the form is disabled
         ' for the blocking call. Every exit path restores both the caption and Enabled.
-        If pfrmFTPSetupWin.ConnectTestOpt.CheckState = CheckState.Checked Then
+        ' Without the setup window its option is read where that window keeps it.
+        Dim intTestOpt As Integer = CheckState.Unchecked
+        If pfrmFTPSetupWin IsNot Nothing Then intTestOpt = pfrmFTPSetupWin.ConnectTestOpt.CheckState Else pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER : pclsREG.SubKey = "Software\Evdeza\DalreLio\Config" : pclsREG.GetValue("ConnectTestOpt", CheckState.Unchecked, intTestOpt)
+        If intTestOpt = CheckState.Checked Then
             If blnIsDropbox Then
                 strWork = Me.Text
                 Me.Text = Me.Title.Text & " に接続テスト中..."
@@ -710,8 +714,7 @@ Public Class FTPProWin
             Case 1
                 ' New mode appends the title and selects it, then removes the value named after
                 ' HostName.Text from the FTPA key.
-                j = pfrmFTPSetupWin.FTPList.Items.Add(Title.Text)
-                pfrmFTPSetupWin.FTPList.SelectedIndex = j
+                If pfrmFTPSetupWin IsNot Nothing Then j = pfrmFTPSetupWin.FTPList.Items.Add(Title.Text) : pfrmFTPSetupWin.FTPList.SelectedIndex = j
                 With pclsREG
                     .HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
                     .SubKey = "Software\Evdeza\DalreLio\FTPA"
@@ -732,7 +735,7 @@ Public Class FTPProWin
                     MsgBox(strWork2, MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, pstrMyName)
                 Else
                     If SaveOpt.CheckState = CheckState.Checked Then
-                        If pfrmFTPSetupWin.ConnectTestOpt.CheckState = CheckState.Unchecked Then
+                        If intTestOpt = CheckState.Unchecked Then
                             If blnIsDropbox Then
                                 pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
                                 pclsREG.SubKey = "Software\Evdeza\DalreLio\FTP\" & Title.Text
@@ -1325,7 +1328,7 @@ Public Class FTPProWin
                 pintFPWKeyCode = -1
                 HelpCtl.SetHelpString(CancelKey, "新規ダイアログのヘルプを表示します。")
                 ' OpenMode 2 starts a new OneDrive entry with the type locked and key saving on.
-                If pfrmFTPSetupWin.OpenMode = 2 Then
+                If pfrmFTPSetupWin IsNot Nothing AndAlso pfrmFTPSetupWin.OpenMode = 2 Then
                     ServerType.SelectedIndex = 2
                     ServerType.Enabled = False
                     SaveOpt.CheckState = CheckState.Checked

@@ -844,6 +844,7 @@ TYPE_IE_LIST:
 
         pstrIWCFolder = ""
         pintIWInputMode = IWM_FAVMAKEFOLDER
+        pfrmInputWin = New InputWin
         pfrmInputWin.ShowDialog()
 
         If pintIWKeyCode = 0 Then
@@ -962,6 +963,7 @@ TYPE_FF_LIST:
 
         pstrIWCFolder = ""
         pintIWInputMode = IWM_FAVMAKEFOLDER
+        pfrmInputWin = New InputWin
         pfrmInputWin.ShowDialog()
 
         If pintIWKeyCode = 0 Then

@@ -96,6 +96,8 @@ Public Class FavMoveWin
 
         ' If the favourites folder cannot be found, Load stops here and no tree is built.
         strFavPath = pclsSYS.GetSpecialFolder(clsSystem.GSF.Favorites, True)
+        ' Where the system has none, the folder the side pane uses (HTTP\Fav\FavPath).
+        If strFavPath = "" Then strFavPath = pstrFavPath
         If strFavPath = "" Then
             MsgBox("お気に入りフォルダが見つかりませんでした。", MsgBoxStyle.Critical, pstrMyName)
             Exit Sub

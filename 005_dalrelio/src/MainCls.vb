@@ -72,7 +72,12 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         pintHMMHandle = HMMHandle
 
         ' A caller window without a parent keeps the dialog off the taskbar.
-        If GetParent(pintHMMHandle) = 0 Then bolShowInTaskBar = True
+        Try
+            If GetParent(pintHMMHandle) = 0 Then bolShowInTaskBar = True
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' No user32: the caller's window is taken as a top-level window, which has no parent.
+            bolShowInTaskBar = True
+        End Try
 
         pbolSDShareLinkMode = True
         pstrSDShareLinkResult = ""
@@ -276,6 +281,10 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                     If strTrueURL = "END" Then strTrueURL = ""
                     bolResult = .ResultCode
                     pbolAnalysis = .Analysis
+                    ' A web page module whose URL pattern matches the page converts it in place;
+                    ' a feed loaded from the RSS pane is read and listed by the pane below instead.
+                    Dim objU As Object = Nothing
+                    If strTrueURL <> "" AndAlso Not (pbolRSSLoad Or pbolRSSLoadC) AndAlso SearchURL(strTrueURL, objU) Then objU.Convert(ParentHwnd, FileName, URL, strTrueURL, pstrReferer, .ContentType)
                 End With
                 IconMove(3002)
                 pstrTrueURL = strTrueURL
@@ -293,6 +302,12 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                     If pbolRSSLoad = False And pbolRSSLoadC = False And bolResult = True Then
                         Call baseUrlHist.AddUrlHist(strTrueURL, pstrPageTitle)
                         Call basFavCode.AddRireki(strTrueURL, pstrPageTitle)
+                    ElseIf bolResult AndAlso GetFormObject(0, "FavWin") IsNot Nothing AndAlso pfrmFavWin.FavTree.SelectedNode IsNot Nothing AndAlso CheckRSSFormat(FileName) Then
+                        ' A feed loaded from the side pane refreshes its node and item cache, and
+                        ' the page becomes the list of its items.
+                        basRSSCode.ReadRSS(pfrmFavWin.FavTree, pfrmFavWin.FavTree.SelectedNode, FileName)
+                        strMsg = MakeRSSHTMLSource(GetRSSURL(pfrmFavWin.FavTree.SelectedNode.Name))
+                        If strMsg <> "" Then pclsFS.TextFileWrite(FileName, strMsg, False, clsFileSystem.FILEENCODETYPE.SHIFTJIS)
                     End If
                 End If
                 '   ＲＳＳリロードフラグＯＦＦ 2015/07/28
@@ -428,6 +443,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                                         With clsTK
                                             .Clear()
                                             .Domain = strpFile.Domain
+                                            .PortNo = strpFile.PortNo
                                             .UserName = "anonymous"
                                             .Password = ""
                                             .SocketLogFilename = pstrSockLogFilename
@@ -480,7 +496,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
                                 ' bolEMailOpt is False at this point, so an unregistered domain
                                 ' always gets a temporary host named 一時設定, using anonymous login
-                                ' on port 21 in passive mode.
+                                ' on the URL's port in passive mode.
                                 If bolEMailOpt = False Then
                                     strHostTitle0 = "一時設定"
                                     pstrHostTitle = strHostTitle0
@@ -492,7 +508,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                                         .SetValue("HostKey", "")
                                         ' These settings are read back by SetFTPValue below. The
                                         ' entry is deleted again once the transfer dialog closes.
-                                        .SetValue("PortNo", 21)
+                                        .SetValue("PortNo", strpFile.PortNo)
                                         .SetValue("LoginOpt", 1)
                                         .SetValue("SaveOpt", 0)
                                         If strMailAddress <> "" Then
@@ -1927,7 +1943,12 @@ FTPDIALOGEXIT:
             Exit Function
         End If
         '   2010/06/27
-        HM_HWnd = GetParent(ParentHwnd)
+        Try
+            HM_HWnd = GetParent(ParentHwnd)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' No user32: the caller's window is taken as a top-level window, which has no parent.
+            HM_HWnd = 0
+        End Try
         ' HM_HWnd is the parent of the caller and HM_PWnd the caller itself. Both are compared
         ' below.
         HM_PWnd = ParentHwnd
@@ -1939,12 +1960,17 @@ FTPDIALOGEXIT:
             Exit Function
         End If
 
+        Try
         strClassX = Space(256)
         lngWork = GetClassName(HM_HWnd, strClassX, 255)
         strClassX = Left(strClassX, lngWork)
         strClassY = Space(256)
         lngWork = GetClassName(HM_PWnd, strClassY, 255)
         strClassY = Left(strClassY, lngWork)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' No user32: no window here is a Windows dialog ("#32770").
+            strClassX = "" : strClassY = ""
+        End Try
 
         pbolAntiHide = False
         ' "#32770" is the Windows dialog class. When caller and parent are both dialogs,
@@ -2175,10 +2201,8 @@ FTPDIALOGEXIT:
 
         Select Case frmXWin.Name
             Case "ToolbarWin"
-                ' GWL_STYLE (-16) is set to WS_CHILD before SetParent, so the toolbar is embedded
-                ' as a child of the editor window rather than floating.
-                SetWindowLong(pfrmToolbarWin.Handle.ToInt32, -16, &H40000000)
-                SetParent(pfrmToolbarWin.Handle.ToInt32, HMT_HWnd)
+                ' The toolbar is embedded as a child of the editor window rather than floating.
+                SetToolbarParent(pfrmToolbarWin, HMT_HWnd)
                 pfrmToolbarWin.Visible = True
                 RefreshControl(0)
 
@@ -2208,10 +2232,11 @@ FTPDIALOGEXIT:
                 ' The toolbar timer fires after 10 ms, once the window is visible.
                 pfrmToolbarWin.Timer1.Interval = 10
                 pfrmToolbarWin.Timer1.Enabled = True
+                ShowToolbar = True
             Case "FavWin"
-                SetWindowLong(frmXWin.Handle.ToInt32, -16, &H40000000)
-                SetParent(frmXWin.Handle.ToInt32, HMF_HWnd)
+                SetToolbarParent(frmXWin, HMF_HWnd)
                 pfrmFavWin.Visible = True
+                ShowToolbar = True
 
                 ' Without the flag the pane was opened directly and gets the keyboard focus.
                 If mbolActiveControlFlg = True Then
@@ -2220,6 +2245,7 @@ FTPDIALOGEXIT:
                     pfrmToolbarWin.Timer1.Enabled = True
                 Else
                     '   お気に入りウィンドウにフォーカスをセットする　2016/01/16
+                    On Error Resume Next
                     ApiSetFocus(pfrmFavWin.Handle.ToInt32)
                     Exit Function
                     Resume Next
@@ -2239,7 +2265,13 @@ FTPDIALOGEXIT:
         Call InfoErrorLog("MC:LT(" & ParentHwnd & ", " & Align & ", " & Size & ", " & ToolbarType & ")")
 
         ' HM_HWnd is the parent of the window the host passes in.
-        HM_HWnd = GetParent(ParentHwnd)
+        Try
+            HM_HWnd = GetParent(ParentHwnd)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' Without user32: the parent control of a window of this process, else none.
+            Dim ctlHost As Control = Control.FromHandle(New IntPtr(ParentHwnd))
+            HM_HWnd = If(ctlHost Is Nothing OrElse ctlHost.Parent Is Nothing, 0, ctlHost.Parent.Handle.ToInt32)
+        End Try
 
         Call InfoErrorLog("LoadToolbar ParentHwnd=" & ParentHwnd & ", HidemaruHwnd=" & HM_HWnd & ", pbolCheckMain=" & pbolCheckMain)
 
@@ -3108,7 +3140,7 @@ FTPDIALOGEXIT:
         If strFTPFullPath = "" Then
             strFTPFullPath = "hesf" & Format(Now, "yyyyMMddHHmmss") '  2005/02/04
         End If
-        strFTPFullPath = strFolderPath & "\" & strFTPFullPath
+        strFTPFullPath = System.IO.Path.Combine(strFolderPath, strFTPFullPath)
 
         Dim strFixFilename As String = ""
         strFixFilename = ""

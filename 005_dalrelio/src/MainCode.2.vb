@@ -448,6 +448,15 @@ Partial Module MainCode
                         .DropDownItems.Add(tbSep)
 
                         tbMenuItem = New ToolStripMenuItem
+                        tbMenuItem.Name = TB_MENU_SWDLG
+                        tbMenuItem.Text = "送金登録..."
+                        .DropDownItems.Add(tbMenuItem)
+
+                        tbSep = New ToolStripSeparator
+                        tbSep.Name = TB_MENU_SWDLG_LINE
+                        .DropDownItems.Add(tbSep)
+
+                        tbMenuItem = New ToolStripMenuItem
                         tbMenuItem.Name = TB_MENU_ABOUT
                         tbMenuItem.Text = pstrMyName & "について..."
                         .DropDownItems.Add(tbMenuItem)

@@ -147,14 +147,14 @@ RSSDllNothing:
         pclsREG.SubKey = REGSUBKEY_HTMLDll
         lngTmp = 1
         ' Values are named 1, 2, 3 and so on. The first missing or empty one ends the list, so a
-        ' gap hides every later entry. Each value is "UrlType<Tab>DLLPath", and HEDLL is filled
-        ' from index 1.
+        ' gap hides every later entry. Each value is "UrlType" & Chr(1) & "DLLPath", as the settings
+        ' window writes it, and HEDLL is filled from index 1.
         Do While pclsREG.GetValue(lngTmp, "", strTemp)
             If strTemp = "" Then
                 Exit Do
             End If
 
-            strTmp1 = Split(strTemp, vbTab)
+            strTmp1 = Split(strTemp, Chr(1))
             HEDLL(lngTmp).UrlType = strTmp1(0)
             HEDLL(lngTmp).DLLPath = strTmp1(1)
 

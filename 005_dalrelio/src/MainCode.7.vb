@@ -40,6 +40,7 @@ Partial Module MainCode
             .ServerType = intTemp
             .DBProxyOpt = EnvValue.DBProxyOpt
             .SDProxyOpt = EnvValue.SDProxyOpt
+            .Dropbox = pclsDB : .SkyDrive = pclsSD
 
             pclsREG.GetValue("HostAddress", "", strTemp)
             .Domain = strTemp

@@ -41,14 +41,26 @@ Partial Module MainCode
     ''' スリープ処理
     ''' </summary>
     ''' <remarks></remarks>
-    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
+    Private Declare Sub Sleep32 Lib "kernel32" Alias "Sleep" (ByVal dwMilliseconds As Integer)
+    ' Without kernel32 the framework waits the same way.
+    Public Sub Sleep(ByVal dwMilliseconds As Integer)
+        Try : Sleep32(dwMilliseconds) : Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException : Threading.Thread.Sleep(dwMilliseconds) : End Try
+    End Sub
 
     ''' <summary>
     ''' 時間関連
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Declare Function GetTickCount Lib "kernel32" Alias "GetTickCount" () As Integer
+    Public Declare Function GetTickCountAPI Lib "kernel32" Alias "GetTickCount" () As Integer
+    ' Where kernel32 is missing, the framework's count of milliseconds since start.
+    Public Function GetTickCount() As Integer
+        Try
+            Return GetTickCountAPI()
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            Return Environment.TickCount
+        End Try
+    End Function
 
     ''' <summary>
     ''' ウインドウ属性処理

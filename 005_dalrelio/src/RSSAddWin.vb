@@ -264,7 +264,7 @@ Public Class RSSAddWin
                 strNewArea(Index).Parent = strParent
                 strNewArea(Index).SRC = strHTML
                 strNewArea(Index).Title = RSSTitle.Text
-                strNewArea(Index).URL = pstrTrueURL
+                strNewArea(Index).URL = RSSURL.Text
                 Index = Index + 1
 
                 strNewArea(Index) = parrstrRSS(j)

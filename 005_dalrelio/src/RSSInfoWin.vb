@@ -138,8 +138,9 @@ Public Class RSSInfoWin
             If strUrl <> "" Then
                 pfrmFavWin.FavTree.SelectedNode = pmnX
                 strTitle = pmnX.Text
-                ' Keeps the text before the first "(", so "News (12)" becomes "News ".
-                strTitle = Mid(strTitle, 1, InStr(1, strTitle, "(", 1) - 1)
+                ' Keeps the text before the first "(", so "News (12)" becomes "News "; a feed not yet
+                ' cached has no "(" and keeps its whole title.
+                If InStr(1, strTitle, "(", 1) > 0 Then strTitle = Mid(strTitle, 1, InStr(1, strTitle, "(", 1) - 1)
 
                 strDummy = ""
                 ' Label2 is hidden and auto-sized, so it is used to measure the text. The title
@@ -159,7 +160,7 @@ Public Class RSSInfoWin
 
                 'RegistryからTempファイル名を取得
                 pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
-                pclsREG.SubKey = "Software\Hidemaruo\DalreLio\RSS"
+                pclsREG.SubKey = "Software\Evdeza\DalreLio\RSS"
                 pclsREG.GetValue(strUrl, "", strTempFileName)
                 If strTempFileName = "" Then
                     Sleep(2000)
@@ -178,7 +179,13 @@ Public Class RSSInfoWin
 
                 pbolRSSLoad = True
                 If (HM_HWnd = 0) Then
-                    HM_HWnd = GetParent(HMT_HWnd)
+                    Try
+                        HM_HWnd = GetParent(HMT_HWnd)
+                    Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+                        ' Without user32: the parent control of a window of this process, else none.
+                        Dim ctlHost As Control = Control.FromHandle(New IntPtr(HMT_HWnd))
+                        HM_HWnd = If(ctlHost Is Nothing OrElse ctlHost.Parent Is Nothing, 0, ctlHost.Parent.Handle.ToInt32)
+                    End Try
                 End If
                 strUrl = objMainCls.LoadFile(HM_HWnd, strUrl, strTempFileName)
                 RBar.Value = RBar.Value + 1

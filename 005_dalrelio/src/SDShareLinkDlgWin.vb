@@ -426,7 +426,12 @@ FUPLOADEXIT:
         End With
 
         'メイン画面の情報をロード
-        hwnd = GetParent(pintHMMHandle)
+        Try
+            hwnd = GetParent(pintHMMHandle)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' No user32: the caller's window is taken as a top-level window, which has no parent.
+            hwnd = 0
+        End Try
         If hwnd = 0 Then hwnd = pintHMMHandle
         If "SyroZo" = pclsCONTROL.GetWindowTitle(CType(hwnd, Object)) Then
             With System.Windows.Forms.Screen.PrimaryScreen.WorkingArea
@@ -446,10 +451,6 @@ FUPLOADEXIT:
 
     Private Sub STimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles STimer.Tick
 
-        Dim strDefaultServer As String
-        Dim strSaveHome As String
-        Dim intLoop As Integer
-
         ' Stopped first so the startup work runs once only.
         STimer.Enabled = False
 
@@ -467,6 +468,16 @@ FUPLOADEXIT:
                 Exit Sub
             End If
         End If
+        Call StartDialog()
+
+    End Sub
+
+    ' What the startup checks guard: the link file's place, and the first connection.
+    Private Sub StartDialog()
+
+        Dim strDefaultServer As String
+        Dim strSaveHome As String
+        Dim intLoop As Integer
 
         'Check Server List
         If SList.Items.Count = 0 Then
@@ -665,7 +676,11 @@ FUPLOADEXIT:
 
     Private Sub SDShareLinkDlgWin_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 
-        Call pclsHMM.SetDialogShowMode(HM_HWnd, Handle.ToInt32, False)
+        Try
+            Call pclsHMM.SetDialogShowMode(HM_HWnd, Handle.ToInt32, False)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' No user32: no editor window here was disabled for the dialog.
+        End Try
 
     End Sub
 

@@ -621,9 +621,9 @@ Partial Public Class SetupEnvWin
 			' still moves on to the next number.
 			wExportDLL = Split(wReg, Chr(1))
 			wCancelItem = HTMLDLLList.Items.Add(wExportDLL(0))
-			' Only the file name after the last backslash is shown, so "C:\mods\a.dll" gives
+			' Only the file name after the last backslash or slash is shown, so "C:\mods\a.dll" gives
 			' "a.dll". With no backslash, InStrRev returns 0 and Mid keeps the whole path.
-			wKamma = InStrRev(wExportDLL(1), "\")
+			wKamma = InStrRev(Replace(wExportDLL(1), "/", "\"), "\")
 			wSubItem = New System.Windows.Forms.ListViewItem.ListViewSubItem(wCancelItem, Mid(wExportDLL(1), wKamma + 1))
 			wCancelItem.SubItems.Insert(1, wSubItem)
 			' HTMLDLLPathList holds the full path at the same index as the row in HTMLDLLList, so

@@ -393,10 +393,10 @@ Partial Public Class SetupEnvWin
         End With
     End Sub
 
-    Private Sub EtcFavPath_GotFocus(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub EtcFavPath_GotFocus(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles EtcFavPath.GotFocus
         EtcFavPath.SelectAll()
     End Sub
-    Private Sub EtcFavSKey_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub EtcFavSKey_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles EtcFavSKey.Click
         Dim PathField As String = ""
 
         PathField = EtcFavPath.Text
@@ -570,6 +570,7 @@ Partial Public Class SetupEnvWin
 
                 nPos = ListA.Index
                 HTMLDLLList.Items.RemoveAt(nPos)
+                HTMLDLLPathList.Items.RemoveAt(nPos)
 
                 If HTMLDLLList.Items.Count = 0 Then
                     EditHTMLDLLKey.Enabled = False

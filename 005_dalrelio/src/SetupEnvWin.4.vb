@@ -5,7 +5,7 @@ Partial Public Class SetupEnvWin
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Writes each setting under HKCU and reads it straight back into
+    ''' Validates the form, then writes each setting under HKCU and reads it straight back into
     ''' EnvValue. The in-memory value therefore always comes from the registry with its default and
     ''' limits applied. Afterwards the open folder and bookmark windows are updated and the dialog
     ''' closes.
@@ -18,6 +18,9 @@ Partial Public Class SetupEnvWin
         Dim iLoop As Integer
         Dim varHTTPKeyValue As String
         Dim ArrHTTPKeyValue() As String
+
+        ' On failed validation nothing is written and the dialog stays open.
+        If CheckSetupValue() = False Then Exit Sub
 
         ' pclsREG keeps HKEY and SubKey as state, so every SetValue, GetValue and DeleteKey below
         ' acts on whichever subkey was set last. Later reassignments switch the target, so the
@@ -522,4 +525,32 @@ Partial Public Class SetupEnvWin
         Close()
         'V2.29的外↑
     End Sub
+
+    ''' <summary>
+    ''' What OK stores must be usable: the bookmark file or folder of the chosen favourites type,
+    ''' and the search URL when one is given directly. Otherwise the page is shown, its box gets
+    ''' the focus and False is returned.
+    ''' </summary>
+    Private Function CheckSetupValue() As Boolean
+        Dim txtPath As TextBox = Nothing
+
+        If FavTypeOpt1.Checked Then txtPath = FFBMPath
+        If FavTypeOpt2.Checked Then txtPath = OPBMPath
+        If FavTypeOpt3.Checked Then txtPath = EtcFavPath
+        If txtPath IsNot Nothing AndAlso Trim(txtPath.Text) = "" Then
+            MsgBox("お気に入りのファイルまたはフォルダを指定してください。", MsgBoxStyle.Critical, pstrMyName)
+            SetDefPage(4)
+            txtPath.Focus()
+            Return False
+        End If
+
+        If SeaSiteOpt.CheckState = CheckState.Checked AndAlso Trim(SeaSiteURL.Text) = "" Then
+            MsgBox("検索用のURLを指定してください。", MsgBoxStyle.Critical, pstrMyName)
+            SetDefPage(5)
+            SeaSiteURL.Focus()
+            Return False
+        End If
+
+        Return True
+    End Function
 End Class

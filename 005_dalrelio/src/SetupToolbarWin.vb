@@ -380,11 +380,12 @@ Public Class SetupToolbarWin
             Else
                 pclsREG.SetValue("TBO2", strGetUrl)
             End If
+        End If
 
-            ' The show mode is passed back only when the call in Load returned 1.
-            If mintHMWindowMode = 1 Then
-                pclsHM.SetDialogShowMode(HM_HWnd, Handle, False)
-            End If
+        ' The show mode is passed back, on OK and Cancel alike, only when the call in Load
+        ' returned 1.
+        If mintHMWindowMode = 1 Then
+            pclsHM.SetDialogShowMode(HM_HWnd, Handle, False)
         End If
     End Sub
 

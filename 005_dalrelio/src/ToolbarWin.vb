@@ -38,6 +38,7 @@ Public Class ToolbarWin
 
         Dim strAnswer As String = ""
 
+        On Error GoTo TWLoadERR
         ' ScaleLabel is 60 wide at design scale, so its real width gives the display scale factor.
         ' For example, 75 / 60 = 1.25. When the width is exactly 60, SIZEPARAM keeps whatever
         ' value it had before.
@@ -175,6 +176,7 @@ TWLoadERR:
             AddHandler tsHELP.ButtonClick, Sub()
                                                TB_HELP_ButtonClick()
                                            End Sub
+            AddHandler tsHELP.DropDownOpened, AddressOf TB_HELP_DropDownOpened
         End If
 
         tsm = New ToolStripMenuItem
@@ -200,6 +202,14 @@ TWLoadERR:
         If Not tsm Is Nothing Then
             AddHandler tsm.Click, Sub()
                                       VersionCheckMenuClick()
+                                  End Sub
+        End If
+
+        tsm = New ToolStripMenuItem
+        tsm = tsHELP.DropDownItems("TB_MENU_SWDLG")
+        If Not tsm Is Nothing Then
+            AddHandler tsm.Click, Sub()
+                                      SwDlgMenuClick()
                                   End Sub
         End If
 

@@ -370,7 +370,7 @@ Module basFTP
     ''' <summary>
     ''' The folders of pclsTKFP.CurrentFolder in the stored sort order. With UseCache the listing
     ''' kept under the host's DirCache is used when there is one; otherwise the engine's listing is
-    ''' taken and kept there. (FTP only: Dropbox and OneDrive listings are not handed on here.)
+    ''' taken and kept there.
     ''' </summary>
     Public Function GetFTPFolderList(ByVal UseCache As Boolean) As FTPFolderItem()
         Dim arrItems() As String = GetFTPListing("DirCache", UseCache)

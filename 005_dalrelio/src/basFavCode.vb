@@ -244,7 +244,7 @@ Module basFavCode
             .HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
             .SubKey = "Software\Evdeza\DalreLio\HTTP\_History"
             strHistoryKey = .GetKeyNames
-            ReDim strHistoryKey(strHistoryKey.Length + 1)
+            ReDim strHistoryKey2(strHistoryKey.Length + 1)
             .SubKey = "Software\Evdeza\DalreLio\HTTP\_History"
             lngCntPosC = 0
             For lngCntPosP = 0 To UBound(strHistoryKey)
@@ -865,7 +865,7 @@ IEStep:
                         tndTmp = TreeCtl.Nodes.Add(strTitle, strSrcTitle, strImageKeyUrl, strImageKeyUrl)
                         SetNodeColor(TreeCtl, tndTmp)
                     Else
-                        tndTmp = tndTmp.Nodes.Add(strTitle, strSrcTitle, strImageKeyUrl, strImageKeyUrl)
+                        tndTmp = TreeCtl.Nodes(strPreN).Nodes.Add(strTitle, strSrcTitle, strImageKeyUrl, strImageKeyUrl)
                         SetNodeColor(TreeCtl, tndTmp)
                     End If
                 End If
@@ -1132,6 +1132,8 @@ ErrJmp:
                                         '' Do Nothing
                                 End Select
                             End With
+                        Else
+                            pstrFavPath = strTemp
                         End If
                     Else
                         pstrFavPath = strTemp

@@ -2715,7 +2715,7 @@ Module basHTMLExp
 			DllObject = Nothing
 			SearchURL = False
 		Else
-			pintLoopL = InStrRev(pstrCmpURL, "\")
+			pintLoopL = InStrRev(Replace(pstrCmpURL, "/", "\"), "\")
 			pstrDllFileName = Mid(pstrCmpURL, pintLoopL + 1)
 			pintLoopL = InStrRev(pstrDllFileName, ".")
 			pstrDllFileName = Left(pstrDllFileName, pintLoopL - 1)

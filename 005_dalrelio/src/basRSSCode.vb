@@ -559,9 +559,10 @@ Module basRSSCode
         pclsREG.SubKey = pstrSub
         pclsREG.SetValue("PageTitle", pstrPageTitle)
         ' Everything before the last "(" in the label is kept and the count and load time are
-        ' rebuilt. For example "News(12) <old time>" becomes "News(15) <new time>". The label must
-        ' already contain "(", as ReadRSSItem adds one when it restores the cache.
+        ' rebuilt. For example "News(12) <old time>" becomes "News(15) <new time>". A feed not yet
+        ' cached has no "(" (ReadRSSItem adds one only when it restores the cache) and gets one.
         lngPtr = InStrRev(ParentNode.Text, "(")
+        If lngPtr = 0 Then lngPtr = Len(ParentNode.Text) + 1
         ' GetNodeCount(False) counts only the direct children, so the number is the count of items
         ' just added.
         ParentNode.Text = Left(ParentNode.Text, lngPtr - 1) & "(" & ParentNode.GetNodeCount(False) & ") " & pstrLoadDate

@@ -15,6 +15,19 @@ Module basToolbarWindowFunction
 
 	End Sub
 	''' <summary>
+	''' Places a toolbar window inside the editor's window: GWL_STYLE (-16) set to WS_CHILD, then
+	''' SetParent. Without user32 the framework's window layer reparents a window of this process.
+	''' </summary>
+	Public Sub SetToolbarParent(ByVal AForm As Form, ByVal ParentHwnd As Integer)
+		Try
+			SetWindowLong(AForm.Handle.ToInt32, -16, &H40000000)
+			SetParent(AForm.Handle.ToInt32, ParentHwnd)
+		Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+			If Control.FromHandle(New IntPtr(ParentHwnd)) Is Nothing Then Exit Sub
+			GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("SetParent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, New Object() {AForm.Handle, New IntPtr(ParentHwnd)})
+		End Try
+	End Sub
+	''' <summary>
 	''' Reloads the search history from registry values "0" to "49" into the array and SearchBox.
 	''' Reading stops at the first missing or empty value.
 	''' </summary>

@@ -49,7 +49,13 @@ Public Class clsControl
 		
 		' The 256-character buffer limits the title to 255 characters plus the terminator.
 		rstrTitle = New String(Chr(0), 256)
-		lngLen = GetWindowText(AHandle, rstrTitle, Len(rstrTitle))
+		Try
+			lngLen = GetWindowText(AHandle, rstrTitle, Len(rstrTitle))
+		Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+			' No user32: the title of a window of this process.
+			Dim ctlWindow As System.Windows.Forms.Control = System.Windows.Forms.Control.FromHandle(New IntPtr(CInt(AHandle)))
+			If ctlWindow IsNot Nothing Then rstrTitle = ctlWindow.Text & Chr(0)
+		End Try
 		' The result is cut at the first null. If none is found, an empty string is returned.
 		lngLen = InStr(1, rstrTitle, Chr(0))
 		If lngLen Then

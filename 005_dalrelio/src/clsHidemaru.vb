@@ -427,9 +427,17 @@ Exit_Err:
 
         ' Posted rather than sent, so the command runs after this returns and its result is not
         ' seen here.
-        If PostMessage(hwnd, WM_COMMAND, CommandCode, 0) = 0 Then
-            Return False
-        End If
+        Try
+            If PostMessage(hwnd, WM_COMMAND, CommandCode, 0) = 0 Then
+                Return False
+            End If
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' Without user32: a window of this process gets the command from its message loop.
+            Dim win As Control = Control.FromHandle(New IntPtr(hwnd))
+            If win Is Nothing Then Return False
+            Dim msg As Message = Message.Create(win.Handle, WM_COMMAND, New IntPtr(CommandCode), IntPtr.Zero)
+            win.BeginInvoke(New Action(Sub() GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(win, New Object() {msg})))
+        End Try
 
         Return True
     End Function

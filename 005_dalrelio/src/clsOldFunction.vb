@@ -216,7 +216,17 @@ Public Class clsOldFunction
 
         Dim Code As Integer
         ' GetSysColor returns the color as 0x00BBGGRR, with red in the low byte.
-        Code = GetSysColor(ColorIndex)
+        Try
+            Code = GetSysColor(ColorIndex)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' Without user32, the framework's colour of that index (COLOR_SCROLLBAR to COLOR_BTNHIGHLIGHT).
+            Dim known() As KnownColor = {KnownColor.ScrollBar, KnownColor.Desktop, KnownColor.ActiveCaption, KnownColor.InactiveCaption,
+                KnownColor.Menu, KnownColor.Window, KnownColor.WindowFrame, KnownColor.MenuText, KnownColor.WindowText,
+                KnownColor.ActiveCaptionText, KnownColor.ActiveBorder, KnownColor.InactiveBorder, KnownColor.AppWorkspace,
+                KnownColor.Highlight, KnownColor.HighlightText, KnownColor.Control, KnownColor.ControlDark, KnownColor.GrayText,
+                KnownColor.ControlText, KnownColor.InactiveCaptionText, KnownColor.ControlLightLight}
+            Code = ColorTranslator.ToWin32(Color.FromKnownColor(known(ColorIndex)))
+        End Try
         Return Code
 
     End Function

@@ -58,6 +58,103 @@ Public Class clsRegistory
     Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpstring As String, ByVal lpFileName As String) As Integer
     Private Declare Function WritePrivateProfileSection Lib "kernel32" Alias "WritePrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpstring As String, ByVal lpFileName As String) As Integer
     Private Declare Function GetPrivateProfileSection Lib "kernel32" Alias "GetPrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    ' The profile calls go through these three. Where kernel32 is missing, they do its work on the
+    ' file with the framework: "[section]" and "key=value" lines in the system code page, names
+    ' matched ignoring case and outer spaces; a single value read loses one pair of outer quotes.
+    Private Function ProfileString(ByVal Section As String, ByVal key As String, ByVal DefValue As String, ByRef Buffer As String, ByVal Size As Integer, ByVal FileName As String) As Integer
+        Try
+            Return GetPrivateProfileString(Section, key, DefValue, Buffer, Size, FileName)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+        End Try
+        Dim Found As List(Of String) = ProfileRead(Section, key, FileName, False)
+        If Section Is Nothing Or key Is Nothing Then Return ProfileReturn(Found, Buffer, Size)
+        Dim Value As String = If(Found.Count = 0, RTrim(DefValue), Found(0))
+        If Value.Length > 1 AndAlso (Value(0) = Chr(34) Or Value(0) = "'"c) AndAlso Value(Value.Length - 1) = Value(0) Then Value = Value.Substring(1, Value.Length - 2)
+        Buffer = Left(Value, Size - 1) & vbNullChar
+        Return Len(Buffer) - 1
+    End Function
+
+    Private Function ProfileSection(ByVal Section As String, ByRef Buffer As String, ByVal Size As Integer, ByVal FileName As String) As Integer
+        Try
+            Return GetPrivateProfileSection(Section, Buffer, Size, FileName)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+        End Try
+        Return ProfileReturn(ProfileRead(Section, Nothing, FileName, True), Buffer, Size)
+    End Function
+
+    Private Function WriteProfile(ByVal Section As String, ByVal key As String, ByVal Value As String, ByVal FileName As String) As Integer
+        Try
+            Return WritePrivateProfileString(Section, key, Value, FileName)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+        End Try
+        Dim Lines As New List(Of String)
+        If IO.File.Exists(FileName) Then Lines.AddRange(IO.File.ReadAllLines(FileName, System.Text.Encoding.Default))
+        Dim First As Integer = -1, Last As Integer = Lines.Count, At As Integer = -1
+        For i As Integer = 0 To Lines.Count - 1
+            Dim T As String = Lines(i).Trim()
+            If T.StartsWith("[") Then
+                If First >= 0 Then Last = i : Exit For
+                If SameName(T.Substring(1).Split("]"c)(0), Section) Then First = i
+            ElseIf First >= 0 And At < 0 AndAlso key IsNot Nothing AndAlso SameName(T.Split("="c)(0), key) Then
+                At = i
+            End If
+        Next
+        If key Is Nothing Then
+            ' No key: the whole section goes.
+            If First >= 0 Then Lines.RemoveRange(First, Last - First)
+        ElseIf At >= 0 Then
+            If Value Is Nothing Then Lines.RemoveAt(At) Else Lines(At) = key & "=" & Value
+        ElseIf Value IsNot Nothing Then
+            If First < 0 Then Lines.Add("[" & Section & "]") : First = Lines.Count - 1 : Last = Lines.Count
+            ' A new key goes after the last entry of its section.
+            Do While Last > First + 1 AndAlso Lines(Last - 1).Trim() = "" : Last -= 1 : Loop
+            Lines.Insert(Last, key & "=" & Value)
+        End If
+        Try
+            IO.File.WriteAllBytes(FileName, System.Text.Encoding.Default.GetBytes(String.Join(vbCrLf, Lines) & vbCrLf))
+        Catch ex As Exception
+            Return 0
+        End Try
+        Return 1
+    End Function
+
+    Private Function SameName(ByVal A As String, ByVal B As String) As Boolean
+        Return String.Equals(A.Trim(), B.Trim(), StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    ' Section Nothing: the section names. key Nothing: the key names of Section, or its
+    ' "key=value" lines when WithValues. Otherwise the value of key in Section, when it is there.
+    Private Function ProfileRead(ByVal Section As String, ByVal key As String, ByVal FileName As String, ByVal WithValues As Boolean) As List(Of String)
+        Dim Found As New List(Of String)
+        Dim Current As String = Nothing
+        If Not IO.File.Exists(FileName) Then Return Found
+        For Each Line As String In IO.File.ReadAllLines(FileName, System.Text.Encoding.Default)
+            Dim T As String = Line.Trim()
+            If T.StartsWith("[") Then
+                Current = T.Substring(1).Split("]"c)(0).Trim()
+                If Section Is Nothing Then Found.Add(Current)
+            ElseIf T <> "" And Section IsNot Nothing And Current IsNot Nothing AndAlso SameName(Current, Section) Then
+                Dim Name As String = T.Split("="c)(0).Trim()
+                Dim Value As String = If(T.Contains("="), T.Substring(T.IndexOf("=") + 1).Trim(), "")
+                If key Is Nothing Then
+                    Found.Add(If(WithValues And T.Contains("="), Name & "=" & Value, Name))
+                ElseIf SameName(Name, key) Then
+                    Found.Add(Value)
+                    Exit For
+                End If
+            End If
+        Next
+        Return Found
+    End Function
+
+    ' A list returned as kernel32 does: each item ends in a null, and one more null ends the list.
+    Private Function ProfileReturn(ByVal Found As List(Of String), ByRef Buffer As String, ByVal Size As Integer) As Integer
+        Buffer = String.Join(vbNullChar, Found) & vbNullChar
+        If Found.Count = 0 Then Buffer = vbNullChar & vbNullChar : Return 0
+        If Len(Buffer) > Size - 1 Then Buffer = Left(Buffer, Size - 2)
+        Buffer = Buffer & vbNullChar
+        Return Len(Buffer) - 1
+    End Function
     '
     '概要     指定されたINIファイル内のセクション名称をすべて格納した配列を返す
     '引数     FileName   INIファイル
@@ -77,7 +174,7 @@ Public Class clsRegistory
         Buffer = Space(BuffSize)
 
         'APIを実行
-        RetLen = GetPrivateProfileString(Nothing, Nothing, "", Buffer, Len(Buffer), FileName)
+        RetLen = ProfileString(Nothing, Nothing, "", Buffer, Len(Buffer), FileName)
         '取得文字列なし
         If RetLen = 0 Then
             'Sectionsを解放
@@ -191,7 +288,7 @@ Public Class clsRegistory
         SectBuffer = Space(CInt(My.Computer.FileSystem.GetFileInfo(FileName).Length))
 
         'APIを実行
-        RetLen = GetPrivateProfileSection(Section, SectBuffer, Len(SectBuffer), FileName)
+        RetLen = ProfileSection(Section, SectBuffer, Len(SectBuffer), FileName)
         '取得文字列なし
         If RetLen = 0 Then
 
@@ -223,21 +320,21 @@ Public Class clsRegistory
             ' Nothing and "" compare equal here, so an empty key name removes the whole section,
             ' with or without WQFlg.
             If key = Nothing Then         'MOD  09/10/21     (省略互換)
-                RetBuffer = WritePrivateProfileString(Section, Nothing, Nothing, FileName)
+                RetBuffer = WriteProfile(Section, Nothing, Nothing, FileName)
             ElseIf Value = Nothing Then
                 ' An empty-string Value also compares equal to Nothing, so the entry is deleted
                 ' instead of being written empty.
-                RetBuffer = WritePrivateProfileString(Section, key, Nothing, FileName)
+                RetBuffer = WriteProfile(Section, key, Nothing, FileName)
             Else
-                RetBuffer = WritePrivateProfileString(Section, key, PlusWQ(CStr(Value)), FileName)
+                RetBuffer = WriteProfile(Section, key, PlusWQ(CStr(Value)), FileName)
             End If
         Else
             If key = Nothing Then
-                RetBuffer = WritePrivateProfileString(Section, Nothing, Nothing, FileName)
+                RetBuffer = WriteProfile(Section, Nothing, Nothing, FileName)
             ElseIf Value = Nothing Then
-                RetBuffer = WritePrivateProfileString(Section, key, Nothing, FileName)
+                RetBuffer = WriteProfile(Section, key, Nothing, FileName)
             Else
-                RetBuffer = WritePrivateProfileString(Section, key, CStr(Value), FileName)
+                RetBuffer = WriteProfile(Section, key, CStr(Value), FileName)
             End If
         End If
 
@@ -273,7 +370,7 @@ Public Class clsRegistory
         ' text is empty.
         FindBuffer = CStr(DefValue)
         '
-        RetLen = GetPrivateProfileString(Section, key, FindBuffer, SectBuffer, Len(SectBuffer), FileName)
+        RetLen = ProfileString(Section, key, FindBuffer, SectBuffer, Len(SectBuffer), FileName)
         'エラー
 
         If RetLen = 0 Then

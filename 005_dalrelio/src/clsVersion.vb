@@ -63,7 +63,12 @@ Public Class clsVersion
             ' result.
             Case DialogResult.OK
                 '実行
-                Call ShellEx(VersionCheckScriptPath, mClineArg, SHEX.shexWSNormal, False, 0)
+                Try
+                    Call ShellEx(VersionCheckScriptPath, mClineArg, SHEX.shexWSNormal, False, 0)
+                Catch ex As System.ComponentModel.Win32Exception
+                    ' Nothing here runs the script (no Windows Script Host): the error result.
+                    Return VERSION_NOT_OK
+                End Try
 
                 Return VERSION_DOWNLOAD
             Case DialogResult.Cancel

@@ -1,5 +1,6 @@
 ' Stands in for TKFP.DLL, the outside FTP transfer engine (TKFP.clsTKFP) that dalrelio
-' imports. It has only the members dalrelio calls; the FTP work is handed on to FluentFTP.
+' imports. It has only the members dalrelio calls; the FTP work is handed on to FluentFTP, a
+' Dropbox site (ServerType 1) to the caller's clsDropbox and a OneDrive site (2) to its SkyDrive.
 ' Errors never throw: the call returns False and ErrorMessage tells why.
 ' TKFP.Strings is not built: dalrelio imports it but calls nothing in it, and a type of that
 ' name would clash with Microsoft.VisualBasic.Strings where TKFP is imported.
@@ -33,6 +34,9 @@ Public Class clsTKFP
     Public SSLMode As Integer, SSLType As Integer, SSLListTransfer As Integer, SSLFileTransfer As Integer
     ''' <summary>0 FTP; 1 Dropbox and 2 OneDrive are served by the caller's clsDropbox / SkyDrive.</summary>
     Public ServerType As Integer, DBProxyOpt As Boolean, SDProxyOpt As Boolean
+    ''' <summary>The caller's clients for ServerType 1 (its clsDropbox, late-bound) and 2.</summary>
+    Public Dropbox As Object, SkyDrive As Global.pelnevex.SkyDrive
+    Private mbolCloud As Boolean = False
     Public DebugLogFilename As String, SocketLogFilename As String
     Public ShowLogControl As System.Windows.Forms.TextBox
 
@@ -62,6 +66,7 @@ Public Class clsTKFP
 
     Public ReadOnly Property IsConnected As Boolean
         Get
+            If ServerType <> 0 Then Return mbolCloud
             Return mobjFTP IsNot Nothing AndAlso mobjFTP.IsConnected
         End Get
     End Property
@@ -69,10 +74,7 @@ Public Class clsTKFP
     Public Function Connect() As Boolean
         Close()
         mstrErrorMessage = ""
-        If ServerType <> 0 Then
-            ' Dropbox (1) and OneDrive (2) are not FTP: their callers go to clsDropbox / SkyDrive.
-            Return Fail("ServerType " & ServerType & " is not an FTP server.")
-        End If
+        If ServerType <> 0 Then Return ConnectCloud()
         Dim strUser As String = UserName
         If strUser = "" AndAlso LoginOpt <> 0 Then strUser = "anonymous"
         mobjFTP = New FtpClient(Domain, strUser, Password, If(PortNo > 0, PortNo, 21))
@@ -102,7 +104,34 @@ Public Class clsTKFP
         End Try
     End Function
 
+    ' Signs in to the site's Dropbox / OneDrive account, its tokens kept as FTPProWin keeps them.
+    Private Function ConnectCloud() As Boolean
+        If ServerType = 1 Then
+            Dropbox.UserAddress = UserName
+            Dropbox.SaveTokenKey = "Software\Evdeza\DalreLio\FTP\" & Title
+            Dropbox.OAKeySave = (SaveOpt <> 0)
+            Dropbox.ProxyOpt = DBProxyOpt
+            mbolCloud = Dropbox.IsAccess()
+        Else
+            With SkyDrive
+                .ClientID = "YOUR_CLIENT_ID"
+                .ClientSecret = "YOUR_CLIENT_SECRET"
+                .RedirectURL = "https://www.hostname.example/_azureredirect/azureredirect.asp"
+                .Scope = "offline_access%20Files.ReadWrite"
+                .MailAddress = UserName
+                .SaveTokenFlg = (SaveOpt <> 0)
+                .ProxyOpt = SDProxyOpt
+                mbolCloud = .IsAccess(True)
+            End With
+        End If
+        If Not mbolCloud Then Return Cloud(False)
+        mstrStartDir = "/"
+        If mstrCurrentFolder = "" Then mstrCurrentFolder = "/"
+        Return True
+    End Function
+
     Public Sub Close()
+        mbolCloud = False
         If mobjFTP Is Nothing Then Exit Sub
         Try
             If mobjFTP.IsConnected Then mobjFTP.Disconnect()
@@ -168,6 +197,7 @@ Public Class clsTKFP
         marrFiles = New FTPItem() {}
         mbolListed = True
         If Not CheckConnected() Then Return False
+        If ServerType <> 0 Then Return ListCloud()
         Try
             Dim strDir As String = mstrCurrentFolder
             If Not strDir.EndsWith("/") Then strDir &= "/"
@@ -192,8 +222,40 @@ Public Class clsTKFP
         End Try
     End Function
 
+    ' The cloud client lists CurrentFolder (Dropbox without its closing "/") into FolderList / FileList.
+    Private Function ListCloud() As Boolean
+        Dim objClient As Object = If(ServerType = 1, Dropbox, SkyDrive)
+        Dim strDir As String = Trail(mstrCurrentFolder)
+        If ServerType = 2 AndAlso Not strDir.EndsWith("/") Then strDir &= "/"
+        If LCase(objClient.CurrentFolder) <> LCase(strDir) Then
+            objClient.CurrentFolder = strDir
+            If LCase(objClient.CurrentFolder) <> LCase(strDir) Then Return Cloud(False)
+        ElseIf ServerType = 1 Then
+            objClient.RefreshMetaList()
+        Else
+            objClient.RefreshList()
+        End If
+        Dim lstFolders As New List(Of FTPItem), lstFiles As New List(Of FTPItem)
+        For Each objItem As Object In If(objClient.FolderList, New Object() {})
+            If objItem.Name <> "" Then lstFolders.Add(New FTPItem With {.Name = objItem.Name, .FullName = objItem.FullName, .LastDate = objItem.LastDate})
+        Next
+        For Each objItem As Object In If(objClient.FileList, New Object() {})
+            If objItem.Name <> "" Then lstFiles.Add(New FTPItem With {.Name = objItem.Name, .FullName = objItem.FullName, .Size = objItem.Size, .LastDate = objItem.LastDate})
+        Next
+        marrFolders = lstFolders.ToArray()
+        marrFiles = lstFiles.ToArray()
+        Return True
+    End Function
+
+    ' The outcome of a Dropbox / OneDrive call; a failure takes the client's message.
+    Private Function Cloud(Success As Boolean) As Boolean
+        If Success Then Return True
+        Return Fail(If(ServerType = 1, Dropbox.ErrorMessage, SkyDrive.ErrorMessage))
+    End Function
+
     Public Function GetFile(RemoteFile As String, LocalFile As String) As Boolean
         If Not CheckConnected() Then Return False
+        If ServerType <> 0 Then Return Cloud(If(ServerType = 1, Dropbox.GetFile(RemoteFile, LocalFile), SkyDrive.GetFile(RemoteFile, LocalFile)))
         Try
             If mobjFTP.DownloadFile(LocalFile, RemoteFile, FtpLocalExists.Overwrite) = FtpStatus.Success Then Return True
             Return Fail(RemoteFile & ": " & mobjFTP.LastReply.ErrorMessage)
@@ -204,6 +266,7 @@ Public Class clsTKFP
 
     Public Function PutFile(RemoteFile As String, LocalFile As String) As Boolean
         If Not CheckConnected() Then Return False
+        If ServerType <> 0 Then Return Cloud(If(ServerType = 1, Dropbox.PutFile(RemoteFile, LocalFile, ""), SkyDrive.PutFile(RemoteFile, LocalFile)))
         Try
             If mobjFTP.UploadFile(LocalFile, RemoteFile, FtpRemoteExists.Overwrite) = FtpStatus.Success Then Return True
             Return Fail(RemoteFile & ": " & mobjFTP.LastReply.ErrorMessage)
@@ -214,6 +277,7 @@ Public Class clsTKFP
 
     Public Function DeleteFile(RemoteFile As String) As Boolean
         If Not CheckConnected() Then Return False
+        If ServerType <> 0 Then Return Cloud(If(ServerType = 1, Dropbox.Delete(RemoteFile, ""), SkyDrive.DeleteFile(RemoteFile)))
         Try
             mobjFTP.DeleteFile(RemoteFile)
             Return True
@@ -225,6 +289,7 @@ Public Class clsTKFP
     ''' <summary>Deletes the folder with every file and subfolder in it.</summary>
     Public Function DeleteFolder(RemoteFolder As String) As Boolean
         If Not CheckConnected() Then Return False
+        If ServerType <> 0 Then Return Cloud(If(ServerType = 1, Dropbox.Delete(RemoteFolder, ""), SkyDrive.DeleteFolder(RemoteFolder)))
         Try
             mobjFTP.DeleteDirectory(Trail(RemoteFolder))
             Return True
@@ -235,6 +300,7 @@ Public Class clsTKFP
 
     Public Function CreateFolder(RemoteFolder As String) As Boolean
         If Not CheckConnected() Then Return False
+        If ServerType <> 0 Then Return Cloud(If(ServerType = 1, Dropbox.CreateFolder(Trail(RemoteFolder), ""), SkyDrive.CreateFolder(RemoteFolder, "")))
         Try
             Dim objReply As FtpReply = mobjFTP.Execute("MKD " & Trail(RemoteFolder))
             If objReply.Success Then Return True
@@ -248,11 +314,13 @@ Public Class clsTKFP
     Public Function RenameFolder(ParentFolder As String, OldName As String, NewName As String) As Boolean
         Dim strDir As String = ParentFolder
         If Not strDir.EndsWith("/") Then strDir &= "/"
+        If ServerType = 2 AndAlso CheckConnected() Then Return Cloud(SkyDrive.RenameFolder(strDir & Trail(OldName) & "/", strDir & Trail(NewName) & "/"))
         Return RenameFile(strDir & Trail(OldName), strDir & Trail(NewName))
     End Function
 
     Public Function RenameFile(OldPath As String, NewPath As String) As Boolean
         If Not CheckConnected() Then Return False
+        If ServerType <> 0 Then Return Cloud(If(ServerType = 1, Dropbox.Move(Trail(OldPath), Trail(NewPath), ""), SkyDrive.RenameFile(OldPath, NewPath)))
         Try
             mobjFTP.Rename(Trail(OldPath), Trail(NewPath))
             Return True
@@ -275,6 +343,7 @@ Public Class clsTKFP
 
     Public Function ExistsFolder(RemoteFolder As String) As Boolean
         If Not CheckConnected() Then Return False
+        If ServerType <> 0 Then Return If(ServerType = 1, Dropbox.FolderExists(RemoteFolder), SkyDrive.FolderExists(RemoteFolder, ""))
         Try
             Return mobjFTP.DirectoryExists(Trail(RemoteFolder))
         Catch ex As Exception
@@ -284,6 +353,7 @@ Public Class clsTKFP
 
     Public Function ExistsFile(RemoteFile As String) As Boolean
         If Not CheckConnected() Then Return False
+        If ServerType <> 0 Then Return If(ServerType = 1, Dropbox.FileExists(RemoteFile), SkyDrive.FileExists(RemoteFile, ""))
         Try
             Return mobjFTP.FileExists(RemoteFile)
         Catch ex As Exception

@@ -13,6 +13,7 @@ Public Class EditorWin
 
     Private ReadOnly Document As New TextBox With {.Multiline = True, .Dock = DockStyle.Fill, .ScrollBars = ScrollBars.Both}
     Private ReadOnly Args As New List(Of String)
+    Private dalrelio As Object
 
     <STAThread>
     Public Shared Function Main(ByVal CommandLine As String()) As Integer
@@ -49,11 +50,16 @@ Public Class EditorWin
     Protected Overrides Sub WndProc(ByRef m As Message)
         Const WM_COMMAND As Integer = &H111
         If m.Msg = WM_COMMAND Then Console.WriteLine("command: " & (m.WParam.ToInt64() And &HFFFF))
+        ' Navigate (4113): the editor reads the address the toolbar holds.
+        If m.Msg = WM_COMMAND AndAlso (m.WParam.ToInt64() And &HFFFF) = 4113 AndAlso dalrelio IsNot Nothing Then Console.WriteLine("address: " & dalrelio.ToolbarAddress)
         MyBase.WndProc(m)
     End Sub
 
     Private Sub RunMacro(ByVal Method As String, ByVal Values As List(Of String))
-        Dim dalrelio As Object = CreateObject("dalrelio.maincls")
+        ' A method named with its class ("hmnetast.dalrelio.RequestURL") is called on that class.
+        Dim progId As String = "dalrelio.maincls"
+        If Method.Contains(".") Then progId = Method.Substring(0, Method.LastIndexOf(".")) : Method = Method.Substring(Method.LastIndexOf(".") + 1)
+        dalrelio = CreateObject(progId)
         Dim target As MemberInfo = dalrelio.GetType().GetMember(Method, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase)(0)
         Dim result As Object
         Dim callArgs As Object() = Nothing
@@ -63,7 +69,7 @@ Public Class EditorWin
             Dim parms As ParameterInfo() = CType(target, MethodInfo).GetParameters()
             Dim given As New List(Of String)(Values)
             ' The caller's window is this window's handle.
-            If parms.Length > 0 AndAlso (parms(0).Name = "ParentHwnd" Or parms(0).Name = "HMMHandle") Then given.Insert(0, Handle.ToInt32().ToString())
+            If parms.Length > 0 AndAlso (parms(0).Name = "ParentHwnd" Or parms(0).Name = "HMMHandle" Or parms(0).Name = "HidemaruHwnd") Then given.Insert(0, Handle.ToInt32().ToString())
             ReDim callArgs(parms.Length - 1)
             For i As Integer = 0 To parms.Length - 1
                 Dim kind As Type = parms(i).ParameterType

@@ -1,0 +1,160 @@
+Imports Xunit
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+
+' The side pane as LoadToolbar type 1 makes it (right behind the trial check), 005's module
+' globals set by reflection as the program's callers set them.
+Public Module Pane
+    Private ReadOnly Asm As Assembly = GetType(dalrelio.MainCls).Assembly
+    Public Function Call_(modName As String, fn As String, ParamArray args() As Object) As Object
+        Return Asm.GetType("dalrelio." & modName).GetMethod(fn, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args)
+    End Function
+    Public Function G(name As String) As Object
+        Return Asm.GetType("dalrelio.MainCode").GetField(name).GetValue(Nothing)
+    End Function
+    Public Sub SetG(name As String, value As Object)
+        Asm.GetType("dalrelio.MainCode").GetField(name).SetValue(Nothing, value)
+    End Sub
+    Public Sub SetEnv(name As String, value As Object)
+        Dim env As ValueType = CType(G("EnvValue"), ValueType)
+        env.GetType().GetField(name).SetValue(env, value)
+        SetG("EnvValue", env)
+    End Sub
+    Public Function TempDir() As String
+        TempDir = Path.Combine(Path.GetTempPath(), "fav-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(TempDir)
+    End Function
+    ''' <summary>Opens the pane in a view mode (0 favourites, 1 history, 2 RSS) and returns its tree.</summary>
+    Public Function Open(mode As Integer) As TreeView
+        SetG("pstrTempDir", TempDir())
+        SetG("pintFavViewMode", mode)
+        Dim w As New dalrelio.FavWin()
+        SetG("pfrmFavWin", w)
+        w.Show()
+        Return CType(w.Controls("FavTree"), TreeView)
+    End Function
+    Public Sub Close()
+        CType(G("pfrmFavWin"), Form)?.Close()
+    End Sub
+    ''' <summary>Runs act on the named form once a modal dialog has opened it.</summary>
+    Public Sub Drive(formName As String, act As Action(Of Form))
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               Dim f As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Name = formName)
+                               If f Is Nothing Then Return
+                               t.Stop() : act(f)
+                           End Sub
+        t.Start()
+    End Sub
+    Public Function Ctl(f As Form, name As String) As Control
+        Return f.Controls.Find(name, True)(0)
+    End Function
+    Public Function Texts(nodes As TreeNodeCollection) As String()
+        Return nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray()
+    End Function
+End Module
+
+Public Class FavouritesTests
+    Private ReadOnly mDir As String = TempDir()
+
+    Private Function Fav(favType As Integer, name As String, text As String) As TreeView
+        Dim p As String = Path.Combine(mDir, name)
+        File.WriteAllText(p, text)
+        Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\Evdeza\DalreLio\HTTP\Fav", "FavPath", mDir)
+        SetEnv("FavType", favType) : SetEnv("FavSubType", 0) : SetEnv("FavFilePath", p)
+        Return Open(0)
+    End Function
+
+    ' Alt+X on the pane: FavAddWin adds the open page at the root.
+    Private Sub Add()
+        SetG("pstrTrueURL", "http://added.example/") : SetG("pstrPageTitle", "Added")
+        Drive("FavAddWin", Sub(f) CType(Ctl(f, "OkKey"), Button).PerformClick())
+        Call_("MainCode", "MainKeyEvent", CType(G("pfrmFavWin"), Form).Controls("FavTree"), CShort(Keys.X), CShort(4))
+    End Sub
+
+    <Fact>
+    Public Sub FolderOfUrlFilesIsReadAddedToAndMovedIn()
+        File.WriteAllText(Path.Combine(mDir, "Alpha.url"), "[InternetShortcut]" & vbCrLf & "URL=http://alpha.example/" & vbCrLf)
+        Directory.CreateDirectory(Path.Combine(mDir, "Sub"))
+        Dim tree As TreeView = Fav(0, "Beta.url", "[InternetShortcut]" & vbCrLf & "URL=http://beta.example/" & vbCrLf)
+        Try
+            ' Folders first, then the shortcuts, in the folder's own order.
+            Assert.Equal("Sub", tree.Nodes(0).Text)
+            Assert.Equal({"Alpha", "Beta"}, Texts(tree.Nodes).Skip(1).OrderBy(Function(x) x))
+            Add()
+            Assert.Contains("URL=http://added.example/", File.ReadAllText(Path.Combine(mDir, "Added.url")))
+
+            ' Alt+Q: FavEditWin moves Alpha into Sub through FavMoveWin.
+            Drive("FavEditWin", Sub(f)
+                                    Dim t As TreeView = CType(Ctl(f, "FavTree"), TreeView)
+                                    t.SelectedNode = t.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Alpha")
+                                    Drive("FavMoveWin", Sub(m)
+                                                            Dim mt As TreeView = CType(Ctl(m, "FavTree"), TreeView)
+                                                            mt.SelectedNode = mt.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Sub")
+                                                            CType(Ctl(m, "OkKey"), Button).PerformClick()
+                                                        End Sub)
+                                    CType(Ctl(f, "MoveKey"), Button).PerformClick()
+                                    f.Close()
+                                End Sub)
+            Call_("MainCode", "MainKeyEvent", tree, CShort(Keys.Q), CShort(4))
+            Assert.True(File.Exists(Path.Combine(mDir, "Sub", "Alpha.url")))
+            Assert.False(File.Exists(Path.Combine(mDir, "Alpha.url")))
+        Finally
+            Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BookmarkHtmlFileIsReadAndAddedToKeepingBak()
+        Dim html As String = "<H1 LAST_MODIFIED=""1"">Bookmarks</H1>" & vbCrLf & "<DL><p>" & vbCrLf &
+            "    <DT><H3 ADD_DATE=""1"">Folder</H3>" & vbCrLf & "    <DL><p>" & vbCrLf &
+            "        <DT><A HREF=""http://in.example/"" ADD_DATE=""1"">Inner</A>" & vbCrLf & "    </DL><p>" & vbCrLf &
+            "    <DT><A HREF=""http://top.example/"" ADD_DATE=""1"">Top</A>" & vbCrLf & "</DL><p>" & vbCrLf
+        Dim tree As TreeView = Fav(1, "bookmark.htm", html)
+        Try
+            Assert.Equal({"Folder", "Top"}, Texts(tree.Nodes))
+            Assert.Equal({"Inner"}, Texts(tree.Nodes(0).Nodes))
+            Assert.Equal("http://in.example/", Call_("basFavCode", "GetFavURL", tree.Nodes(0).Nodes(0).Name))
+            Add()
+            Assert.Equal(html, File.ReadAllText(Path.Combine(mDir, "bookmark.htm.bak")))
+            Assert.Contains("<DT><A HREF=""http://added.example/""", File.ReadAllText(Path.Combine(mDir, "bookmark.htm")))
+        Finally
+            Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AdrFileIsReadAndAddedTo()
+        Dim adr As String = "Opera Hotlist version 2.0" & vbCrLf & vbCrLf & "#FOLDER" & vbCrLf & vbTab & "ID=11" & vbCrLf & vbTab & "NAME=Folder" & vbCrLf & vbCrLf &
+            "#URL" & vbCrLf & vbTab & "ID=12" & vbCrLf & vbTab & "NAME=Inner" & vbCrLf & vbTab & "URL=http://in.example/" & vbCrLf & vbCrLf & "-" & vbCrLf & vbCrLf &
+            "#URL" & vbCrLf & vbTab & "ID=13" & vbCrLf & vbTab & "NAME=Top" & vbCrLf & vbTab & "URL=http://top.example/" & vbCrLf
+        Dim tree As TreeView = Fav(2, "opera.adr", adr)
+        Try
+            Assert.Equal({"Folder", "Top"}, Texts(tree.Nodes))
+            Assert.Equal("http://in.example/", Call_("basFavCode", "GetFavURL", tree.Nodes(0).Nodes(0).Name))
+            Add()
+            Assert.Contains(vbTab & "NAME=Added" & vbCrLf & vbTab & "URL=http://added.example/", File.ReadAllText(Path.Combine(mDir, "opera.adr")))
+        Finally
+            Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HistoryKeepsTodayAndDropsDaysOverFourteen()
+        Dim key As String = "HKEY_CURRENT_USER\Software\Evdeza\DalreLio\HTTP\_History\"
+        Dim old As String = Now.AddDays(-15).ToString("yyyyMMdd")
+        Microsoft.Win32.Registry.SetValue(key & old, "http://old.example/", "1,Old")
+        Dim url As String = "http://today.example/" & Guid.NewGuid().ToString("N")
+        Call_("basFavCode", "AddRireki", url, "Today")
+        Dim tree As TreeView = Open(1)
+        Try
+            Assert.Null(Microsoft.Win32.Registry.CurrentUser.OpenSubKey(key.Substring(18) & old))
+            Assert.Equal("1,Today", Microsoft.Win32.Registry.GetValue(key & Now.ToString("yyyyMMdd"), url, ""))
+            Dim day As TreeNode = tree.Nodes("H:" & Now.ToString("yyyyMMdd"))
+            Assert.Contains("Today", Texts(day.Nodes))
+        Finally
+            Close()
+        End Try
+    End Sub
+End Class

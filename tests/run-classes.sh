@@ -1,0 +1,27 @@
+#!/usr/bin/env bash
+# Builds the solution, then runs the test project once per test class, each class in a test
+# host of its own: like the editor's own processes, each class then starts with MainCls's
+# process-wide state and Mono's registry cache fresh. A class that runs past 10 minutes fails.
+set -uo pipefail
+cd "$(dirname "$0")/.."
+dotnet build ELROZO.sln || exit 1
+passed=0
+failed=0
+for file in tests/*Tests.vb; do
+    class=$(basename "$file" .vb)
+    out=$(timeout 600 dotnet test tests/ELROZO.Tests.vbproj --no-build --filter "FullyQualifiedName~ELROZO.Tests.$class." 2>&1)
+    summary=$(echo "$out" | grep -E "^(Passed|Failed)!" | tail -1)
+    p=$(echo "$summary" | sed -n 's/.*Passed: *\([0-9]*\).*/\1/p')
+    f=$(echo "$summary" | sed -n 's/.*Failed: *\([0-9]*\),.*/\1/p')
+    if [ -z "$summary" ]; then
+        f=1; p=0
+        echo "$out" | tail -20
+    elif [ "${f:-0}" != "0" ]; then
+        echo "$out" | grep -v XGetInputFocus | grep -E -A12 "^\s*Failed "
+    fi
+    echo "$class: ${p:-0} passed, ${f:-0} failed"
+    passed=$((passed + ${p:-0}))
+    failed=$((failed + ${f:-0}))
+done
+echo "$passed passed, $failed failed"
+[ "$failed" -eq 0 ]
