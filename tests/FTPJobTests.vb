@@ -174,7 +174,10 @@ Public Class FTPJobTests
         Dim main As New dalrelio.MainCls()
         Dim messages As New List(Of String)
         Dim key As String = "HKEY_CURRENT_USER\" & FTPKey & "\prosite"
-        Dim backup As String = Path.Combine(Path.GetTempPath(), "ftpjob-" & Guid.NewGuid().ToString("N") & ".heflini")
+        ' A folder of its own: Mono's file dialog fails to draw a folder as full as the shared temp folder.
+        Dim backup As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ftpjob-" & Guid.NewGuid().ToString("N"))).FullName, "sites.heflini")
+        ' The file dialogs open in the folder of the last backup or restore.
+        Registry.SetValue("HKEY_CURRENT_USER\Software\Evdeza\DalreLio\Config", "FSWInitFolder", Path.GetDirectoryName(backup))
         ' FTPProWin as SaveFile and DeleteFile open it for an unregistered host: no setup window.
         ' (Its connection test uses the shared engine, cleared of other tests' sites.)
         Dim engine As TKFP.clsTKFP = CType(MainCode.GetField("pclsTKFP").GetValue(Nothing), TKFP.clsTKFP)
@@ -201,7 +204,7 @@ Public Class FTPJobTests
 
         Drive(backup, messages, Sub() C(Of Button)(w, "RecoveryKey").PerformClick())
         w.Close()
-        File.Delete(backup)
+        Directory.Delete(Path.GetDirectoryName(backup), True)
         Assert.Contains("prosite", list.Items.Cast(Of String))
         Assert.Equal({"保存しました", "復元しました"}, messages.Where(Function(m) m.EndsWith("しました")))
         ' The restored site connects with its password.
