@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Text
 Imports System.Threading
+Imports System.Windows.Forms
 Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -83,5 +84,19 @@ Public Module Desktop
             End If
         Next
         Return String.Join(vbLf, body).Trim()
+    End Function
+
+    ''' <summary>Answers Mono's file dialog f as a user: file typed into its file name box, then Save
+    ''' or Open pressed. Returns the name the dialog offered.</summary>
+    Public Function AnswerFileDialog(f As Form, file As String) As String
+        Dim box As ComboBox = FindAll(f).OfType(Of ComboBox).Last(Function(x) x.GetType() Is GetType(ComboBox))
+        AnswerFileDialog = box.Text
+        box.Text = file
+        Dim ok As Button = FindAll(f).OfType(Of Button).First(Function(b) b.Text = "Save" Or b.Text = "Open")
+        f.BeginInvoke(Sub() ok.PerformClick())
+    End Function
+
+    Private Function FindAll(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(FindAll(x)))
     End Function
 End Module

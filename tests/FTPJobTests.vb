@@ -149,10 +149,7 @@ Public Class FTPJobTests
                             C(Of CheckBox)(f, "SaveOpt").Checked = True
                             f.BeginInvoke(Sub() C(Of Button)(f, "OkKey").PerformClick())
                         ElseIf f.GetType().Name = "DialogForm" Then
-                            ' Mono's file dialog: the file name box and its Save/Open button.
-                            FindAll(f).OfType(Of ComboBox).Last(Function(x) x.GetType() Is GetType(ComboBox)).Text = file
-                            Dim ok As Button = FindAll(f).OfType(Of Button).First(Function(b) b.Text = "Save" Or b.Text = "Open")
-                            f.BeginInvoke(Sub() ok.PerformClick())
+                            AnswerFileDialog(f, file)
                         End If
                     Next
                 End Sub
@@ -160,10 +157,6 @@ Public Class FTPJobTests
             action()
         End Using
     End Sub
-
-    Private Shared Function FindAll(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(FindAll(x)))
-    End Function
 
     <Fact>
     Public Sub ASiteSavedByFTPProWinComesBackThroughBackupAndRestore()

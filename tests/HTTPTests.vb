@@ -54,7 +54,8 @@ Public Class PageServer
     End Sub
 End Class
 
-' clsHTTP.GetFile through the built syrozo.exe of the output folder, as LoadFile and HTTPPost call it.
+' clsHTTP.GetFile through the built syrozo.exe of the output folder, as LoadFile calls it: a redirect
+' and a refused connection (HTTPJobTests loads and posts through the whole program).
 Public Class HTTPTests
     Implements IClassFixture(Of PageServer), IDisposable
     Private ReadOnly S As PageServer
@@ -69,13 +70,11 @@ Public Class HTTPTests
         m.GetField("pstrTempDir").SetValue(Nothing, Path.GetTempPath().TrimEnd("/"c))
     End Sub
 
-    Private Function Fetch(url As String, Optional post As String = "") As dalrelio.clsHTTP
+    Private Function Fetch(url As String) As dalrelio.clsHTTP
         Dim h As New dalrelio.clsHTTP()
         h.InitHTTPCls()
         h.URL = url
         h.SaveFileName = mFile
-        h.QueryString = post
-        h.AccessMode = If(post = "", 0, 4)
         mResult = h.GetFile()
         Return h
     End Function
@@ -85,26 +84,10 @@ Public Class HTTPTests
     End Sub
 
     <Fact>
-    Public Sub GetWritesPageAndReturnsItsURL()
-        Dim url As String = "http://127.0.0.1:" & S.Port & "/page"
-        Dim h As dalrelio.clsHTTP = Fetch(url)
-        Assert.Equal(url, mResult)
-        Assert.Equal("<html><title>page</title>page body</html>", File.ReadAllText(mFile))
-        Assert.True(h.ResultCode)
-        Assert.StartsWith("text/html", h.ContentType)
-    End Sub
-
-    <Fact>
     Public Sub RedirectReturnsFinalURL()
         Fetch("http://127.0.0.1:" & S.Port & "/redir")
         Assert.Equal("http://127.0.0.1:" & S.Port & "/page", mResult)
         Assert.Contains("page body", File.ReadAllText(mFile))
-    End Sub
-
-    <Fact>
-    Public Sub PostSendsTheData()
-        Fetch("http://127.0.0.1:" & S.Port & "/post", "a=1&b=%E3%81%82")
-        Assert.Equal("POST:a=1&b=%E3%81%82", File.ReadAllText(mFile))
     End Sub
 
     <Fact>

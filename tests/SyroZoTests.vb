@@ -46,6 +46,7 @@ Public Class SyroZoTests
     Private Const TempKey As String = "Software\Evdeza\DalreLio\Temp"
     Private ReadOnly S As SyroZoServer
     Private ReadOnly mKey As String = "syrozotest" & Guid.NewGuid().ToString("N")
+    Private ReadOnly mHwnd As String = CStr(New Random().Next(100000, 999999))
     Private ReadOnly mFile As String = Path.Combine(Path.GetTempPath(), mKey & ".htm")
     Private ReadOnly mSdf As String = Path.Combine(Path.GetTempPath(), mKey & ".sdf")
 
@@ -54,10 +55,12 @@ Public Class SyroZoTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        File.Delete(mFile)
-        File.Delete(mSdf)
+        For Each f As String In {mFile, mSdf, mFile & ".png", mSdf & ".png"}
+            File.Delete(f)
+        Next
         Using k As RegistryKey = Registry.CurrentUser.CreateSubKey(TempKey)
             k.DeleteValue(mKey, False)
+            k.DeleteValue(mHwnd, False)
         End Using
     End Sub
 
@@ -102,4 +105,43 @@ Public Class SyroZoTests
         Run("/posthttp", "http://127.0.0.1:" & S.Port & "/post", "post")
         Assert.Equal("POST:a=1&b=%E3%81%82", File.ReadAllText(mFile))
     End Sub
+
+    ' With the editor handle in field 7 syrozo stays while its viewer is open, and Timer1 runs a
+    ' command queued under that handle: the open viewer takes the new picture and drops the old file.
+    <Fact>
+    Public Sub QueuedShowImageGoesToTheOpenViewer()
+        Dim first As String = mFile & ".png", second As String = mSdf & ".png"
+        For Each f As String In {first, second}
+            Using b As New Drawing.Bitmap(3, 2)
+                b.Save(f, Drawing.Imaging.ImageFormat.Png)
+            End Using
+        Next
+        Dim before As String = Windows()
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(OutDir, "syrozo.exe") & """ /showimage,""http://127.0.0.1/1.png""," & first & ",,,,," & mHwnd)
+        psi.UseShellExecute = False
+        Using p As Process = Process.Start(psi)
+            Using k As RegistryKey = Registry.CurrentUser.CreateSubKey(TempKey)
+                k.SetValue(mHwnd, "/showimage,""http://127.0.0.1/2.png""," & second & ",,,,," & mHwnd)
+            End Using
+            Dim watch As Stopwatch = Stopwatch.StartNew()
+            Do While File.Exists(first) AndAlso watch.ElapsedMilliseconds < 30000
+                Threading.Thread.Sleep(200)
+            Loop
+            Assert.False(File.Exists(first))
+            Assert.False(p.HasExited)
+            ' Esc closes the viewer; with no window left syrozo ends, and the shown file goes.
+            For Each w As String In Windows().Split(ControlChars.Lf).Except(before.Split(ControlChars.Lf))
+                Process.Start("xdotool", "key --window " & w & " Escape").WaitForExit()
+            Next
+            Assert.True(p.WaitForExit(20000))
+        End Using
+        Assert.False(File.Exists(second))
+    End Sub
+
+    Private Shared Function Windows() As String
+        Dim psi As New ProcessStartInfo("xdotool", "search --onlyvisible --name .") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p As Process = Process.Start(psi)
+            Return p.StandardOutput.ReadToEnd().Trim()
+        End Using
+    End Function
 End Class

@@ -37,7 +37,11 @@ Public Class ImageViewWin
         InfoErrorLog("HNS:ImageViewWin:ImageViewWin_FormClosed")
 
         '「秀丸エディタ」にフォーカスを移す
-        SetForegroundWindow(HM_HWnd)
+        Try
+            SetForegroundWindow(HM_HWnd)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException Or TypeOf ex Is EntryPointNotFoundException
+            ' No user32: the editor's window cannot be raised from here.
+        End Try
 
     End Sub
 

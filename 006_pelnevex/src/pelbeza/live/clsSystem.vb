@@ -224,6 +224,12 @@ Namespace pelbeza.live
                             If LCase(p.MainWindowTitle) = LCase(SearchWord) Then
                                 Return p.MainWindowHandle
                             End If
+                            ' Mono gives no process a main window: this process's own windows are looked at.
+                            If p.MainWindowHandle = IntPtr.Zero AndAlso p.Id = System.Diagnostics.Process.GetCurrentProcess().Id Then
+                                For Each f As Form In Application.OpenForms
+                                    If f.Visible AndAlso LCase(f.Text) = LCase(SearchWord) Then Return f.Handle.ToInt32()
+                                Next
+                            End If
                         Case 3
                             ' GetClassName returns the number of characters copied, or 0 on
                             ' failure. The 256-character buffer is cut to that length, so a failed
