@@ -607,6 +607,8 @@ Continue_1:
             Case REGTOPKEY.HKEY_LOCAL_MACHINE
                 strKeyString = "HKEY_LOCAL_MACHINE\" & mstrSubKey
         End Select
+        ' Other top keys are not written.
+        If strKeyString = "" Then Return False
         ' CreateSubKey creates the key path if it is missing; SetValue picks the value kind from
         ' the type of NewValue. The key is closed at once, so that another process reads the new
         ' value (Mono's Registry.SetValue leaves its keys open and cached).
@@ -656,6 +658,8 @@ ErrHandler:
             Case REGTOPKEY.HKEY_LOCAL_MACHINE
                 strKeyString = "HKEY_LOCAL_MACHINE\" & mstrSubKey
         End Select
+        ' Other top keys are not read.
+        If strKeyString = "" Then Return False
 
         ' A missing key or value leaves tobject Nothing. The key is opened and closed here, so
         ' that a value another process wrote since is read (Mono's Registry.GetValue keeps its
