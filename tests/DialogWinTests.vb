@@ -40,13 +40,21 @@ Public Class DialogWinTests
         Return CType(f.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(f), T)
     End Function
 
-    ' Runs a dialog action, answering its modal windows: InputWin gets Text and OK, a message box Yes.
+    ' The code FTPPermissionWin offered.
+    Private Shared Offered As String
+
+    ' Runs a dialog action, answering its modal windows: InputWin and FTPPermissionWin get Text and
+    ' OK, a message box Yes.
     Private Shared Sub Drive(text As String, action As Action)
         Using t As New Timer With {.Interval = 200}
             AddHandler t.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                        If TypeOf f Is dalrelio.InputWin AndAlso f.Visible Then
                                            C(Of TextBox)(f, "FolderName").Text = text
+                                           C(Of Button)(f, "OkKey").PerformClick()
+                                       ElseIf TypeOf f Is dalrelio.FTPPermissionWin AndAlso f.Visible Then
+                                           Offered = C(Of TextBox)(f, "CodeText").Text
+                                           C(Of TextBox)(f, "CodeText").Text = text
                                            C(Of Button)(f, "OkKey").PerformClick()
                                        ElseIf f.GetType().Name.Contains("MessageBox") Then
                                            f.DialogResult = DialogResult.Yes
@@ -122,6 +130,22 @@ Public Class DialogWinTests
         C(Of Button)(w, "OKKey").PerformClick()
         Assert.Equal(0, CInt(G("pintFTPDWKeyCode")))
         Assert.Equal("ftp://127.0.0.1/dw/c.txt", CStr(G("pstrOpenURL")))
+    End Sub
+
+    ' SITE CHMOD through FTPPermissionWin, which offers the file's code from the listing.
+    <Fact>
+    Public Sub PermissionOfAFileIsChanged()
+        Dim file As String = Path.Combine(S.UserRoot, "perm.txt")
+        IO.File.WriteAllText(file, "p")
+        Process.Start("chmod", "644 " & file).WaitForExit()
+        Dim w = Open(0)
+        Pick(C(Of ListView)(w, "FileView"), "perm.txt")
+        Drive("640", Sub() Click(w, "FPM_ChangePermission"))
+        Assert.Equal("644", Offered)
+        Dim psi As New ProcessStartInfo("stat", "-c %a " & file) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p As Process = Process.Start(psi)
+            Assert.Equal("640", p.StandardOutput.ReadToEnd().Trim())
+        End Using
     End Sub
 
     ' Opening a name that is not on the server keeps the dialog open; Cancel gives no file.
