@@ -74,7 +74,7 @@ Public Class FavouritesTests
     End Sub
 
     <Fact>
-    Public Sub FolderOfUrlFilesIsReadAddedToAndMovedIn()
+    Public Sub FolderOfUrlFilesIsReadAddedToMovedInAndDeletedFrom()
         File.WriteAllText(Path.Combine(mDir, "Alpha.url"), "[InternetShortcut]" & vbCrLf & "URL=http://alpha.example/" & vbCrLf)
         Directory.CreateDirectory(Path.Combine(mDir, "Sub"))
         Dim tree As TreeView = Fav(0, "Beta.url", "[InternetShortcut]" & vbCrLf & "URL=http://beta.example/" & vbCrLf)
@@ -95,11 +95,23 @@ Public Class FavouritesTests
                                                             CType(Ctl(m, "OkKey"), Button).PerformClick()
                                                         End Sub)
                                     CType(Ctl(f, "MoveKey"), Button).PerformClick()
+                                    ' Then deletes Beta, answering OK to the question.
+                                    t.SelectedNode = t.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Beta")
+                                    Dim ask As New Timer With {.Interval = 200}
+                                    AddHandler ask.Tick, Sub()
+                                                             For Each m As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
+                                                                 ask.Stop() : m.DialogResult = DialogResult.OK
+                                                             Next
+                                                         End Sub
+                                    ask.Start()
+                                    CType(Ctl(f, "DeleteKey"), Button).PerformClick()
                                     f.Close()
                                 End Sub)
             Call_("MainCode", "MainKeyEvent", tree, CShort(Keys.Q), CShort(4))
             Assert.True(File.Exists(Path.Combine(mDir, "Sub", "Alpha.url")))
             Assert.False(File.Exists(Path.Combine(mDir, "Alpha.url")))
+            Assert.False(File.Exists(Path.Combine(mDir, "Beta.url")))
+            Assert.DoesNotContain("Beta", Texts(tree.Nodes))
         Finally
             Close()
         End Try
