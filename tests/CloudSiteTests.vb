@@ -15,6 +15,7 @@ Public Class CloudSiteTests
     Private Const FTPKey As String = "Software\Evdeza\DalreLio\FTP\"
     Private ReadOnly Mail As String = "cst-" & Guid.NewGuid().ToString("N") & "@example.invalid"
     Private WithEvents Answerer As New Timer With {.Interval = 200}
+    Private ReadOnly Messages As New List(Of String), Seen As New HashSet(Of Form)
 
     Public Sub New(dropbox As DropboxServer, graph As GraphStubServer)
         DB = dropbox : SD = graph
@@ -53,7 +54,11 @@ Public Class CloudSiteTests
         For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(w) w.Visible).ToList()
             Select Case f.GetType().Name
                 Case "MessageBoxForm"
+                    If Seen.Add(f) Then Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)))
                     f.DialogResult = DialogResult.Yes
+                Case "SDLinkWin"
+                    ' After this tick: the timer does not tick inside its own handler's message box.
+                    If Seen.Add(f) Then f.BeginInvoke(Sub() C(Of Button)(f, "OkKey").PerformClick())
                 Case "OAuthWin"
                     C(Of Button)(f, "CloseKey").PerformClick()
                 Case "OAuthManual"
@@ -99,6 +104,19 @@ Public Class CloudSiteTests
         File.Delete(local)
     End Function
 
+    ''' <summary>DialogWin as LoadDialog opens it at folder of site, connected, with file picked.</summary>
+    Private Function OpenDialog(site As String, folder As String, file As String) As dalrelio.DialogWin
+        CType(G("pclsTKFP"), TKFP.clsTKFP).Clear()
+        SetG("pstrOpenURL", folder) : SetG("pbolFTPDWLoginOpt", False) : SetG("pintFTPDWMode", 0)
+        SetG("pstrHostTitle", site) : SetG("pintAccessMode", 1) : SetG("pstrFTPDWFileName", "")
+        Dim w As New dalrelio.DialogWin()
+        SetG("pfrmDialogWin", w)
+        w.Show()
+        C(Of Button)(w, "ConnectKey").PerformClick()
+        C(Of ListView)(w, "FileView").Items.Cast(Of ListViewItem).First(Function(i) i.Text = file).Selected = True
+        Return w
+    End Function
+
     <Fact>
     Public Sub DropboxSiteSavesLoadsAndRestoresARevision()
         Const Url As String = "ftp://www.dropbox.com/cst/rev.txt"
@@ -107,15 +125,7 @@ Public Class CloudSiteTests
         Assert.Equal("second!", Load("cst-db", Url))
 
         ' DialogWin (LoadDialog) opened at the folder, the file picked, its revisions listed.
-        CType(G("pclsTKFP"), TKFP.clsTKFP).Clear()
-        SetG("pstrOpenURL", "ftp://www.dropbox.com/cst/") : SetG("pbolFTPDWLoginOpt", False) : SetG("pintFTPDWMode", 0)
-        SetG("pstrHostTitle", "cst-db") : SetG("pintAccessMode", 1) : SetG("pstrFTPDWFileName", "")
-        Using w As New dalrelio.DialogWin()
-            SetG("pfrmDialogWin", w)
-            w.Show()
-            C(Of Button)(w, "ConnectKey").PerformClick()
-            Dim files As ListView = C(Of ListView)(w, "FileView")
-            files.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "rev.txt").Selected = True
+        Using w As dalrelio.DialogWin = OpenDialog("cst-db", "ftp://www.dropbox.com/cst/", "rev.txt")
             w.GetType().GetMethod("FPM_ShowRevisions_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(w, {Nothing, EventArgs.Empty})
         End Using
         Assert.Equal("first", Load("cst-db", Url))
@@ -126,6 +136,19 @@ Public Class CloudSiteTests
         Assert.True(Save("cst-sd", "ftp://skydrive.live.com/cst/a.txt", "本文"))
         Assert.Equal("本文", File.ReadAllText(Path.Combine(SD.Drive, "cst", "a.txt")))
         Assert.Equal("本文", Load("cst-sd", "ftp://skydrive.live.com/cst/a.txt"))
+    End Sub
+
+    ' DialogWin's share link of a OneDrive file (SDLinkWin): made, and copied to the clipboard.
+    <Fact>
+    Public Sub OneDriveShareLinkFromTheOpenDialogIsCopied()
+        Assert.True(Save("cst-sd", "ftp://skydrive.live.com/cst/dl.txt", "linked"))
+        Using w As dalrelio.DialogWin = OpenDialog("cst-sd", "ftp://skydrive.live.com/cst/", "dl.txt")
+            C(Of ToolStripMenuItem)(w, "FPM_GetShareLink").PerformClick()
+        End Using
+        Assert.Contains("共有リンクを取得してクリップボードにコピーしました。", Messages)
+        Dim link As String = Clipboard.GetText()
+        Assert.StartsWith(SD.Url & "/s/", link)
+        Assert.Equal("linked", New WebClient().DownloadString(link))
     End Sub
 
     ' ShowSDLinkDlg's dialog, started right behind its trial check: the file picked and OK.
