@@ -16,6 +16,8 @@ Public Class CloudSiteTests
     Private ReadOnly Mail As String = "cst-" & Guid.NewGuid().ToString("N") & "@example.invalid"
     Private WithEvents Answerer As New Timer With {.Interval = 200}
     Private ReadOnly Messages As New List(Of String), Seen As New HashSet(Of Form)
+    ' The local file the file dialog is answered with.
+    Private Upload As String
 
     Public Sub New(dropbox As DropboxServer, graph As GraphStubServer)
         DB = dropbox : SD = graph
@@ -49,13 +51,21 @@ Public Class CloudSiteTests
     End Function
 
     ' Answers as a user: yes to questions, the sign-in code of the stand-in pasted into OAuthManual
-    ' (Graph: from the redirect; Dropbox: from the page), the older revision restored.
+    ' (Graph: from the redirect; Dropbox: from the page), the older revision restored, OK to a
+    ' share link, the upload file in a file dialog, "made" as a new folder's name.
     Private Sub Answer() Handles Answerer.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(w) w.Visible).ToList()
             Select Case f.GetType().Name
                 Case "MessageBoxForm"
                     If Seen.Add(f) Then Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)))
                     f.DialogResult = DialogResult.Yes
+                Case "DialogForm"
+                    If Seen.Add(f) Then AnswerFileDialog(f, Upload)
+                Case "InputWin"
+                    If Seen.Add(f) Then
+                        C(Of TextBox)(f, "FolderName").Text = "made"
+                        f.BeginInvoke(Sub() C(Of Button)(f, "OkKey").PerformClick())
+                    End If
                 Case "SDLinkWin"
                     ' After this tick: the timer does not tick inside its own handler's message box.
                     If Seen.Add(f) Then f.BeginInvoke(Sub() C(Of Button)(f, "OkKey").PerformClick())
@@ -151,12 +161,8 @@ Public Class CloudSiteTests
         Assert.Equal("linked", New WebClient().DownloadString(link))
     End Sub
 
-    ' ShowSDLinkDlg's dialog, started right behind its trial check: the file picked and OK.
-    <Fact>
-    Public Sub ShareLinkDialogOkWritesTheLinkFile()
-        Assert.True(Save("cst-sd", "ftp://skydrive.live.com/link.txt", "shared"))
-        Dim home As String = Path.Combine(Path.GetTempPath(), "cst-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(home)
+    ' ShowSDLinkDlg's dialog, started right behind its trial check, its tree's root open.
+    Private Function OpenShareDialog(home As String) As dalrelio.SDShareLinkDlgWin
         Registry.SetValue("HKEY_CURRENT_USER\Software\Evdeza\TuruKame\Config", "HomeDir", home)
         Registry.SetValue("HKEY_CURRENT_USER\Software\Evdeza\DalreLio\Config", "SDShareLinkSelectHost", "cst-sd")
         SetG("pbolSDShareLinkMode", True) : SetG("pstrSDShareLinkResult", "") : SetG("pstrOpenURL", "")
@@ -165,8 +171,17 @@ Public Class CloudSiteTests
         w.Show()
         C(Of Timer)(w, "STimer").Stop()
         w.GetType().GetMethod("StartDialog", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(w, Nothing)
+        C(Of TreeView)(w, "FileTree").Nodes(0).Expand()
+        Return w
+    End Function
+
+    ' The file picked and OK.
+    <Fact>
+    Public Sub ShareLinkDialogOkWritesTheLinkFile()
+        Assert.True(Save("cst-sd", "ftp://skydrive.live.com/link.txt", "shared"))
+        Dim home As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "cst-" & Guid.NewGuid().ToString("N"))).FullName
+        Dim w As dalrelio.SDShareLinkDlgWin = OpenShareDialog(home)
         Dim tree As TreeView = C(Of TreeView)(w, "FileTree")
-        tree.Nodes(0).Expand()
         tree.SelectedNode = tree.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "link.txt")
         C(Of Button)(w, "OkKey").PerformClick()
         SetG("pbolSDShareLinkMode", False)
@@ -174,5 +189,38 @@ Public Class CloudSiteTests
         Assert.StartsWith(SD.Url & "/s/", link)
         Assert.Equal(link, File.ReadAllText(Path.Combine(home, "sd_sharelink.txt")).Trim())
         Assert.Equal("shared", New WebClient().DownloadString(link))
+    End Sub
+
+    ' Its buttons: a local file uploaded into the root (the file dialog opens in the folder of the
+    ' last upload), a folder made there, the uploaded file deleted.
+    <Fact>
+    Public Sub ShareLinkDialogUploadsMakesAFolderAndDeletes()
+        Dim home As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "cst-" & Guid.NewGuid().ToString("N"))).FullName
+        Upload = Path.Combine(home, "up.txt")
+        File.WriteAllText(Upload, "uploaded")
+        Registry.SetValue("HKEY_CURRENT_USER\Software\Evdeza\DalreLio\Config", "SDShareLinkUploadFolder", home)
+        ' The upload runs once MainCls has started (MainCode.Main).
+        Registry.SetValue("HKEY_CURRENT_USER\Software\Evdeza\DalreLio\Config", "CheckRSSDLL", "False")
+        Dim main As New dalrelio.MainCls()
+        Dim w As dalrelio.SDShareLinkDlgWin = OpenShareDialog(home)
+        Try
+            Dim tree As TreeView = C(Of TreeView)(w, "FileTree")
+            tree.SelectedNode = tree.Nodes(0)
+            C(Of Button)(w, "UploadKey").PerformClick()
+            Assert.Equal("uploaded", File.ReadAllText(Path.Combine(SD.Drive, "up.txt")))
+            Assert.Equal("/up.txt", tree.SelectedNode.Name)
+
+            tree.SelectedNode = tree.Nodes(0)
+            C(Of Button)(w, "NewFolderKey").PerformClick()
+            Assert.True(Directory.Exists(Path.Combine(SD.Drive, "made")))
+
+            tree.SelectedNode = tree.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "up.txt")
+            C(Of Button)(w, "DeleteKey").PerformClick()
+            Assert.False(File.Exists(Path.Combine(SD.Drive, "up.txt")))
+            Assert.DoesNotContain("up.txt", tree.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        Finally
+            w.Close()
+            SetG("pbolSDShareLinkMode", False)
+        End Try
     End Sub
 End Class

@@ -767,7 +767,9 @@ FUPLOADEXIT:
                     e.Handled = True
             End Select
             ' Rerunning the selection handler brings OK and Delete in line with whatever node is
-            ' selected after the change.
+            ' selected after the change. Mono's TreeView selects none once the selected node is
+            ' removed, where Windows selects another: the parent is taken then.
+            If FileTree.SelectedNode Is Nothing Then FileTree.SelectedNode = tnParent
             If FileTree.Nodes.Count <> 0 Then
                 Call FileTree_AfterSelect(Me, New TreeViewEventArgs(FileTree.SelectedNode))
             End If

@@ -21,6 +21,8 @@ Public Class clsTKFP
     Private mstrCurrentFolder As String = ""
     Private mstrStartDir As String = "/"
     Private mbolListed As Boolean = False
+    ' Set by a successful Connect, cleared by Clear.
+    Private mbolOpened As Boolean = False
     Private marrFolders() As FTPItem = {}
     Private marrFiles() As FTPItem = {}
 
@@ -55,7 +57,7 @@ Public Class clsTKFP
         ServerType = 0 : DBProxyOpt = False : SDProxyOpt = False
         DebugLogFilename = "" : SocketLogFilename = ""
         mstrCurrentFolder = "" : mstrStartDir = "/" : mstrErrorMessage = ""
-        mbolListed = False
+        mbolListed = False : mbolOpened = False
     End Sub
 
     Public ReadOnly Property ErrorMessage As String
@@ -97,6 +99,7 @@ Public Class clsTKFP
             mobjFTP.Connect()
             mstrStartDir = mobjFTP.GetWorkingDirectory()
             If mstrCurrentFolder = "" Then mstrCurrentFolder = mstrStartDir
+            mbolOpened = True
             Return True
         Catch ex As Exception
             Close()
@@ -127,6 +130,7 @@ Public Class clsTKFP
         If Not mbolCloud Then Return Cloud(False)
         mstrStartDir = "/"
         If mstrCurrentFolder = "" Then mstrCurrentFolder = "/"
+        mbolOpened = True
         Return True
     End Function
 
@@ -370,6 +374,9 @@ Public Class clsTKFP
     Private Function CheckConnected() As Boolean
         mstrErrorMessage = ""
         If IsConnected Then Return True
+        ' Once connected, an operation after Close connects again: the share dialog lists the
+        ' folder after basFTP.PutFTPFile has closed the connection.
+        If mbolOpened AndAlso Connect() Then Return True
         Return Fail("Not connected to " & Domain & ".")
     End Function
 
