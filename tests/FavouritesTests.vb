@@ -47,6 +47,16 @@ Public Module Pane
                            End Sub
         t.Start()
     End Sub
+    ''' <summary>Answers the next message box with result.</summary>
+    Public Sub AnswerMessageBox(result As DialogResult)
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each m As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
+                                   t.Stop() : m.DialogResult = result
+                               Next
+                           End Sub
+        t.Start()
+    End Sub
     Public Function Ctl(f As Form, name As String) As Control
         Return f.Controls.Find(name, True)(0)
     End Function
@@ -97,13 +107,7 @@ Public Class FavouritesTests
                                     CType(Ctl(f, "MoveKey"), Button).PerformClick()
                                     ' Then deletes Beta, answering OK to the question.
                                     t.SelectedNode = t.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Beta")
-                                    Dim ask As New Timer With {.Interval = 200}
-                                    AddHandler ask.Tick, Sub()
-                                                             For Each m As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
-                                                                 ask.Stop() : m.DialogResult = DialogResult.OK
-                                                             Next
-                                                         End Sub
-                                    ask.Start()
+                                    AnswerMessageBox(DialogResult.OK)
                                     CType(Ctl(f, "DeleteKey"), Button).PerformClick()
                                     f.Close()
                                 End Sub)
@@ -153,7 +157,7 @@ Public Class FavouritesTests
     End Sub
 
     <Fact>
-    Public Sub HistoryKeepsTodayAndDropsDaysOverFourteen()
+    Public Sub HistoryKeepsTodayDropsDaysOverFourteenAndDeletesAPage()
         Dim key As String = "HKEY_CURRENT_USER\Software\Evdeza\DalreLio\HTTP\_History\"
         Dim old As String = Now.AddDays(-15).ToString("yyyyMMdd")
         Microsoft.Win32.Registry.SetValue(key & old, "http://old.example/", "1,Old")
@@ -165,6 +169,13 @@ Public Class FavouritesTests
             Assert.Equal("1,Today", Microsoft.Win32.Registry.GetValue(key & Now.ToString("yyyyMMdd"), url, ""))
             Dim day As TreeNode = tree.Nodes("H:" & Now.ToString("yyyyMMdd"))
             Assert.Contains("Today", Texts(day.Nodes))
+
+            ' Alt+X in the history view deletes the selected page, once the question is answered Yes.
+            tree.SelectedNode = day.Nodes(url)
+            AnswerMessageBox(DialogResult.Yes)
+            Call_("MainCode", "MainKeyEvent", tree, CShort(Keys.X), CShort(4))
+            Assert.Null(Microsoft.Win32.Registry.GetValue(key & Now.ToString("yyyyMMdd"), url, Nothing))
+            Assert.False(day.Nodes.ContainsKey(url))
         Finally
             Close()
         End Try
