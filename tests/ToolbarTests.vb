@@ -100,6 +100,27 @@ Public Class ToolbarTests
         End Try
     End Sub
 
+    ' Enter on a favourite of the side pane (a folder of .url files) sends the editor to its address.
+    <Fact>
+    Public Sub EnterOnAFavouriteSendsTheEditorToIt()
+        LoadToolbar()
+        Dim folder As String = TempDir()
+        IO.File.WriteAllText(IO.Path.Combine(folder, "Alpha.url"), "[InternetShortcut]" & vbCrLf & "URL=http://alpha.example/" & vbCrLf)
+        Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\Evdeza\DalreLio\HTTP\Fav", "FavPath", folder)
+        SetEnv("FavType", 0) : SetEnv("FavSubType", 0)
+        Dim tree As TreeView = Open(0)
+        Try
+            tree.SelectedNode = tree.Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "Alpha")
+            Call_("MainCode", "MainKeyEvent", tree, CShort(Keys.Enter), CShort(0))
+            Application.DoEvents()
+            Assert.Equal({4113}, Editor.Commands)
+            Assert.Equal("http://alpha.example/", Editor.Address)
+        Finally
+            Close()
+            Unload()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ToolbarKeyEventAnswersOnlyTheKeysThatAreOn()
         Dim mc As dalrelio.MainCls = LoadToolbar()
