@@ -38,18 +38,6 @@ Public Class CloudSiteTests
         Registry.CurrentUser.DeleteSubKeyTree("Software\Evdeza\TuruKame", False)
     End Sub
 
-    Private Shared Function G(name As String) As Object
-        Return MainCode.GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-    End Function
-
-    Private Shared Sub SetG(name As String, value As Object)
-        MainCode.GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, value)
-    End Sub
-
-    Private Shared Function C(Of T)(f As Object, name As String) As T
-        Return CType(f.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(f), T)
-    End Function
-
     ' Answers as a user: yes to questions, the sign-in code of the stand-in pasted into OAuthManual
     ' (Graph: from the redirect; Dropbox: from the page), the older revision restored, OK to a
     ' share link, the upload file in a file dialog, "made" as a new folder's name.

@@ -7,18 +7,9 @@ Imports System.Reflection
 Public Class DalrelioWindowsTests
     Implements IClassFixture(Of FtpServers)
     Private ReadOnly S As FtpServers
-    Private Shared ReadOnly MainCode As Type = GetType(dalrelio.MainCls).Assembly.GetType("dalrelio.MainCode")
 
     Public Sub New(servers As FtpServers)
         S = servers
-    End Sub
-
-    Private Shared Function G(name As String) As Object
-        Return MainCode.GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-    End Function
-
-    Private Shared Sub SetG(name As String, value As Object)
-        MainCode.GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, value)
     End Sub
 
     Private Shared Function TempFolder() As String

@@ -86,6 +86,11 @@ Public Module Desktop
         Return String.Join(vbLf, body).Trim()
     End Function
 
+    ''' <summary>A window's Friend control (or other property) by name.</summary>
+    Public Function C(Of T)(f As Object, name As String) As T
+        Return CType(f.GetType().GetProperty(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(f), T)
+    End Function
+
     ''' <summary>Answers Mono's file dialog f as a user: file typed into its file name box, then Save
     ''' or Open pressed. Returns the name the dialog offered.</summary>
     Public Function AnswerFileDialog(f As Form, file As String) As String

@@ -10,7 +10,6 @@ Imports Microsoft.Win32
 Public Class DialogWinTests
     Implements IClassFixture(Of FtpServers), IDisposable
     Private ReadOnly S As FtpServers
-    Private Shared ReadOnly MainCode As Type = GetType(dalrelio.MainCls).Assembly.GetType("dalrelio.MainCode")
     Private Const Site As String = "dwtest"
     Private Const SiteKey As String = "Software\Evdeza\DalreLio\FTP\" & Site
 
@@ -27,18 +26,6 @@ Public Class DialogWinTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Registry.CurrentUser.DeleteSubKeyTree(SiteKey, False)
     End Sub
-
-    Private Shared Function G(name As String) As Object
-        Return MainCode.GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-    End Function
-
-    Private Shared Sub SetG(name As String, value As Object)
-        MainCode.GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, value)
-    End Sub
-
-    Private Shared Function C(Of T)(f As Form, name As String) As T
-        Return CType(f.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(f), T)
-    End Function
 
     ' The code FTPPermissionWin offered.
     Private Shared Offered As String

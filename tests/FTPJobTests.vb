@@ -123,10 +123,6 @@ Public Class FTPJobTests
         Assert.False(File.Exists(Remote("c.txt")))
     End Sub
 
-    Private Shared Function C(Of T)(f As Form, name As String) As T
-        Return CType(f.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(f), T)
-    End Function
-
     ' Runs action while a timer answers its modal windows: FTPProWin gets the new site, the file
     ' dialog the file name, each message box Yes (its text goes to messages).
     Private Sub Drive(file As String, messages As List(Of String), action As Action)

@@ -17,10 +17,6 @@ Public Class ImageViewTests
         Directory.Delete(Dir, True)
     End Sub
 
-    Private Shared Function C(Of T)(f As Form, name As String) As T
-        Return CType(f.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(f), T)
-    End Function
-
     ' A mouse click on a toolbar button as the toolbar takes it (Mono's PerformClick raises no ItemClicked).
     Private Shared Sub Click(w As Form, button As String)
         Dim bar As ToolStrip = C(Of ToolStrip)(w, "ToolBar")

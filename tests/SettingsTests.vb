@@ -9,10 +9,6 @@ Friend Module SetupWindows
     Friend ReadOnly MainCode As Type = GetType(dalrelio.MainCls).Assembly.GetType("dalrelio.MainCode")
     Friend Const CONF As String = "HKEY_CURRENT_USER\Software\Evdeza\DalreLio\Config"
 
-    Friend Function C(Of T)(f As Form, name As String) As T
-        Return CType(f.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(f), T)
-    End Function
-
     Friend Function Field(o As Object, name As String) As Object
         Return o.GetType().GetField(name).GetValue(o)
     End Function

@@ -8,10 +8,6 @@ Imports System.Reflection
 Public Class ToolbarTests
     Private Shared ReadOnly MainCode As Type = GetType(dalrelio.MainCls).Assembly.GetType("dalrelio.MainCode")
 
-    Private Shared Function G(name As String) As Object
-        Return MainCode.GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-    End Function
-
     Private Class EditorStandIn
         Inherits Form
         Public ReadOnly Commands As New List(Of Integer)
