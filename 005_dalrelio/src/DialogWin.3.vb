@@ -660,20 +660,27 @@ Partial Public Class DialogWin
         End If
     End Sub
 
+    ' Shows InputWin in pintIWInputMode, which does the server work itself; False when it was
+    ' cancelled, or when the server refused (its reason shown).
+    Private Function RunInputWin() As Boolean
+        pintIWKeyCode = 0
+        pfrmInputWin = Nothing
+        pfrmInputWin = New InputWin
+        pfrmInputWin.ShowDialog()
+        If pintIWKeyCode = 0 Then Return False
+        If pbolIWReturnCode = False Then
+            MsgBox(pclsTKFP.ErrorMessage, MsgBoxStyle.Critical, pstrMyName)
+            Return False
+        End If
+        Return True
+    End Function
+
     Private Sub DPM_MakeNewFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DPM_MakeNewFolder.Click
         If pclsTKFP.IsConnected = False Then Exit Sub
         Call SetTreeFolder()
         pintIWInputMode = 2001
         pstrIWCFolder = pclsTKFP.CurrentFolder
-        pintIWKeyCode = 0
-        pfrmInputWin = Nothing
-        pfrmInputWin = New InputWin
-        pfrmInputWin.ShowDialog()
-        If pintIWKeyCode = 0 Then Exit Sub
-        If pbolIWReturnCode = False Then
-            MsgBox(pclsTKFP.ErrorMessage, MsgBoxStyle.Critical, pstrMyName)
-            Exit Sub
-        End If
+        If RunInputWin() = False Then Exit Sub
         Call ReloadFolders(pstrIWCFolder, pstrIWInputString & "/")
         Call RefreshInfoPanel()
     End Sub
@@ -705,15 +712,7 @@ Partial Public Class DialogWin
         pintIWInputMode = 2005
         pstrIWCFolder = strParent
         pstrIWInputString = strName
-        pintIWKeyCode = 0
-        pfrmInputWin = Nothing
-        pfrmInputWin = New InputWin
-        pfrmInputWin.ShowDialog()
-        If pintIWKeyCode = 0 Then Exit Sub
-        If pbolIWReturnCode = False Then
-            MsgBox(pclsTKFP.ErrorMessage, MsgBoxStyle.Critical, pstrMyName)
-            Exit Sub
-        End If
+        If RunInputWin() = False Then Exit Sub
         Call ReloadFolders(strParent, pstrIWInputString & "/")
         Call RefreshInfoPanel()
     End Sub
@@ -745,15 +744,7 @@ Partial Public Class DialogWin
         pintIWInputMode = 2007
         pstrIWCFolder = pclsTKFP.CurrentFolder
         pstrIWInputString = FileView.Items(intIdx).Text
-        pintIWKeyCode = 0
-        pfrmInputWin = Nothing
-        pfrmInputWin = New InputWin
-        pfrmInputWin.ShowDialog()
-        If pintIWKeyCode = 0 Then Exit Sub
-        If pbolIWReturnCode = False Then
-            MsgBox(pclsTKFP.ErrorMessage, MsgBoxStyle.Critical, pstrMyName)
-            Exit Sub
-        End If
+        If RunInputWin() = False Then Exit Sub
         Call basFTP.DeleteCache(pclsTKFP.Title, pclsTKFP.CurrentFolder)
         Call ShowRefWin(FTPRefWin.REFMODE.FLRF)
         Dim itmX As ListViewItem = FileView.Items(pstrIWInputString)
