@@ -23,7 +23,7 @@ Public Class FavEditWin
         mlngHMWindowMode = pclsHM.SetDialogShowMode(HM_HWnd, Me.Handle, True)
         pintTopWindowHwnd = Me.Handle
 
-        SetImage()
+        SetFavImage(FAVImage)
         mstrCloseIcon = FAVImage.Images.Keys(0)
         mstrOpenIcon = FAVImage.Images.Keys(1)
         mstrHTMLIcon = FAVImage.Images.Keys(2)
@@ -85,21 +85,6 @@ Public Class FavEditWin
     Private Function IsFolderType() As Boolean
         Return EnvValue.FavType = FAVTYPE.HMNET OrElse (EnvValue.FavType = FAVTYPE.AUTO AndAlso EnvValue.FavSubType = 0)
     End Function
-
-    Private Sub SetImage()
-        Dim objIcon As Icon = Nothing
-        Dim strFileName As String = ""
-
-        objIcon = pclsSYS.GetIcon(pstrMyPath & "\", clsSystem.SHGFI.SHGFI_ICON Or clsSystem.SHGFI.SHGFI_SMALLICON)
-        AddImage(FAVImage, "ICON:" & objIcon.Handle.ToString, objIcon)
-        objIcon = pclsSYS.GetIcon(pstrMyPath & "\", clsSystem.SHGFI.SHGFI_ICON Or clsSystem.SHGFI.SHGFI_SMALLICON Or clsSystem.SHGFI.SHGFI_OPENICON)
-        AddImage(FAVImage, "ICON:" & objIcon.Handle.ToString, objIcon)
-        strFileName = pstrTempDir & "\temp.html"
-        pclsFS.TextFileWrite(strFileName, "<html>tempfile</html>", False, clsFileSystem.FILEENCODETYPE.SHIFTJIS)
-        objIcon = pclsSYS.GetIcon(strFileName, clsSystem.SHGFI.SHGFI_ICON Or clsSystem.SHGFI.SHGFI_SMALLICON)
-        AddImage(FAVImage, "ICON:HTML", objIcon)
-        AddImage(FAVImage, "ICON:RSS", My.Resources.ico101.ToBitmap)
-    End Sub
 
     Private Sub FavTree_BeforeExpand(sender As Object, e As TreeViewCancelEventArgs) Handles FavTree.BeforeExpand
         If e.Node.Nodes.Count = 0 OrElse e.Node.FirstNode.Text <> "(なし)" Then Exit Sub

@@ -12,7 +12,7 @@ Public Class FavWin
             pclsCONTROL.SIZEPARAM = Me.ScaleLabel.Width / 60
         End If
 
-        SetImage()
+        SetFavImage(FAVImage)
         FavTree.ImageList = FAVImage
         DTree.ImageList = FAVImage
 
@@ -30,27 +30,6 @@ Public Class FavWin
         SetFavWinViewMode()
         pbolFavWinLoadFlg = False
 
-    End Sub
-
-    ''' <summary>
-    ''' The same images, in the same order, as FavAddWin and FavMoveWin: closed folder, open
-    ''' folder, "ICON:HTML", "ICON:RSS".
-    ''' </summary>
-    Private Sub SetImage()
-        Dim aIcon As System.Drawing.Icon = Nothing
-        Dim strDummyFilePath As String = ""
-
-        aIcon = pclsSYS.GetIcon(pstrMyPath & "\", clsSystem.SHGFI.SHGFI_ICON Or clsSystem.SHGFI.SHGFI_SMALLICON)
-        AddImage(FAVImage, "ICON:" & aIcon.Handle.ToString, aIcon)
-        aIcon = pclsSYS.GetIcon(pstrMyPath & "\", clsSystem.SHGFI.SHGFI_ICON Or clsSystem.SHGFI.SHGFI_OPENICON Or clsSystem.SHGFI.SHGFI_SMALLICON)
-        AddImage(FAVImage, "ICON:" & aIcon.Handle.ToString, aIcon)
-
-        strDummyFilePath = pstrTempDir & "\temp.html"
-        pclsFS.TextFileWrite(strDummyFilePath, "<html>tempfile</html>", False, clsFileSystem.FILEENCODETYPE.SHIFTJIS)
-        aIcon = pclsSYS.GetIcon(strDummyFilePath, clsSystem.SHGFI.SHGFI_ICON Or clsSystem.SHGFI.SHGFI_SMALLICON)
-        AddImage(FAVImage, "ICON:HTML", aIcon)
-
-        AddImage(FAVImage, "ICON:RSS", My.Resources.ico101.ToBitmap)
     End Sub
 
     Private Sub FavWin_Resize(sender As Object, e As EventArgs) Handles Me.Resize

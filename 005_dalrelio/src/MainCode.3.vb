@@ -20,6 +20,27 @@ Partial Module MainCode
         AddImage = True
     End Function
 
+    ''' <summary>
+    ''' The side pane's and FavEditWin's tree images, the same, in the same order, as FavAddWin and
+    ''' FavMoveWin: closed folder, open folder, "ICON:HTML", "ICON:RSS".
+    ''' </summary>
+    Public Sub SetFavImage(ImageControl As ImageList)
+        Dim aIcon As System.Drawing.Icon = Nothing
+        Dim strDummyFilePath As String = ""
+
+        aIcon = pclsSYS.GetIcon(pstrMyPath & "\", clsSystem.SHGFI.SHGFI_ICON Or clsSystem.SHGFI.SHGFI_SMALLICON)
+        AddImage(ImageControl, "ICON:" & aIcon.Handle.ToString, aIcon)
+        aIcon = pclsSYS.GetIcon(pstrMyPath & "\", clsSystem.SHGFI.SHGFI_ICON Or clsSystem.SHGFI.SHGFI_OPENICON Or clsSystem.SHGFI.SHGFI_SMALLICON)
+        AddImage(ImageControl, "ICON:" & aIcon.Handle.ToString, aIcon)
+
+        strDummyFilePath = pstrTempDir & "\temp.html"
+        pclsFS.TextFileWrite(strDummyFilePath, "<html>tempfile</html>", False, clsFileSystem.FILEENCODETYPE.SHIFTJIS)
+        aIcon = pclsSYS.GetIcon(strDummyFilePath, clsSystem.SHGFI.SHGFI_ICON Or clsSystem.SHGFI.SHGFI_SMALLICON)
+        AddImage(ImageControl, "ICON:HTML", aIcon)
+
+        AddImage(ImageControl, "ICON:RSS", My.Resources.ico101.ToBitmap)
+    End Sub
+
     '
     '   機能    お気に入り及び環境設定ツリーのBackColor及びForeColor設定
     '
