@@ -86,6 +86,26 @@ Public Module Desktop
         Return String.Join(vbLf, body).Trim()
     End Function
 
+    ''' <summary>A port of 127.0.0.1 that nothing listens on.</summary>
+    Public Function FreePort() As Integer
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start() : FreePort = CType(l.LocalEndpoint, Net.IPEndPoint).Port : l.Stop()
+    End Function
+
+    ''' <summary>Waits up to 10 seconds for server, started on port of 127.0.0.1, to take connections.</summary>
+    Public Sub WaitForPort(port As Integer, server As String)
+        For i As Integer = 1 To 100
+            Try
+                Using c As New Net.Sockets.TcpClient("127.0.0.1", port)
+                    Return
+                End Using
+            Catch ex As Net.Sockets.SocketException
+                Thread.Sleep(100)
+            End Try
+        Next
+        Throw New Exception(server & " did not start on port " & port)
+    End Sub
+
     ''' <summary>A window's Friend control (or other property) by name.</summary>
     Public Function C(Of T)(f As Object, name As String) As T
         Return CType(f.GetType().GetProperty(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(f), T)

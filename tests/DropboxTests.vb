@@ -13,23 +13,13 @@ Public Class DropboxServer
     Private ReadOnly Proc As Process
 
     Public Sub New()
-        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        l.Start() : Dim port As Integer = CType(l.LocalEndpoint, Net.IPEndPoint).Port : l.Stop()
+        Dim port As Integer = FreePort()
         Proc = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(OutDir, "DropboxStub.exe") & """ " & port & " """ & Data & """ " & Email) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Proc.BeginOutputReadLine()
         For Each h As String In Hosts
             Microsoft.Win32.Registry.SetValue(ConfKey, h, "http://127.0.0.1:" & port)
         Next
-        For i As Integer = 1 To 100
-            Try
-                Using c As New Net.Sockets.TcpClient("127.0.0.1", port)
-                    Return
-                End Using
-            Catch ex As Net.Sockets.SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
-        Throw New Exception("DropboxStub did not start on port " & port)
+        WaitForPort(port, "DropboxStub")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

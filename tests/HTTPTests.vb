@@ -9,11 +9,6 @@ Public Class PageServer
     Public ReadOnly Port As Integer = FreePort()
     Private ReadOnly mListener As New HttpListener()
 
-    Public Shared Function FreePort() As Integer
-        Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        l.Start() : FreePort = CType(l.LocalEndpoint, IPEndPoint).Port : l.Stop()
-    End Function
-
     Public Sub New()
         mListener.Prefixes.Add("http://127.0.0.1:" & Port & "/")
         mListener.Start()
@@ -92,7 +87,7 @@ Public Class HTTPTests
 
     <Fact>
     Public Sub RefusedConnectionGivesErrorPage()
-        Dim url As String = "http://127.0.0.1:" & PageServer.FreePort() & "/page"
+        Dim url As String = "http://127.0.0.1:" & FreePort() & "/page"
         Dim h As dalrelio.clsHTTP = Fetch(url)
         Assert.Equal(url, mResult)
         Assert.Contains(url, File.ReadAllText(mFile))

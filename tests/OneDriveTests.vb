@@ -11,21 +11,12 @@ Public Class GraphStubServer
     Private Const SettingsKey As String = "Software\Evdeza\PelneVex"
 
     Public Sub New()
-        Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        l.Start() : Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port : l.Stop()
+        Dim port As Integer = FreePort()
         Url = "http://127.0.0.1:" & port
         Drive = Path.Combine(Path.GetTempPath(), "h20-" & Guid.NewGuid().ToString("N"))
         mProc = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(OutDir, "GraphStub.exe") & """ " & port & " """ & Drive & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
         mProc.BeginOutputReadLine()
-        For i As Integer = 1 To 100
-            Try
-                Using c As New Sockets.TcpClient("127.0.0.1", port)
-                End Using
-                Exit For
-            Catch ex As Sockets.SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
+        WaitForPort(port, "GraphStub")
         Using k As RegistryKey = Registry.CurrentUser.CreateSubKey(SettingsKey)
             k.SetValue("LiveAPIURL", Url & "/v1.0/")
             k.SetValue("OAuthURL", Url & "/common/oauth2/v2.0/")

@@ -56,7 +56,7 @@ Public Class SyroZoTests
 
     <Fact>
     Public Sub RefusedURLWritesErrorPage()
-        Dim url As String = "http://127.0.0.1:" & PageServer.FreePort() & "/page"
+        Dim url As String = "http://127.0.0.1:" & FreePort() & "/page"
         Dim result As String() = Run("/gethttp", url, "0")
         Assert.Contains("<A HREF=""" & url & """>", File.ReadAllText(mFile))
         Assert.Equal({url, "text/html", "-1"}, {result(0), result(1), result(3)})

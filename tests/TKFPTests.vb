@@ -15,8 +15,7 @@ Public Class FtpServers
     Private Function Start(ByRef Port As Integer, Login As String) As String
         Dim root As String = Path.Combine(Path.GetTempPath(), "tkfp-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(root)
-        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        l.Start() : Port = CType(l.LocalEndpoint, Net.IPEndPoint).Port : l.Stop()
+        Port = FreePort()
         ' Debian's python3 holds python3-pyftpdlib; a python3 earlier on PATH may not.
         Dim py As String = If(File.Exists("/usr/bin/python3"), "/usr/bin/python3", "python3")
         Dim psi As New ProcessStartInfo(py, "-m pyftpdlib -i 127.0.0.1 -p " & Port & " -w -d " & root & Login) With {
@@ -24,16 +23,8 @@ Public Class FtpServers
         Dim p As Process = Process.Start(psi)
         p.BeginErrorReadLine() : p.BeginOutputReadLine()
         mProcs.Add(p)
-        For i As Integer = 1 To 100
-            Try
-                Using c As New Net.Sockets.TcpClient("127.0.0.1", Port)
-                    Return root
-                End Using
-            Catch ex As Net.Sockets.SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
-        Throw New Exception("pyftpdlib did not start on port " & Port)
+        WaitForPort(Port, "pyftpdlib")
+        Return root
     End Function
 
     Public Function Engine(Optional Password As String = "tkpass") As TKFP.clsTKFP
