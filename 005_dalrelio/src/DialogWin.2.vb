@@ -246,35 +246,7 @@ Partial Public Class DialogWin
 
         Me.Text = mstrBaseCaption
 
-        Dim aryEntryList() As String = Nothing
-        pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
-        pclsREG.SubKey = "Software\Evdeza\DalreLio\FTP"
-        aryEntryList = pclsREG.GetKeyNames
-        ' Names starting with "_" are not listed. The first Nothing or empty name ends the list.
-        If aryEntryList.Length > 0 Then
-            For intData = 0 To aryEntryList.Length - 1
-                If aryEntryList(intData) Is Nothing Then Exit For
-                If aryEntryList(intData) = "" Then Exit For
-                If "_" <> Mid(aryEntryList(intData), 1, 1) Then
-                    SList.Items.Add(aryEntryList(intData))
-                End If
-            Next
-        End If
-
-        ' Slots follow SList indexes. The array has one more slot than there are items.
-        ReDim marrstrFTPServerList(Me.SList.Items.Count)
-        pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
-        For intData = 0 To Me.SList.Items.Count - 1
-            pclsREG.SubKey = "Software\Evdeza\DalreLio\FTP\" & Me.SList.Items(intData).ToString
-            Call pclsREG.GetValue("HostAddress", "", strBuff)
-            ' An entry without HostAddress gets its own name as the host, and that value is
-            ' written back to the registry.
-            If strBuff = "" Then
-                strBuff = Me.SList.Items(intData).ToString
-                pclsREG.SetValue("HostAddress", strBuff)
-            End If
-            Me.marrstrFTPServerList(intData) = strBuff
-        Next
+        Call LoadServerList()
 
         ' pstrHostTitle takes precedence over the saved FTPLastDomain. The match is
         ' case-insensitive. If nothing matches, the first server is selected.
@@ -379,6 +351,41 @@ L0:
 
         MsgBox("予期しないエラーが発生しました。" & vbCrLf & vbCrLf &
              strBuff, MsgBoxStyle.Critical, pstrMyName)
+    End Sub
+
+    ' Lists the registered servers in SList and their hosts in marrstrFTPServerList.
+    Private Sub LoadServerList()
+        Dim strBuff As String = ""
+        Dim intData As Integer = 0
+        Dim aryEntryList() As String = Nothing
+        pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
+        pclsREG.SubKey = "Software\Evdeza\DalreLio\FTP"
+        aryEntryList = pclsREG.GetKeyNames
+        ' Names starting with "_" are not listed. The first Nothing or empty name ends the list.
+        If aryEntryList.Length > 0 Then
+            For intData = 0 To aryEntryList.Length - 1
+                If aryEntryList(intData) Is Nothing Then Exit For
+                If aryEntryList(intData) = "" Then Exit For
+                If "_" <> Mid(aryEntryList(intData), 1, 1) Then
+                    SList.Items.Add(aryEntryList(intData))
+                End If
+            Next
+        End If
+
+        ' Slots follow SList indexes. The array has one more slot than there are items.
+        ReDim marrstrFTPServerList(Me.SList.Items.Count)
+        pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
+        For intData = 0 To Me.SList.Items.Count - 1
+            pclsREG.SubKey = "Software\Evdeza\DalreLio\FTP\" & Me.SList.Items(intData).ToString
+            Call pclsREG.GetValue("HostAddress", "", strBuff)
+            ' An entry without HostAddress gets its own name as the host, and that value is
+            ' written back to the registry.
+            If strBuff = "" Then
+                strBuff = Me.SList.Items(intData).ToString
+                pclsREG.SetValue("HostAddress", strBuff)
+            End If
+            Me.marrstrFTPServerList(intData) = strBuff
+        Next
     End Sub
 
     ''' <summary>

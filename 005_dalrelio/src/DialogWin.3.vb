@@ -622,7 +622,6 @@ Partial Public Class DialogWin
     ''' </summary>
     Private Sub ShowProKey_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShowProKey.Click
         Dim strBack As String = SList.Text
-        Dim strBuff As String = ""
         Dim bolBackMode As Boolean = pbolFTPClientMode
 
         pstrFSWTitle = ""
@@ -635,21 +634,8 @@ Partial Public Class DialogWin
         If pstrFSWTitle <> "" Then strBack = pstrFSWTitle
 
         SList.Items.Clear()
-        pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
-        pclsREG.SubKey = "Software\Evdeza\DalreLio\FTP"
-        For Each strName As String In pclsREG.GetKeyNames
-            If strName Is Nothing OrElse strName = "" Then Exit For
-            If "_" <> Mid(strName, 1, 1) Then SList.Items.Add(strName)
-        Next
-        ReDim marrstrFTPServerList(SList.Items.Count)
+        Call LoadServerList()
         For ii As Integer = 0 To SList.Items.Count - 1
-            pclsREG.SubKey = "Software\Evdeza\DalreLio\FTP\" & SList.Items(ii).ToString
-            Call pclsREG.GetValue("HostAddress", "", strBuff)
-            If strBuff = "" Then
-                strBuff = SList.Items(ii).ToString
-                pclsREG.SetValue("HostAddress", strBuff)
-            End If
-            marrstrFTPServerList(ii) = strBuff
             If LCase(SList.Items(ii).ToString) = LCase(strBack) Then SList.SelectedIndex = ii
         Next
         If SList.SelectedIndex = -1 AndAlso SList.Items.Count <> 0 Then SList.SelectedIndex = 0
