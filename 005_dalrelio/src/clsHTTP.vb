@@ -82,43 +82,34 @@ Public Class clsHTTP
         Catch ex As Exception
             ' A failed start leaves intPID 0; a syrozo.exe that already ended is judged by its answer.
         End Try
-        If intPID <= 0 Then
-            strBuf = DestroyCode(strKey, 4, SaveFileName)
-            pstrHMSKey = ""
-            Return strBuf
-        End If
+        ' pstrHMSKey names the running request for BreakLoadFile until syrozo.exe has answered.
+        Try
+            If intPID <= 0 Then Return DestroyCode(strKey, 4, SaveFileName)
 
-        Do
-            strBuf = ""
-            pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
-            pclsREG.SubKey = "Software\Evdeza\DalreLio\Temp"
-            pclsREG.GetValue(strKey, "", strBuf)
-            If strBuf = "END" Or strBuf = "CUT" Then
-                ' BreakLoadFile wrote END (syrozo answers it with CUT): DESTROY acknowledges it.
-                DestroyCode(strKey, 0, SaveFileName)
-                pstrHMSKey = ""
-                Return "END"
-            End If
-            If strBuf <> "" And strBuf <> "DESTROY" Then Exit Do
-            If IsCancelAction(intCode) Then
-                strBuf = DestroyCode(strKey, intCode, SaveFileName)
-                pstrHMSKey = ""
-                Return strBuf
-            End If
-            ' syrozo.exe has ended without an answer: a second for it to arrive, then a timeout.
-            If prcSyroZo Is Nothing OrElse prcSyroZo.HasExited Then
-                intWait = intWait + 1
-                If intWait > 100 Then
-                    strBuf = DestroyCode(strKey, 3, SaveFileName)
-                    pstrHMSKey = ""
-                    Return strBuf
+            Do
+                strBuf = ""
+                pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
+                pclsREG.SubKey = "Software\Evdeza\DalreLio\Temp"
+                pclsREG.GetValue(strKey, "", strBuf)
+                If strBuf = "END" Or strBuf = "CUT" Then
+                    ' BreakLoadFile wrote END (syrozo answers it with CUT): DESTROY acknowledges it.
+                    DestroyCode(strKey, 0, SaveFileName)
+                    Return "END"
                 End If
-            End If
-            System.Threading.Thread.Sleep(10)
-        Loop
+                If strBuf <> "" And strBuf <> "DESTROY" Then Exit Do
+                If IsCancelAction(intCode) Then Return DestroyCode(strKey, intCode, SaveFileName)
+                ' syrozo.exe has ended without an answer: a second for it to arrive, then a timeout.
+                If prcSyroZo Is Nothing OrElse prcSyroZo.HasExited Then
+                    intWait = intWait + 1
+                    If intWait > 100 Then Return DestroyCode(strKey, 3, SaveFileName)
+                End If
+                System.Threading.Thread.Sleep(10)
+            Loop
+        Finally
+            pstrHMSKey = ""
+        End Try
 
         pclsREG.DeleteKey(strKey)
-        pstrHMSKey = ""
         strVal = Split(strBuf, ",")
         strBuf = ConvMacro(strVal(0), Chr(1), ",")
         ContentType = strVal(1)
