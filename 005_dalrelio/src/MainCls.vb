@@ -72,12 +72,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         pintHMMHandle = HMMHandle
 
         ' A caller window without a parent keeps the dialog off the taskbar.
-        Try
-            If GetParent(pintHMMHandle) = 0 Then bolShowInTaskBar = True
-        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
-            ' No user32: the caller's window is taken as a top-level window, which has no parent.
-            bolShowInTaskBar = True
-        End Try
+        If GetParent(pintHMMHandle) = 0 Then bolShowInTaskBar = True
 
         pbolSDShareLinkMode = True
         pstrSDShareLinkResult = ""
@@ -1943,12 +1938,7 @@ FTPDIALOGEXIT:
             Exit Function
         End If
         '   2010/06/27
-        Try
-            HM_HWnd = GetParent(ParentHwnd)
-        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
-            ' No user32: the caller's window is taken as a top-level window, which has no parent.
-            HM_HWnd = 0
-        End Try
+        HM_HWnd = GetParent(ParentHwnd)
         ' HM_HWnd is the parent of the caller and HM_PWnd the caller itself. Both are compared
         ' below.
         HM_PWnd = ParentHwnd
@@ -2265,13 +2255,7 @@ FTPDIALOGEXIT:
         Call InfoErrorLog("MC:LT(" & ParentHwnd & ", " & Align & ", " & Size & ", " & ToolbarType & ")")
 
         ' HM_HWnd is the parent of the window the host passes in.
-        Try
-            HM_HWnd = GetParent(ParentHwnd)
-        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
-            ' Without user32: the parent control of a window of this process, else none.
-            Dim ctlHost As Control = Control.FromHandle(New IntPtr(ParentHwnd))
-            HM_HWnd = If(ctlHost Is Nothing OrElse ctlHost.Parent Is Nothing, 0, ctlHost.Parent.Handle.ToInt32)
-        End Try
+        HM_HWnd = GetParent(ParentHwnd)
 
         Call InfoErrorLog("LoadToolbar ParentHwnd=" & ParentHwnd & ", HidemaruHwnd=" & HM_HWnd & ", pbolCheckMain=" & pbolCheckMain)
 

@@ -25,7 +25,17 @@ Partial Module MainCode
     ''' <param name="hwnd"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Declare Function GetParent Lib "user32" (ByVal hwnd As Integer) As Integer
+    Public Declare Function GetParentAPI Lib "user32" Alias "GetParent" (ByVal hwnd As Integer) As Integer
+    ' Without user32: the parent control of a window of this process; any other window counts as
+    ' a top-level window, which has no parent.
+    Public Function GetParent(ByVal hwnd As Integer) As Integer
+        Try
+            Return GetParentAPI(hwnd)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            Dim ctlHost As Control = Control.FromHandle(New IntPtr(hwnd))
+            Return If(ctlHost Is Nothing OrElse ctlHost.Parent Is Nothing, 0, ctlHost.Parent.Handle.ToInt32)
+        End Try
+    End Function
 
     ''' <summary>
     ''' ウインドウ操作関数

@@ -179,13 +179,7 @@ Public Class RSSInfoWin
 
                 pbolRSSLoad = True
                 If (HM_HWnd = 0) Then
-                    Try
-                        HM_HWnd = GetParent(HMT_HWnd)
-                    Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
-                        ' Without user32: the parent control of a window of this process, else none.
-                        Dim ctlHost As Control = Control.FromHandle(New IntPtr(HMT_HWnd))
-                        HM_HWnd = If(ctlHost Is Nothing OrElse ctlHost.Parent Is Nothing, 0, ctlHost.Parent.Handle.ToInt32)
-                    End Try
+                    HM_HWnd = GetParent(HMT_HWnd)
                 End If
                 strUrl = objMainCls.LoadFile(HM_HWnd, strUrl, strTempFileName)
                 RBar.Value = RBar.Value + 1

@@ -426,12 +426,7 @@ FUPLOADEXIT:
         End With
 
         'メイン画面の情報をロード
-        Try
-            hwnd = GetParent(pintHMMHandle)
-        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
-            ' No user32: the caller's window is taken as a top-level window, which has no parent.
-            hwnd = 0
-        End Try
+        hwnd = GetParent(pintHMMHandle)
         If hwnd = 0 Then hwnd = pintHMMHandle
         If "SyroZo" = pclsCONTROL.GetWindowTitle(CType(hwnd, Object)) Then
             With System.Windows.Forms.Screen.PrimaryScreen.WorkingArea
