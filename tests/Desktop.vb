@@ -22,7 +22,7 @@ Public Module Desktop
         Return Path.Combine(folder, "out")
     End Function
 
-    Private Function RunTool(name As String, args As String) As String
+    Public Function RunTool(name As String, args As String) As String
         Dim psi As New ProcessStartInfo(name, args) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using p As Process = Process.Start(psi)
             Dim text As String = p.StandardOutput.ReadToEnd()

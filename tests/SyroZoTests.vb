@@ -80,7 +80,7 @@ Public Class SyroZoTests
                 b.Save(f, Drawing.Imaging.ImageFormat.Png)
             End Using
         Next
-        Dim before As String = Windows()
+        Dim before As String = RunTool("xdotool", "search --onlyvisible --name .")
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(OutDir, "syrozo.exe") & """ /showimage,""http://127.0.0.1/1.png""," & first & ",,,,," & mHwnd)
         psi.UseShellExecute = False
         Using p As Process = Process.Start(psi)
@@ -94,18 +94,11 @@ Public Class SyroZoTests
             Assert.False(File.Exists(first))
             Assert.False(p.HasExited)
             ' Esc closes the viewer; with no window left syrozo ends, and the shown file goes.
-            For Each w As String In Windows().Split(ControlChars.Lf).Except(before.Split(ControlChars.Lf))
-                Process.Start("xdotool", "key --window " & w & " Escape").WaitForExit()
+            For Each w As String In RunTool("xdotool", "search --onlyvisible --name .").Split(ControlChars.Lf).Except(before.Split(ControlChars.Lf))
+                RunTool("xdotool", "key --window " & w & " Escape")
             Next
             Assert.True(p.WaitForExit(20000))
         End Using
         Assert.False(File.Exists(second))
     End Sub
-
-    Private Shared Function Windows() As String
-        Dim psi As New ProcessStartInfo("xdotool", "search --onlyvisible --name .") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using p As Process = Process.Start(psi)
-            Return p.StandardOutput.ReadToEnd().Trim()
-        End Using
-    End Function
 End Class
