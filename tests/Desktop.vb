@@ -86,6 +86,28 @@ Public Module Desktop
         Return String.Join(vbLf, body).Trim()
     End Function
 
+    ''' <summary>
+    ''' Runs action; each modal window that opens meanwhile is handed once to handle, and each
+    ''' message box is answered with answer, its text added to messages.
+    ''' </summary>
+    Public Sub DriveModal(handle As Action(Of Form), action As Action, Optional answer As DialogResult = DialogResult.No, Optional messages As List(Of String) = Nothing)
+        Dim done As New HashSet(Of Form)
+        Using t As New System.Windows.Forms.Timer With {.Interval = 200}
+            AddHandler t.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If f.GetType().Name = "MessageBoxForm" Then
+                                           If done.Add(f) AndAlso messages IsNot Nothing Then messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f)))
+                                           f.DialogResult = answer
+                                       ElseIf f.Modal AndAlso f.Visible AndAlso done.Add(f) Then
+                                           handle(f)
+                                       End If
+                                   Next
+                               End Sub
+            t.Start()
+            action()
+        End Using
+    End Sub
+
     ''' <summary>A port of 127.0.0.1 that nothing listens on.</summary>
     Public Function FreePort() As Integer
         Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)

@@ -33,24 +33,16 @@ Public Class DialogWinTests
     ' Runs a dialog action, answering its modal windows: InputWin and FTPPermissionWin get Text and
     ' OK, a message box Yes.
     Private Shared Sub Drive(text As String, action As Action)
-        Using t As New Timer With {.Interval = 200}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If TypeOf f Is dalrelio.InputWin AndAlso f.Visible Then
-                                           C(Of TextBox)(f, "FolderName").Text = text
-                                           C(Of Button)(f, "OkKey").PerformClick()
-                                       ElseIf TypeOf f Is dalrelio.FTPPermissionWin AndAlso f.Visible Then
-                                           Offered = C(Of TextBox)(f, "CodeText").Text
-                                           C(Of TextBox)(f, "CodeText").Text = text
-                                           C(Of Button)(f, "OkKey").PerformClick()
-                                       ElseIf f.GetType().Name.Contains("MessageBox") Then
-                                           f.DialogResult = DialogResult.Yes
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            action()
-        End Using
+        DriveModal(Sub(f)
+                       If TypeOf f Is dalrelio.InputWin Then
+                           C(Of TextBox)(f, "FolderName").Text = text
+                           C(Of Button)(f, "OkKey").PerformClick()
+                       ElseIf TypeOf f Is dalrelio.FTPPermissionWin Then
+                           Offered = C(Of TextBox)(f, "CodeText").Text
+                           C(Of TextBox)(f, "CodeText").Text = text
+                           C(Of Button)(f, "OkKey").PerformClick()
+                       End If
+                   End Sub, action, DialogResult.Yes)
     End Sub
 
     ' What LoadDialog (mode 0) or SaveDialog (mode 1) sets up before showing the dialog.

@@ -1,6 +1,5 @@
 Imports Xunit
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 
@@ -126,32 +125,19 @@ Public Class FTPJobTests
     ' Runs action while a timer answers its modal windows: FTPProWin gets the new site, the file
     ' dialog the file name, each message box Yes (its text goes to messages).
     Private Sub Drive(file As String, messages As List(Of String), action As Action)
-        Dim done As New HashSet(Of Form)
-        Using t As New Timer With {.Interval = 300}
-            AddHandler t.Tick,
-                Sub()
-                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                        If Not f.Visible Then Continue For
-                        If f.GetType().Name = "MessageBoxForm" Then
-                            If done.Add(f) Then messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)))
-                            f.DialogResult = DialogResult.Yes
-                        ElseIf Not done.Add(f) Then
-                        ElseIf TypeOf f Is dalrelio.FTPProWin Then
-                            C(Of TextBox)(f, "Title").Text = "prosite"
-                            C(Of TextBox)(f, "HostName").Text = "127.0.0.1"
-                            C(Of TextBox)(f, "UserName").Text = "tkuser"
-                            C(Of TextBox)(f, "Password").Text = "tkpass"
-                            C(Of TextBox)(f, "PortNo").Text = CStr(S.UserPort)
-                            C(Of CheckBox)(f, "SaveOpt").Checked = True
-                            f.BeginInvoke(Sub() C(Of Button)(f, "OkKey").PerformClick())
-                        ElseIf f.GetType().Name = "DialogForm" Then
-                            AnswerFileDialog(f, file)
-                        End If
-                    Next
-                End Sub
-            t.Start()
-            action()
-        End Using
+        DriveModal(Sub(f)
+                       If TypeOf f Is dalrelio.FTPProWin Then
+                           C(Of TextBox)(f, "Title").Text = "prosite"
+                           C(Of TextBox)(f, "HostName").Text = "127.0.0.1"
+                           C(Of TextBox)(f, "UserName").Text = "tkuser"
+                           C(Of TextBox)(f, "Password").Text = "tkpass"
+                           C(Of TextBox)(f, "PortNo").Text = CStr(S.UserPort)
+                           C(Of CheckBox)(f, "SaveOpt").Checked = True
+                           f.BeginInvoke(Sub() C(Of Button)(f, "OkKey").PerformClick())
+                       ElseIf f.GetType().Name = "DialogForm" Then
+                           AnswerFileDialog(f, file)
+                       End If
+                   End Sub, action, DialogResult.Yes, messages)
     End Sub
 
     <Fact>

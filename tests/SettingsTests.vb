@@ -4,7 +4,7 @@ Imports Microsoft.Win32
 Imports Xunit
 
 ' Shared by SettingsTests and ModuleTests: MainCode's globals and the windows' Friend controls by
-' reflection, SetupEnvWin opened as ShowSetup opens it, and modal windows driven by a timer.
+' reflection, and SetupEnvWin opened as ShowSetup opens it.
 Friend Module SetupWindows
     Friend ReadOnly MainCode As Type = GetType(dalrelio.MainCls).Assembly.GetType("dalrelio.MainCode")
     Friend Const CONF As String = "HKEY_CURRENT_USER\Software\Evdeza\DalreLio\Config"
@@ -23,25 +23,6 @@ Friend Module SetupWindows
         w.Show()
         Return w
     End Function
-
-    ' Runs action; each modal window that opens meanwhile is handed once to handle, and each
-    ' message box is answered No.
-    Friend Sub DriveModal(handle As Action(Of Form), action As Action)
-        Dim done As New HashSet(Of Form)
-        Using t As New Timer With {.Interval = 200}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If f.GetType().Name.Contains("MessageBox") Then
-                                           f.DialogResult = DialogResult.No
-                                       ElseIf f.Modal AndAlso f.Visible AndAlso done.Add(f) Then
-                                           handle(f)
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            action()
-        End Using
-    End Sub
 End Module
 
 ' ShowSetup's SetupEnvWin (issue 18): OK stores the pages and the next MainCls start reads them;
