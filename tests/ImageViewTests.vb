@@ -47,16 +47,8 @@ Public Class ImageViewTests
         ' The dialog opens in the folder of the last save.
         Registry.SetValue(ConfigKey, "SaveFolder", Directory.CreateDirectory(Path.Combine(Dir, "last")).FullName)
         Dim offered As String = Nothing
-        Using t As New Timer With {.Interval = 300}
-            AddHandler t.Tick,
-                Sub()
-                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                        If f.Visible AndAlso f.GetType().Name = "DialogForm" AndAlso offered Is Nothing Then offered = AnswerFileDialog(f, target)
-                    Next
-                End Sub
-            t.Start()
-            Click(w, "TB_SaveAs")
-        End Using
+        DriveModal(Sub(f) If f.GetType().Name = "DialogForm" Then offered = AnswerFileDialog(f, target),
+                   Sub() Click(w, "TB_SaveAs"))
         ' The offered name is the URL's last part without its extension.
         Assert.Equal("photo", offered)
         Dim bytes() As Byte = IO.File.ReadAllBytes(target)
