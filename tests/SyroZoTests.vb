@@ -84,6 +84,12 @@ Public Class SyroZoTests
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(OutDir, "syrozo.exe") & """ /showimage,""http://127.0.0.1/1.png""," & first & ",,,,," & mHwnd)
         psi.UseShellExecute = False
         Using p As Process = Process.Start(psi)
+            ' The command is queued once the viewer shows, after Timer1 has found nothing queued.
+            Dim shown As Stopwatch = Stopwatch.StartNew()
+            Do While RunTool("xdotool", "search --onlyvisible --name .") = before AndAlso shown.ElapsedMilliseconds < 30000
+                Threading.Thread.Sleep(200)
+            Loop
+            Threading.Thread.Sleep(1000)
             Using k As RegistryKey = Registry.CurrentUser.CreateSubKey(TempKey)
                 k.SetValue(mHwnd, "/showimage,""http://127.0.0.1/2.png""," & second & ",,,,," & mHwnd)
             End Using

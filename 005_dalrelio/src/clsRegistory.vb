@@ -573,6 +573,7 @@ Continue_1:
                 Next cnt
             End If
         End If
+        If rk IsNot Nothing Then rk.Close()
         '正常終了 
         DeleteKey = True
         Exit Function
