@@ -127,6 +127,22 @@ Public Class DialogWinTests
         End Using
     End Sub
 
+    ' A site whose password is not saved: connecting asks for it in LoginWin, which shows the
+    ' site's user name.
+    <Fact>
+    Public Sub LoginWinShowsTheSiteUserNameAndConnects()
+        Registry.SetValue("HKEY_CURRENT_USER\" & SiteKey, "SaveOpt", 0)
+        Dim shown As String = Nothing
+        DriveModal(Sub(f)
+                       If TypeOf f Is dalrelio.LoginWin Then
+                           shown = C(Of TextBox)(f, "UserName").Text
+                           C(Of TextBox)(f, "Password").Text = "tkpass"
+                           C(Of Button)(f, "OkKey").PerformClick()
+                       End If
+                   End Sub, Sub() Open(0))
+        Assert.Equal("tkuser", shown)
+    End Sub
+
     ' Opening a name that is not on the server keeps the dialog open; Cancel gives no file.
     <Fact>
     Public Sub MissingFileIsRefusedAndCancelGivesNone()

@@ -31,6 +31,20 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub ShowSetupAnswersTrueOnceItsWindowWasShown()
+        Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\Evdeza\DalreLio\Config", "CheckRSSDLL", "False")
+        Dim run As Task(Of String) = Task.Run(Function() RunProgram("hidemaru.exe", "ShowSetup"))
+        Dim win As String = Nothing
+        Do While win Is Nothing AndAlso Not run.IsCompleted
+            Threading.Thread.Sleep(500)
+            win = RunTool("xdotool", "search --onlyvisible --name .").Split(ControlChars.Lf).FirstOrDefault(Function(w) RunTool("xdotool", "getwindowname " & w).EndsWith("の設定"))
+        Loop
+        ' Enter is the window's OK.
+        RunTool("xdotool", "key --window " & win & " Return")
+        Assert.Contains("result: True" & Environment.NewLine, run.Result)
+    End Sub
+
+    <Fact>
     Public Sub CheckCallHwndRefusesAWindowOfAnotherProgram()
         ' The check for the RSS module, which asks the user where it fails, is the user's to turn off.
         Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\Evdeza\DalreLio\Config", "CheckRSSDLL", "False")

@@ -22,7 +22,7 @@ Public Class HmnetastTests
     ' 005's settings share the key: only the values these tests read go.
     Private Shared Sub ClearConf()
         Using k = Registry.CurrentUser.CreateSubKey(CONF)
-            For Each v In {"DataFolder", "LogDir", "RSSGetItemCount", "ProxyPassword", "CasheOpt"}
+            For Each v In {"DataFolder", "LogDir", "RSSGetItemCount", "ProxyHostKey", "CasheOpt"}
                 k.DeleteValue(v, False)
             Next
         End Using
@@ -85,7 +85,8 @@ Public Class HmnetastTests
     Public Sub GetEnvValueReadsSetValues()
         Using k = Registry.CurrentUser.CreateSubKey(CONF)
             k.SetValue("RSSGetItemCount", 12, RegistryValueKind.DWord)
-            k.SetValue("ProxyPassword", Convert.ToBase64String(Encoding.Unicode.GetBytes("pASS9")))
+            ' Where and as the settings windows write the proxy password.
+            k.SetValue("ProxyHostKey", New pelbeza.live.clsSystem().ConvPassword2("Pass9", pelbeza.live.clsSystem.CPCM.ENCODE))
         End Using
         Dim de As New hmnetast.dalrelio()
         Assert.Equal(12, de.GetEnvValue(19))

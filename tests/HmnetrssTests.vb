@@ -29,12 +29,14 @@ Public Class HmnetrssTests
         Assert.Equal(1, Convert("<?xml version=""1.0""?><rss version=""2.0""><channel><title>Sample Feed</title>" & vbLf &
             "<item><title>First</title><link>http://example.com/a</link><pubDate>Thu, 05 Jan 2006 23:42:03 JST</pubDate></item>" & vbLf &
             "<item><title>Second</title><link>http://example.com/b?x=1</link><pubDate>Fri, 06 Jan 2006 08:05:00 GMT</pubDate></item>" & vbLf &
+            "<item><title>Undated</title><link>http://example.com/c</link></item>" & vbLf &
             "</channel></rss>"))
         Assert.Equal("<HTML>" & vbCrLf & "<HEAD>" & vbCrLf & "<TITLE>Sample Feed</TITLE>" & vbCrLf &
             "<META HTTP-EQUIV=""Content-type"" CONTENT=""text/html;charset=UTF-8"">" & vbCrLf & "</HEAD>" & vbCrLf &
             "<BODY BGCOLOR=#FFFFFF TEXT=#000000 TOPMARGIN=0 LEFTMARGIN=0 MARGINHEIGHT=0 MARGINWIDTH=0>" & vbCrLf & "<UL>" & vbCrLf &
             "<LI>[2006/01/05 23:42] <A HREF=""http://example.com/a"">First</A>" & vbCrLf &
             "<LI>[2006/01/06 08:05] <A HREF=""http://example.com/b?x=1"">Second</A>" & vbCrLf &
+            "<LI>[] <A HREF=""http://example.com/c"">Undated</A>" & vbCrLf &
             "</UL>" & vbCrLf & "</BODY>" & vbCrLf & "</HTML>" & vbCrLf, File.ReadAllText(mstrFile))
     End Sub
 
@@ -43,12 +45,14 @@ Public Class HmnetrssTests
         Assert.Equal(1, Convert("<feed xmlns=""http://www.w3.org/2005/Atom""><title>Atom Feed</title>" & vbLf &
             "<entry><title>One</title><link href=""http://example.com/1""/><updated>2011-09-18T20:00:00+09:00</updated></entry>" & vbLf &
             "<entry><summary>Two summary</summary><link href='http://example.com/2'/><published>2011-09-19T07:30:00Z</published></entry>" & vbLf &
+            "<entry><title>Three</title><link href=""http://example.com/3""/></entry>" & vbLf &
             "</feed>"))
         Dim html = File.ReadAllText(mstrFile)
         Assert.Contains("<TITLE>Atom Feed</TITLE>", html)
         Assert.Contains("<UL>" & vbCrLf &
             "<LI>[2011/09/18 20:00] <A HREF=""http://example.com/1"">One</A>" & vbCrLf &
-            "<LI>[2011/09/19 07:30] <A HREF=""http://example.com/2"">Two summary</A>" & vbCrLf & "</UL>", html)
+            "<LI>[2011/09/19 07:30] <A HREF=""http://example.com/2"">Two summary</A>" & vbCrLf &
+            "<LI>[] <A HREF=""http://example.com/3"">Three</A>" & vbCrLf & "</UL>", html)
     End Sub
 
     <Fact>

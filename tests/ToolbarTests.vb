@@ -144,8 +144,10 @@ Public Class ToolbarTests
                                    If w Is Nothing Then Return
                                    drive.Stop()
                                    Dim tree As TreeView = CType(w.Controls("BTree1"), TreeView)
-                                   tree.SelectedNode = tree.Nodes("STOP")
-                                   CType(w.Controls("DeleteKey"), Button).PerformClick()
+                                   For Each key As String In {"STOP", "HELP"}
+                                       tree.SelectedNode = tree.Nodes(key)
+                                       CType(w.Controls("DeleteKey"), Button).PerformClick()
+                                   Next
                                    CType(w.Controls("OkKey"), Button).PerformClick()
                                End Sub
         Try
@@ -156,6 +158,7 @@ Public Class ToolbarTests
             Assert.DoesNotContain("STOP", saved)
             Assert.Contains("RELOAD", saved)
             Assert.False(bar.Items.ContainsKey("TB_HTTP_STOP"))
+            Assert.False(bar.Items.ContainsKey("TB_PUBLIC_HELP"))
 
             menu("TBM_Reset").PerformClick()
             Assert.Null(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\Evdeza\DalreLio\WinSize", "TBO2", Nothing))

@@ -731,8 +731,8 @@ Imports System.Windows.Forms
                 pclsREG.GetValue("ProxyUserName", "", strDataFolder)
                 GetEnvValue = strDataFolder
             Case 9
-                pclsREG.GetValue("ProxyPassword", "", strDataFolder)
-                GetEnvValue = ConvPassword(strDataFolder, CPCM.DECODE)
+                pclsREG.GetValue("ProxyHostKey", "", strDataFolder)
+                GetEnvValue = pclsSYS.ConvPassword2(strDataFolder, clsSystem.CPCM.DECODE)
             Case 10
                 '常に1を返す
                 GetEnvValue = 1

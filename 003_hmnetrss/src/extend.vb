@@ -167,6 +167,7 @@ Public Class extend
 					End If
 
 					strLinkURL = ""
+					udtDate = ""
 					lngPos1 = InStr(1, strContent, "<link", CompareMethod.Text)
 					If 0 <> lngPos1 Then
 						lngPos1 = InStr(lngPos1 + 1, strContent, ">", CompareMethod.Text) + 1
@@ -205,7 +206,7 @@ Public Class extend
 						End If
 					End If
 
-					udtDate = CDateTime(udtDate)
+					If "" <> udtDate Then udtDate = CDateTime(udtDate)
 
 					' The shown label falls back from title to description to the link URL itself.
 					' Each item counts toward lngMaxNo, even with an empty label.
@@ -311,6 +312,7 @@ Public Class extend
 				End If
 
 				strLinkURL = ""
+				udtDate = ""
 				lngPos1 = InStr(1, strContent, "<link", CompareMethod.Text)
 				If 0 <> lngPos1 Then
 					' Adds the six characters of href=" so lngPos2 points at the first character
@@ -376,7 +378,7 @@ Public Class extend
 					End If
 				End If
 
-				udtDate = CDateTime(udtDate)
+				If "" <> udtDate Then udtDate = CDateTime(udtDate)
 
 				If "" <> strItem Then
 					strBody = strBody & MakeRssItem(lngOrder, strItem, udtDate, strLinkURL)

@@ -123,6 +123,8 @@ Public Class LoginWin
         Next
         '
         pintLIWKeycode = -1
+        UserName.Text = pstrLIWUserName
+        Password.Text = pstrLIWPassword
         '
         'フォームタイトル設定
         Me.Text = pstrLIWHostTitle & "へのログイン処理"

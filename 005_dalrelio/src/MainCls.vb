@@ -1972,6 +1972,7 @@ FTPDIALOGEXIT:
         pintSetupDialogPageNo = PageNo
         pfrmSetupEnvWin = New SetupEnvWin
         pfrmSetupEnvWin.ShowDialog()
+        ShowSetup = True
         pfrmSetupEnvWin = Nothing
         ' Both are cleared after the dialog so later calls do not inherit them.
         HM_PWnd = 0

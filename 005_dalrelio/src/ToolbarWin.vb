@@ -177,40 +177,38 @@ TWLoadERR:
                                                TB_HELP_ButtonClick()
                                            End Sub
             AddHandler tsHELP.DropDownOpened, AddressOf TB_HELP_DropDownOpened
-        End If
 
-        tsm = New ToolStripMenuItem
-        ' Reaching this line requires TB_PUBLIC_HELP to be on TB, because tsHELP is used here
-        ' without a check.
-        tsm = tsHELP.DropDownItems("TB_MENU_HELP")
-        If Not tsm Is Nothing Then
-            AddHandler tsm.Click, Sub()
-                                      HelpMenuClick()
-                                  End Sub
-        End If
+            tsm = New ToolStripMenuItem
+            tsm = tsHELP.DropDownItems("TB_MENU_HELP")
+            If Not tsm Is Nothing Then
+                AddHandler tsm.Click, Sub()
+                                          HelpMenuClick()
+                                      End Sub
+            End If
 
-        tsm = New ToolStripMenuItem
-        tsm = tsHELP.DropDownItems("TB_MENU_ABOUT")
-        If Not tsm Is Nothing Then
-            AddHandler tsm.Click, Sub()
-                                      AboutMenuClick()
-                                  End Sub
-        End If
+            tsm = New ToolStripMenuItem
+            tsm = tsHELP.DropDownItems("TB_MENU_ABOUT")
+            If Not tsm Is Nothing Then
+                AddHandler tsm.Click, Sub()
+                                          AboutMenuClick()
+                                      End Sub
+            End If
 
-        tsm = New ToolStripMenuItem
-        tsm = tsHELP.DropDownItems("TB_MENU_VERSIONCHECK")
-        If Not tsm Is Nothing Then
-            AddHandler tsm.Click, Sub()
-                                      VersionCheckMenuClick()
-                                  End Sub
-        End If
+            tsm = New ToolStripMenuItem
+            tsm = tsHELP.DropDownItems("TB_MENU_VERSIONCHECK")
+            If Not tsm Is Nothing Then
+                AddHandler tsm.Click, Sub()
+                                          VersionCheckMenuClick()
+                                      End Sub
+            End If
 
-        tsm = New ToolStripMenuItem
-        tsm = tsHELP.DropDownItems("TB_MENU_SWDLG")
-        If Not tsm Is Nothing Then
-            AddHandler tsm.Click, Sub()
-                                      SwDlgMenuClick()
-                                  End Sub
+            tsm = New ToolStripMenuItem
+            tsm = tsHELP.DropDownItems("TB_MENU_SWDLG")
+            If Not tsm Is Nothing Then
+                AddHandler tsm.Click, Sub()
+                                          SwDlgMenuClick()
+                                      End Sub
+            End If
         End If
 
     End Sub
