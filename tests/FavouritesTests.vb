@@ -140,6 +140,35 @@ Public Class FavouritesTests
         End Try
     End Sub
 
+    ' Every node of a tree, depth first.
+    Private Function AllTexts(nodes As TreeNodeCollection) As String()
+        Return nodes.Cast(Of TreeNode)().SelectMany(Function(n) {n.Text}.Concat(AllTexts(n.Nodes))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub NestedBookmarkHtmlLinksOpenTheirOwnPagesAndAreAllOrganised()
+        Dim tree As TreeView = Fav(1, "bookmarks.html", "<DL><p>" & vbCrLf &
+            "    <DT><H3>Folder</H3>" & vbCrLf & "    <DL><p>" & vbCrLf & "        <DT><A HREF=""http://inner.example/"">Inner</A>" & vbCrLf &
+            "        <DT><H3>Sub</H3>" & vbCrLf & "        <DL><p>" & vbCrLf & "            <DT><A HREF=""http://deep.example/"">Deep</A>" & vbCrLf &
+            "        </DL><p>" & vbCrLf & "    </DL><p>" & vbCrLf & "    <DT><A HREF=""http://top.example/"">Top</A>" & vbCrLf & "</DL><p>" & vbCrLf)
+        Dim listed As String() = Nothing
+        Try
+            Assert.Equal({"Folder", "Inner", "Sub", "Deep", "Top"}, AllTexts(tree.Nodes))
+            For Each n As TreeNode In {tree.Nodes(1), tree.Nodes(0).Nodes(0), tree.Nodes(0).Nodes(1).Nodes(0)}
+                Assert.Equal("http://" & n.Text.ToLower() & ".example/", Call_("basFavCode", "GetFavURL", n.Name))
+            Next
+            ' Alt+Q: the 整理 window lists every entry under its root.
+            Drive("FavEditWin", Sub(f)
+                                    listed = AllTexts(CType(Ctl(f, "FavTree"), TreeView).Nodes)
+                                    f.Close()
+                                End Sub)
+            Call_("MainCode", "MainKeyEvent", tree, CShort(Keys.Q), CShort(4))
+            Assert.Equal({"お気に入り", "Folder", "Inner", "Sub", "Deep", "Top"}, listed)
+        Finally
+            Close()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AdrFileIsReadAndAddedTo()
         Dim adr As String = "Opera Hotlist version 2.0" & vbCrLf & vbCrLf & "#FOLDER" & vbCrLf & vbTab & "ID=11" & vbCrLf & vbTab & "NAME=Folder" & vbCrLf & vbCrLf &
@@ -151,6 +180,49 @@ Public Class FavouritesTests
             Assert.Equal("http://in.example/", Call_("basFavCode", "GetFavURL", tree.Nodes(0).Nodes(0).Name))
             Add()
             Assert.Contains(vbTab & "NAME=Added" & vbCrLf & vbTab & "URL=http://added.example/", File.ReadAllText(Path.Combine(mDir, "opera.adr")))
+        Finally
+            Close()
+        End Try
+    End Sub
+
+    ' Deletes first through the pane's menu, then second through the 整理 window (Alt+Q),
+    ' answering OK to whatever is asked.
+    Private Sub DeleteTwice(tree As TreeView, first As String, second As String)
+        tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = first)
+        AnswerMessageBox(DialogResult.OK)
+        Desktop.C(Of ToolStripMenuItem)(G("pfrmFavWin"), "PFM_Delete").PerformClick()
+        Drive("FavEditWin", Sub(f)
+                                Dim t As TreeView = CType(Ctl(f, "FavTree"), TreeView)
+                                t.SelectedNode = t.Nodes(0).Nodes.Cast(Of TreeNode)().FirstOrDefault(Function(n) n.Text = second)
+                                AnswerMessageBox(DialogResult.OK)
+                                CType(Ctl(f, "DeleteKey"), Button).PerformClick()
+                                f.Close()
+                            End Sub)
+        Call_("MainCode", "MainKeyEvent", tree, CShort(Keys.Q), CShort(4))
+    End Sub
+
+    <Fact>
+    Public Sub DeletingFromAnHtmlBookmarkFileLeavesItAsItWas()
+        Dim html As String = "<DL><p>" & vbCrLf & "    <DT><A HREF=""http://one.example/"">One</A>" & vbCrLf &
+            "    <DT><A HREF=""http://two.example/"">Two</A>" & vbCrLf & "</DL><p>" & vbCrLf
+        Dim tree As TreeView = Fav(1, "bookmarks.html", html)
+        Try
+            DeleteTwice(tree, "One", "Two")
+            Assert.Equal(html, File.ReadAllText(Path.Combine(mDir, "bookmarks.html")))
+            Assert.Equal({"One", "Two"}, Texts(tree.Nodes))
+        Finally
+            Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DeletingFromAnAdrFileRewritesItWithoutTheEntry()
+        Dim rec As Func(Of Integer, String, String) = Function(id, name) "#URL" & vbCrLf & vbTab & "ID=" & id & vbCrLf & vbTab & "NAME=" & name & vbCrLf & vbTab & "URL=http://" & name & ".example/" & vbCrLf & vbCrLf
+        Dim tree As TreeView = Fav(2, "opera.adr", "Opera Hotlist version 2.0" & vbCrLf & vbCrLf & rec(11, "One") & rec(12, "Two") & rec(13, "Three"))
+        Try
+            DeleteTwice(tree, "One", "Three")
+            Assert.Equal(("Opera Hotlist version 2.0" & vbCrLf & vbCrLf & rec(11, "Two")).TrimEnd(), File.ReadAllText(Path.Combine(mDir, "opera.adr")).TrimEnd())
+            Assert.Equal({"Two"}, Texts(tree.Nodes))
         Finally
             Close()
         End Try

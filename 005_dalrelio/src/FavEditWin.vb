@@ -148,8 +148,12 @@ Public Class FavEditWin
                     Else
                         pclsFS.DeleteFolder(objNode.Name)
                     End If
+                ElseIf EnvValue.FavType = FAVTYPE.IE OrElse (EnvValue.FavType = FAVTYPE.AUTO AndAlso EnvValue.FavSubType = clsRegistory.FAVSubType.IE) Then
+                    ' DeleteFavItem rewrites only the #FOLDER/#URL format.
+                    MsgBox("このブックマークファイルの項目は削除できません。", MsgBoxStyle.Information, pstrMyName)
+                    Exit Sub
                 Else
-                    ' Asks and rewrites the bookmark file itself.
+                    ' Asks and rewrites the #FOLDER/#URL bookmark file itself.
                     DeleteFavItem(FVM.FAV, FavTree, objParent)
                 End If
             Case FVM.HIS

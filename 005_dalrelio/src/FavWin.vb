@@ -140,14 +140,19 @@ Public Class FavWin
     End Sub
 
     ''' <summary>
-    ''' Deletes the selected entry of a bookmark file through DeleteFavItem and lists the file
-    ''' again. A folder of .url files is organised in FavEditWin instead.
+    ''' Deletes the selected entry of a #FOLDER/#URL bookmark file through DeleteFavItem and lists
+    ''' the file again. A folder of .url files is organised in FavEditWin instead; an entry of an
+    ''' HTML bookmark file, which DeleteFavItem can't rewrite, is not deleted.
     ''' </summary>
     Private Sub PFM_Delete_Click(sender As Object, e As EventArgs) Handles PFM_Delete.Click
         Dim objParent As TreeNode = Nothing
         If FavTree.SelectedNode Is Nothing Then Exit Sub
         If EnvValue.FavType = FAVTYPE.HMNET Then
             basSideWindowFunction.ShowDialog("faveditwin", 1, 0)
+            Exit Sub
+        End If
+        If EnvValue.FavType = FAVTYPE.IE OrElse (EnvValue.FavType = FAVTYPE.AUTO AndAlso EnvValue.FavSubType = clsRegistory.FAVSubType.IE) Then
+            MsgBox("このブックマークファイルの項目は削除できません。", MsgBoxStyle.Information, pstrMyName)
             Exit Sub
         End If
         DeleteFavItem(pintFavViewMode, FavTree, objParent)

@@ -818,7 +818,7 @@ IEStep:
                 On Error Resume Next
                 Do
                     tndTmp = Nothing
-                    tndTmp = TreeCtl.Nodes(strPreN & strPreB)
+                    tndTmp = TreeCtl.Nodes.Find(strPreN & strPreB, True).FirstOrDefault()
                     If tndTmp Is Nothing Then Exit Do
                     strPreB = "F" & GetTickCount()
                 Loop
@@ -827,7 +827,7 @@ IEStep:
                     tndTmp = TreeCtl.Nodes.Add(strPreB, strSrcTitle, strImageKeyFav, strImageKeyDir)
                     SetNodeColor(TreeCtl, tndTmp)
                 Else
-                    tndTmp = TreeCtl.Nodes(strPreN).Nodes.Add(strPreN & strPreB, strSrcTitle, strImageKeyFav, strImageKeyDir)
+                    tndTmp = TreeCtl.Nodes.Find(strPreN, True)(0).Nodes.Add(strPreN & strPreB, strSrcTitle, strImageKeyFav, strImageKeyDir)
                     SetNodeColor(TreeCtl, tndTmp)
                 End If
                 parrstrFFBM(intTemp).ID = tndTmp.Name
@@ -856,7 +856,7 @@ IEStep:
                     On Error Resume Next
                     Do
                         tndTmp = Nothing
-                        tndTmp = TreeCtl.Nodes(strTitle)
+                        tndTmp = TreeCtl.Nodes.Find(strTitle, True).FirstOrDefault()
                         If tndTmp Is Nothing Then Exit Do
                         strTitle = "I" & CStr(GetTickCount)
                     Loop
@@ -865,7 +865,7 @@ IEStep:
                         tndTmp = TreeCtl.Nodes.Add(strTitle, strSrcTitle, strImageKeyUrl, strImageKeyUrl)
                         SetNodeColor(TreeCtl, tndTmp)
                     Else
-                        tndTmp = TreeCtl.Nodes(strPreN).Nodes.Add(strTitle, strSrcTitle, strImageKeyUrl, strImageKeyUrl)
+                        tndTmp = TreeCtl.Nodes.Find(strPreN, True)(0).Nodes.Add(strTitle, strSrcTitle, strImageKeyUrl, strImageKeyUrl)
                         SetNodeColor(TreeCtl, tndTmp)
                     End If
                 End If
