@@ -229,6 +229,38 @@ Public Class FavouritesTests
     End Sub
 
     <Fact>
+    Public Sub OrganiserDeletesAFeedOnOkOnlyKeepingBak()
+        Dim rss As String = Path.Combine(mDir, "dalrelio.rss")
+        Dim feed As Func(Of String, String) = Function(name) vbCrLf & "    <DT><A HREF=""http://" & name & ".example/feed"" ADD_DATE=""1"">" & name & "</A>"
+        File.WriteAllText(rss, "<DL><p>" & feed("One") & feed("Two") & vbCrLf & "</DL><p>")
+        SetG("pstrDataFolder", mDir)
+        Dim tree As TreeView = Open(2)
+        Dim before As String = File.ReadAllText(rss), afterCancel As String = Nothing, listed As String() = Nothing
+        Try
+            ' Alt+Q: 削除 on One, first cancelled, then answered OK.
+            Drive("FavEditWin", Sub(f)
+                                    Dim t As TreeView = CType(Ctl(f, "FavTree"), TreeView)
+                                    t.SelectedNode = t.Nodes(0)
+                                    AnswerMessageBox(DialogResult.Cancel)
+                                    CType(Ctl(f, "DeleteKey"), Button).PerformClick()
+                                    afterCancel = File.ReadAllText(rss)
+                                    AnswerMessageBox(DialogResult.OK)
+                                    CType(Ctl(f, "DeleteKey"), Button).PerformClick()
+                                    listed = Texts(t.Nodes)
+                                    f.Close()
+                                End Sub)
+            Call_("MainCode", "MainKeyEvent", tree, CShort(Keys.Q), CShort(4))
+            Assert.Equal(before, afterCancel)
+            Assert.Equal("<DL><p>" & feed("Two") & vbCrLf & "</DL><p>", File.ReadAllText(rss))
+            Assert.Equal(before, File.ReadAllText(rss & ".bak"))
+            Assert.Equal({"Two"}, listed)
+            Assert.Equal({"Two"}, Texts(tree.Nodes))
+        Finally
+            Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub HistoryKeepsTodayDropsDaysOverFourteenAndDeletesAPage()
         Dim key As String = "HKEY_CURRENT_USER\Software\Evdeza\DalreLio\HTTP\_History\"
         Dim old As String = Now.AddDays(-15).ToString("yyyyMMdd")

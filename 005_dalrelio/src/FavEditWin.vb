@@ -49,7 +49,6 @@ Public Class FavEditWin
 
         ' Moving is for favourites only; feeds keep their place in the feed list.
         MoveKey.Enabled = (pintFavViewMode = FVM.FAV)
-        DeleteKey.Enabled = (pintFavViewMode <> FVM.RSS)
 
         MakeTree()
 
@@ -167,8 +166,36 @@ Public Class FavEditWin
                     pclsREG.SubKey = "Software\Evdeza\DalreLio\HTTP\_History\" & Mid(objNode.Parent.Name, 3)
                     pclsREG.DeleteKey(objNode.Name)
                 End If
+            Case FVM.RSS
+                If objNode.ImageKey <> "ICON:RSS" Then Exit Sub
+                If MsgBox(objNode.Text & vbCrLf & "を削除してよろしいですか？", MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, pstrMyName) <> MsgBoxResult.Ok Then Exit Sub
+                DeleteRSSItem(objNode.Name)
         End Select
         Changed()
+    End Sub
+
+    ''' <summary>
+    ''' Writes dalrelio.rss again from the parrstrRSS records without the feed keyed Key, as
+    ''' RSSAddWin writes it: the old file is kept as .bak and the last line has no line break.
+    ''' </summary>
+    Private Sub DeleteRSSItem(ByVal Key As String)
+        Dim strRSSFilename As String = pstrDataFolder & "\dalrelio.rss"
+        Dim strRSSData As String = ""
+        Dim j As Integer = 0
+
+        For j = 0 To UBound(parrstrRSS)
+            If parrstrRSS(j).ID = "EOF" Then Exit For
+            If parrstrRSS(j).ID <> Key Then strRSSData = strRSSData & parrstrRSS(j).SRC & vbCrLf
+        Next
+        Do While vbCrLf = Microsoft.VisualBasic.Right(strRSSData, 2)
+            strRSSData = Mid(strRSSData, 1, Len(strRSSData) - 2)
+        Loop
+
+        If pclsFS.CheckFile(strRSSFilename & ".bak") = True Then
+            pclsFS.DeleteFile(strRSSFilename & ".bak", clsFileSystem.FILEDELETEMODE.NoMessage)
+        End If
+        Rename(strRSSFilename, strRSSFilename & ".bak")
+        pclsFS.TextFileWrite(strRSSFilename, strRSSData, False, clsFileSystem.FILEENCODETYPE.UTF8)
     End Sub
 
     ''' <summary>
