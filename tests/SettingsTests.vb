@@ -82,10 +82,11 @@ Public Class SettingsTests
         Dim m As New dalrelio.MainCls()
         Dim seen As String = ""
         DriveModal(Sub(f)
-                  seen = C(Of Label)(f, "AppVer").Text & "|" & C(Of RadioButton)(f, "RegOpt2").Checked & C(Of RadioButton)(f, "RegOpt1").Enabled & C(Of Button)(f, "RegKey").Visible
+                  seen = f.Text & "|" & C(Of Label)(f, "AppVer").Text & "|" & C(Of RadioButton)(f, "RegOpt2").Checked & C(Of RadioButton)(f, "RegOpt1").Enabled & C(Of Button)(f, "RegKey").Visible
                   C(Of Button)(f, "OkKey").PerformClick()
               End Sub, Sub() Assert.True(m.About(0)))
         Dim ver As Version = AssemblyName.GetAssemblyName(IO.Path.Combine(OutDir, "pelnevex.dll")).Version
-        Assert.Equal("Version " & ver.Major & "." & ver.Minor & ver.Build & "|TrueFalseTrue", seen)
+        ' Titled with the program's name, the file description that MainCls reads.
+        Assert.Equal("Hidemarnet Explorer with FTPSについて|Version " & ver.Major & "." & ver.Minor & ver.Build & "|TrueFalseTrue", seen)
     End Sub
 End Class
