@@ -121,6 +121,37 @@ Public Class FavouritesTests
         End Try
     End Sub
 
+    ' The pane's add button: OK in FavAddWin, and in RSSAddWin, lists the new entry at once;
+    ' Cancel leaves the tree as it was.
+    <Fact>
+    Public Sub PaneListsWhatItsAddButtonAddedAtOnce()
+        Dim tree As TreeView = Fav(0, "Beta.url", "[InternetShortcut]" & vbCrLf & "URL=http://beta.example/" & vbCrLf)
+        Try
+            SetG("pstrTrueURL", "http://added.example/") : SetG("pstrPageTitle", "Added")
+            Dim first As TreeNode = tree.Nodes(0)
+            Drive("FavAddWin", Sub(f) CType(Ctl(f, "CancelKey"), Button).PerformClick())
+            CType(Ctl(tree.FindForm(), "AddKey"), Button).PerformClick()
+            Assert.Same(first, tree.Nodes(0))
+            Drive("FavAddWin", Sub(f) CType(Ctl(f, "OkKey"), Button).PerformClick())
+            CType(Ctl(tree.FindForm(), "AddKey"), Button).PerformClick()
+            Assert.Equal({"Added", "Beta"}, Texts(tree.Nodes).OrderBy(Function(x) x))
+        Finally
+            Close()
+        End Try
+        SetG("pstrDataFolder", TempDir())
+        tree = Open(2)
+        Try
+            Drive("RSSAddWin", Sub(f)
+                                   Ctl(f, "RSSTitle").Text = "Feed" : Ctl(f, "RSSURL").Text = "http://feed.example/rss"
+                                   CType(Ctl(f, "OkKey"), Button).PerformClick()
+                               End Sub)
+            CType(Ctl(tree.FindForm(), "AddKey"), Button).PerformClick()
+            Assert.Equal({"Feed"}, Texts(tree.Nodes))
+        Finally
+            Close()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub BookmarkHtmlFileIsReadAndAddedToKeepingBak()
         Dim html As String = "<H1 LAST_MODIFIED=""1"">Bookmarks</H1>" & vbCrLf & "<DL><p>" & vbCrLf &

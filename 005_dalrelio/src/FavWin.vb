@@ -70,6 +70,17 @@ Public Class FavWin
     End Sub
 
     ''' <summary>
+    ''' FavAddWin and RSSAddWin set pbolEditFavFlg on OK and ShowDialog gives the tree the focus
+    ''' back: the tree is then filled again with what was added.
+    ''' </summary>
+    Private Sub FavTree_GotFocus(sender As Object, e As EventArgs) Handles FavTree.GotFocus
+        If pbolEditFavFlg Then
+            pbolEditFavFlg = False
+            SetFavWinViewMode()
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Folders and days are read when first opened: their "(なし)" child is swapped for the
     ''' contents. An RSS feed is read again from its downloaded file when there is one.
     ''' </summary>
