@@ -121,6 +121,41 @@ Public Class FavouritesTests
         End Try
     End Sub
 
+    ' Alt+Q: FavEditWin moves the folder Other into Sub through FavMoveWin; Dup, a name that Sub
+    ' already holds, is refused there with a message and stays.
+    <Fact>
+    Public Sub FolderIsMovedIntoAnotherUnlessItHoldsTheName()
+        For Each d As String In {"Other", "Dup", "Sub", Path.Combine("Sub", "Dup")}
+            Directory.CreateDirectory(Path.Combine(mDir, d))
+        Next
+        File.WriteAllText(Path.Combine(mDir, "Other", "In.url"), "[InternetShortcut]" & vbCrLf & "URL=http://in.example/" & vbCrLf)
+        Dim tree As TreeView = Fav(0, "Beta.url", "[InternetShortcut]" & vbCrLf & "URL=http://beta.example/" & vbCrLf)
+        Try
+            Drive("FavEditWin", Sub(f)
+                                    Dim t As TreeView = CType(Ctl(f, "FavTree"), TreeView)
+                                    For Each name As String In {"Other", "Dup"}
+                                        t.SelectedNode = t.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = name)
+                                        Drive("FavMoveWin", Sub(m)
+                                                                Dim mt As TreeView = CType(Ctl(m, "FavTree"), TreeView)
+                                                                mt.SelectedNode = mt.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Sub")
+                                                                If name = "Dup" Then AnswerMessageBox(DialogResult.OK)
+                                                                CType(Ctl(m, "OkKey"), Button).PerformClick()
+                                                                If name = "Dup" Then CType(Ctl(m, "CancelKey"), Button).PerformClick()
+                                                            End Sub)
+                                        CType(Ctl(f, "MoveKey"), Button).PerformClick()
+                                    Next
+                                    f.Close()
+                                End Sub)
+            Call_("MainCode", "MainKeyEvent", tree, CShort(Keys.Q), CShort(4))
+            Assert.True(File.Exists(Path.Combine(mDir, "Sub", "Other", "In.url")))
+            Assert.False(Directory.Exists(Path.Combine(mDir, "Other")))
+            Assert.True(Directory.Exists(Path.Combine(mDir, "Dup")))
+            Assert.Equal({"Dup", "Other"}, Directory.GetDirectories(Path.Combine(mDir, "Sub")).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x))
+        Finally
+            Close()
+        End Try
+    End Sub
+
     ' The pane's add button: OK in FavAddWin, and in RSSAddWin, lists the new entry at once;
     ' Cancel leaves the tree as it was.
     <Fact>

@@ -91,9 +91,10 @@ Public Class clsFileSystem
         If CheckFolder(NewFolder) = False Then Exit Function
 
         ''移動元フォルダ名取得
-        FldPos = InStrRev(BaseFolder, "\")
+        FldPos = Math.Max(InStrRev(BaseFolder, "\"), InStrRev(BaseFolder, "/"))
         ' Example: "C:\App\Data" gives FldPos 7 and FName "Data", so the target is NewFolder &
-        ' "\Data". BaseFolder must not end in a backslash, or FName is empty.
+        ' "\Data"; "/" counts as a separator too. BaseFolder must not end in a separator, or
+        ' FName is empty.
         FName = Mid(BaseFolder, FldPos + 1)
 
         ''移動先に同名のフォルダが存在する場合
