@@ -147,13 +147,11 @@ Public Class FavEditWin
                     Else
                         pclsFS.DeleteFolder(objNode.Name)
                     End If
-                ElseIf EnvValue.FavType = FAVTYPE.IE OrElse (EnvValue.FavType = FAVTYPE.AUTO AndAlso EnvValue.FavSubType = clsRegistory.FAVSubType.IE) Then
-                    ' DeleteFavItem rewrites only the #FOLDER/#URL format.
-                    MsgBox("このブックマークファイルの項目は削除できません。", MsgBoxStyle.Information, pstrMyName)
-                    Exit Sub
-                Else
+                ElseIf CanDeleteFavItem() Then
                     ' Asks and rewrites the #FOLDER/#URL bookmark file itself.
                     DeleteFavItem(FVM.FAV, FavTree, objParent)
+                Else
+                    Exit Sub
                 End If
             Case FVM.HIS
                 If MsgBox(objNode.Text & vbCrLf & "を削除してよろしいですか？", MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, pstrMyName) <> MsgBoxResult.Ok Then Exit Sub
@@ -169,33 +167,9 @@ Public Class FavEditWin
             Case FVM.RSS
                 If objNode.ImageKey <> "ICON:RSS" Then Exit Sub
                 If MsgBox(objNode.Text & vbCrLf & "を削除してよろしいですか？", MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, pstrMyName) <> MsgBoxResult.Ok Then Exit Sub
-                DeleteRSSItem(objNode.Name)
+                WriteRSSFile(objNode.Name)
         End Select
         Changed()
-    End Sub
-
-    ''' <summary>
-    ''' Writes dalrelio.rss again from the parrstrRSS records without the feed keyed Key, as
-    ''' RSSAddWin writes it: the old file is kept as .bak and the last line has no line break.
-    ''' </summary>
-    Private Sub DeleteRSSItem(ByVal Key As String)
-        Dim strRSSFilename As String = pstrDataFolder & "\dalrelio.rss"
-        Dim strRSSData As String = ""
-        Dim j As Integer = 0
-
-        For j = 0 To UBound(parrstrRSS)
-            If parrstrRSS(j).ID = "EOF" Then Exit For
-            If parrstrRSS(j).ID <> Key Then strRSSData = strRSSData & parrstrRSS(j).SRC & vbCrLf
-        Next
-        Do While vbCrLf = Microsoft.VisualBasic.Right(strRSSData, 2)
-            strRSSData = Mid(strRSSData, 1, Len(strRSSData) - 2)
-        Loop
-
-        If pclsFS.CheckFile(strRSSFilename & ".bak") = True Then
-            pclsFS.DeleteFile(strRSSFilename & ".bak", clsFileSystem.FILEDELETEMODE.NoMessage)
-        End If
-        Rename(strRSSFilename, strRSSFilename & ".bak")
-        pclsFS.TextFileWrite(strRSSFilename, strRSSData, False, clsFileSystem.FILEENCODETYPE.UTF8)
     End Sub
 
     ''' <summary>

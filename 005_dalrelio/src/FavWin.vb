@@ -162,10 +162,7 @@ Public Class FavWin
             basSideWindowFunction.ShowDialog("faveditwin", 1, 0)
             Exit Sub
         End If
-        If EnvValue.FavType = FAVTYPE.IE OrElse (EnvValue.FavType = FAVTYPE.AUTO AndAlso EnvValue.FavSubType = clsRegistory.FAVSubType.IE) Then
-            MsgBox("このブックマークファイルの項目は削除できません。", MsgBoxStyle.Information, pstrMyName)
-            Exit Sub
-        End If
+        If Not CanDeleteFavItem() Then Exit Sub
         DeleteFavItem(pintFavViewMode, FavTree, objParent)
         FavTree.Nodes.Clear()
         ReadFavItem(FavTree, Nothing, EnvValue.FavType, 0)

@@ -1375,4 +1375,50 @@ ERROREND:
 
         Return (strRes)
     End Function
+
+    ''' <summary>
+    ''' Writes dalrelio.rss from the parrstrRSS records up to EOF, leaving out the feed keyed SkipID
+    ''' when one is given: RSSAddWin writes every record, FavEditWin all but a deleted feed.
+    ''' </summary>
+    Public Sub WriteRSSFile(Optional ByVal SkipID As String = Nothing)
+        Dim j As Integer
+        Dim strRSSFilename As String = ""
+        Dim strRSSData As String = ""
+
+        strRSSFilename = pstrDataFolder & "\dalrelio.rss"
+
+        ' The old .bak is deleted first because Rename raises an error when the target already
+        ' exists.
+        If pclsFS.CheckFile(strRSSFilename) = True Then
+            If pclsFS.CheckFile(strRSSFilename & ".bak") = True Then
+                Call pclsFS.DeleteFile(strRSSFilename & ".bak", clsFileSystem.FILEDELETEMODE.NoMessage)
+            End If
+
+            Rename(strRSSFilename, strRSSFilename & ".bak")
+        End If
+
+        strRSSData = ""
+
+        'ﾌｧｲﾙの内容を新しく作る
+        For j = 0 To UBound(parrstrRSS)
+            If parrstrRSS(j).ID = "EOF" Then
+                Exit For
+            End If
+
+            If SkipID Is Nothing OrElse parrstrRSS(j).ID <> SkipID Then
+                strRSSData = strRSSData & parrstrRSS(j).SRC & vbCrLf
+            End If
+        Next
+
+        ' Trailing CrLfs are stripped, so the file never ends with a line break.
+        Do
+            If vbCrLf <> Microsoft.VisualBasic.Right(strRSSData, 2) Then
+                Exit Do
+            End If
+
+            strRSSData = Mid(strRSSData, 1, Len(strRSSData) - 2)
+        Loop
+
+        Call pclsFS.TextFileWrite(strRSSFilename, strRSSData, False, clsFileSystem.FILEENCODETYPE.UTF8)
+    End Sub
 End Module

@@ -14,6 +14,17 @@ Module basSideWindowFunction
         Call MainKeyEvent(pfrmFavWin.FavTree, &H4C, 4)
 
     End Sub
+    ''' <summary>
+    ''' DeleteFavItem rewrites only the #FOLDER/#URL format: for an HTML bookmark file this says that
+    ''' its entries can't be deleted, and returns False.
+    ''' </summary>
+    Public Function CanDeleteFavItem() As Boolean
+        If EnvValue.FavType = FAVTYPE.IE OrElse (EnvValue.FavType = FAVTYPE.AUTO AndAlso EnvValue.FavSubType = clsRegistory.FAVSubType.IE) Then
+            MsgBox("このブックマークファイルの項目は削除できません。", MsgBoxStyle.Information, pstrMyName)
+            Return False
+        End If
+        Return True
+    End Function
     ''================================================================================
     ''機能      : 削除処理
     ''関数名    : DeleteFavItem
