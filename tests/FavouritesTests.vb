@@ -116,6 +116,23 @@ Public Class FavouritesTests
             Assert.False(File.Exists(Path.Combine(mDir, "Alpha.url")))
             Assert.False(File.Exists(Path.Combine(mDir, "Beta.url")))
             Assert.DoesNotContain("Beta", Texts(tree.Nodes))
+
+            ' AUTO with sub type 0 on the same folder: the pane's 削除 opens the 整理 window, which
+            ' deletes Added, answering OK.
+            Close()
+            SetEnv("FavType", 3) : SetEnv("FavFilePath", mDir)
+            tree = Open(0)
+            tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Added")
+            AnswerMessageBox(DialogResult.OK)
+            Drive("FavEditWin", Sub(f)
+                                    Dim t As TreeView = CType(Ctl(f, "FavTree"), TreeView)
+                                    t.SelectedNode = t.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Added")
+                                    CType(Ctl(f, "DeleteKey"), Button).PerformClick()
+                                    f.Close()
+                                End Sub)
+            Desktop.C(Of ToolStripMenuItem)(G("pfrmFavWin"), "PFM_Delete").PerformClick()
+            Assert.False(File.Exists(Path.Combine(mDir, "Added.url")))
+            Assert.DoesNotContain("Added", Texts(tree.Nodes))
         Finally
             Close()
         End Try
@@ -211,28 +228,36 @@ Public Class FavouritesTests
         Return nodes.Cast(Of TreeNode)().SelectMany(Function(n) {n.Text}.Concat(AllTexts(n.Nodes))).ToArray()
     End Function
 
+    ' The same nested bookmarks as an HTML file and as a #FOLDER/#URL file ("-" leaves a folder).
     <Fact>
-    Public Sub NestedBookmarkHtmlLinksOpenTheirOwnPagesAndAreAllOrganised()
-        Dim tree As TreeView = Fav(1, "bookmarks.html", "<DL><p>" & vbCrLf &
+    Public Sub NestedBookmarkLinksOpenTheirOwnPagesAndAreAllOrganised()
+        Dim html As String = "<DL><p>" & vbCrLf &
             "    <DT><H3>Folder</H3>" & vbCrLf & "    <DL><p>" & vbCrLf & "        <DT><A HREF=""http://inner.example/"">Inner</A>" & vbCrLf &
             "        <DT><H3>Sub</H3>" & vbCrLf & "        <DL><p>" & vbCrLf & "            <DT><A HREF=""http://deep.example/"">Deep</A>" & vbCrLf &
-            "        </DL><p>" & vbCrLf & "    </DL><p>" & vbCrLf & "    <DT><A HREF=""http://top.example/"">Top</A>" & vbCrLf & "</DL><p>" & vbCrLf)
-        Dim listed As String() = Nothing
-        Try
-            Assert.Equal({"Folder", "Inner", "Sub", "Deep", "Top"}, AllTexts(tree.Nodes))
-            For Each n As TreeNode In {tree.Nodes(1), tree.Nodes(0).Nodes(0), tree.Nodes(0).Nodes(1).Nodes(0)}
-                Assert.Equal("http://" & n.Text.ToLower() & ".example/", Call_("basFavCode", "GetFavURL", n.Name))
-            Next
-            ' Alt+Q: the 整理 window lists every entry under its root.
-            Drive("FavEditWin", Sub(f)
-                                    listed = AllTexts(CType(Ctl(f, "FavTree"), TreeView).Nodes)
-                                    f.Close()
-                                End Sub)
-            Call_("MainCode", "MainKeyEvent", tree, CShort(Keys.Q), CShort(4))
-            Assert.Equal({"お気に入り", "Folder", "Inner", "Sub", "Deep", "Top"}, listed)
-        Finally
-            Close()
-        End Try
+            "        </DL><p>" & vbCrLf & "    </DL><p>" & vbCrLf & "    <DT><A HREF=""http://top.example/"">Top</A>" & vbCrLf & "</DL><p>" & vbCrLf
+        Dim folder As Func(Of Integer, String, String) = Function(id, name) "#FOLDER" & vbCrLf & vbTab & "ID=" & id & vbCrLf & vbTab & "NAME=" & name & vbCrLf & vbCrLf
+        Dim link As Func(Of Integer, String, String) = Function(id, name) "#URL" & vbCrLf & vbTab & "ID=" & id & vbCrLf & vbTab & "NAME=" & name & vbCrLf & vbTab & "URL=http://" & name.ToLower() & ".example/" & vbCrLf & vbCrLf
+        Dim adr As String = "Opera Hotlist version 2.0" & vbCrLf & vbCrLf & folder(11, "Folder") & link(12, "Inner") & folder(13, "Sub") & link(14, "Deep") &
+            "-" & vbCrLf & vbCrLf & "-" & vbCrLf & vbCrLf & link(15, "Top")
+        For Each bookmarks As Tuple(Of Integer, String, String) In {Tuple.Create(1, "bookmarks.html", html), Tuple.Create(2, "opera6.adr", adr)}
+            Dim tree As TreeView = Fav(bookmarks.Item1, bookmarks.Item2, bookmarks.Item3)
+            Dim listed As String() = Nothing
+            Try
+                Assert.Equal({"Folder", "Inner", "Sub", "Deep", "Top"}, AllTexts(tree.Nodes))
+                For Each n As TreeNode In {tree.Nodes(1), tree.Nodes(0).Nodes(0), tree.Nodes(0).Nodes(1).Nodes(0)}
+                    Assert.Equal("http://" & n.Text.ToLower() & ".example/", Call_("basFavCode", "GetFavURL", n.Name))
+                Next
+                ' Alt+Q: the 整理 window lists every entry under its root.
+                Drive("FavEditWin", Sub(f)
+                                        listed = AllTexts(CType(Ctl(f, "FavTree"), TreeView).Nodes)
+                                        f.Close()
+                                    End Sub)
+                Call_("MainCode", "MainKeyEvent", tree, CShort(Keys.Q), CShort(4))
+                Assert.Equal({"お気に入り", "Folder", "Inner", "Sub", "Deep", "Top"}, listed)
+            Finally
+                Close()
+            End Try
+        Next
     End Sub
 
     <Fact>

@@ -81,10 +81,6 @@ Public Class FavEditWin
         End Select
     End Sub
 
-    Private Function IsFolderType() As Boolean
-        Return EnvValue.FavType = FAVTYPE.HMNET OrElse (EnvValue.FavType = FAVTYPE.AUTO AndAlso EnvValue.FavSubType = 0)
-    End Function
-
     Private Sub FavTree_BeforeExpand(sender As Object, e As TreeViewCancelEventArgs) Handles FavTree.BeforeExpand
         If e.Node.Nodes.Count = 0 OrElse e.Node.FirstNode.Text <> "(なし)" Then Exit Sub
         e.Node.FirstNode.Remove()

@@ -158,7 +158,7 @@ Public Class FavWin
     Private Sub PFM_Delete_Click(sender As Object, e As EventArgs) Handles PFM_Delete.Click
         Dim objParent As TreeNode = Nothing
         If FavTree.SelectedNode Is Nothing Then Exit Sub
-        If EnvValue.FavType = FAVTYPE.HMNET Then
+        If IsFolderType() Then
             basSideWindowFunction.ShowDialog("faveditwin", 1, 0)
             Exit Sub
         End If

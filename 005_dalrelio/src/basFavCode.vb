@@ -981,7 +981,7 @@ FireFoxStep:
                     tndTmp = TreeCtl.Nodes.Add(strPreB, strSrcTitle, strImageKeyFav, strImageKeyDir)
                     SetNodeColor(TreeCtl, tndTmp)
                 Else
-                    tndTmp = TreeCtl.Nodes(strPreN).Nodes.Add(strPreN & strPreB, strSrcTitle, strImageKeyFav, strImageKeyDir)
+                    tndTmp = TreeCtl.Nodes.Find(strPreN, True)(0).Nodes.Add(strPreN & strPreB, strSrcTitle, strImageKeyFav, strImageKeyDir)
                     SetNodeColor(TreeCtl, tndTmp)
                 End If
                 parrstrFFBM(intTemp).ID = tndTmp.Name
@@ -1025,7 +1025,7 @@ FireFoxStep:
                         tndTmp = TreeCtl.Nodes.Add(strTitle, strSrcTitle, strImageKeyUrl, strImageKeyUrl)
                         SetNodeColor(TreeCtl, tndTmp)
                     Else
-                        tndTmp = TreeCtl.Nodes(strPreN).Nodes.Add(strTitle, strSrcTitle, strImageKeyUrl, strImageKeyUrl)
+                        tndTmp = TreeCtl.Nodes.Find(strPreN, True)(0).Nodes.Add(strTitle, strSrcTitle, strImageKeyUrl, strImageKeyUrl)
                         SetNodeColor(TreeCtl, tndTmp)
                     End If
                 End If

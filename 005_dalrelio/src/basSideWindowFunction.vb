@@ -15,6 +15,13 @@ Module basSideWindowFunction
 
     End Sub
     ''' <summary>
+    ''' The favourites are a folder of .url files (HMNET, or AUTO with sub type 0): the 整理 window
+    ''' deletes and moves its files and folders.
+    ''' </summary>
+    Public Function IsFolderType() As Boolean
+        Return EnvValue.FavType = FAVTYPE.HMNET OrElse (EnvValue.FavType = FAVTYPE.AUTO AndAlso EnvValue.FavSubType = 0)
+    End Function
+    ''' <summary>
     ''' DeleteFavItem rewrites only the #FOLDER/#URL format: for an HTML bookmark file this says that
     ''' its entries can't be deleted, and returns False.
     ''' </summary>
