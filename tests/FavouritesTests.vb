@@ -223,6 +223,11 @@ Public Class FavouritesTests
         End Try
     End Sub
 
+    ' A #URL record of a #FOLDER/#URL bookmark file, linking to http://<name>.example/.
+    Private Shared Function AdrLink(id As Integer, name As String) As String
+        Return "#URL" & vbCrLf & vbTab & "ID=" & id & vbCrLf & vbTab & "NAME=" & name & vbCrLf & vbTab & "URL=http://" & name.ToLower() & ".example/" & vbCrLf & vbCrLf
+    End Function
+
     ' Every node of a tree, depth first.
     Private Function AllTexts(nodes As TreeNodeCollection) As String()
         Return nodes.Cast(Of TreeNode)().SelectMany(Function(n) {n.Text}.Concat(AllTexts(n.Nodes))).ToArray()
@@ -236,9 +241,8 @@ Public Class FavouritesTests
             "        <DT><H3>Sub</H3>" & vbCrLf & "        <DL><p>" & vbCrLf & "            <DT><A HREF=""http://deep.example/"">Deep</A>" & vbCrLf &
             "        </DL><p>" & vbCrLf & "    </DL><p>" & vbCrLf & "    <DT><A HREF=""http://top.example/"">Top</A>" & vbCrLf & "</DL><p>" & vbCrLf
         Dim folder As Func(Of Integer, String, String) = Function(id, name) "#FOLDER" & vbCrLf & vbTab & "ID=" & id & vbCrLf & vbTab & "NAME=" & name & vbCrLf & vbCrLf
-        Dim link As Func(Of Integer, String, String) = Function(id, name) "#URL" & vbCrLf & vbTab & "ID=" & id & vbCrLf & vbTab & "NAME=" & name & vbCrLf & vbTab & "URL=http://" & name.ToLower() & ".example/" & vbCrLf & vbCrLf
-        Dim adr As String = "Opera Hotlist version 2.0" & vbCrLf & vbCrLf & folder(11, "Folder") & link(12, "Inner") & folder(13, "Sub") & link(14, "Deep") &
-            "-" & vbCrLf & vbCrLf & "-" & vbCrLf & vbCrLf & link(15, "Top")
+        Dim adr As String = "Opera Hotlist version 2.0" & vbCrLf & vbCrLf & folder(11, "Folder") & AdrLink(12, "Inner") & folder(13, "Sub") & AdrLink(14, "Deep") &
+            "-" & vbCrLf & vbCrLf & "-" & vbCrLf & vbCrLf & AdrLink(15, "Top")
         For Each bookmarks As Tuple(Of Integer, String, String) In {Tuple.Create(1, "bookmarks.html", html), Tuple.Create(2, "opera6.adr", adr)}
             Dim tree As TreeView = Fav(bookmarks.Item1, bookmarks.Item2, bookmarks.Item3)
             Dim listed As String() = Nothing
@@ -308,11 +312,10 @@ Public Class FavouritesTests
 
     <Fact>
     Public Sub DeletingFromAnAdrFileRewritesItWithoutTheEntry()
-        Dim rec As Func(Of Integer, String, String) = Function(id, name) "#URL" & vbCrLf & vbTab & "ID=" & id & vbCrLf & vbTab & "NAME=" & name & vbCrLf & vbTab & "URL=http://" & name & ".example/" & vbCrLf & vbCrLf
-        Dim tree As TreeView = Fav(2, "opera.adr", "Opera Hotlist version 2.0" & vbCrLf & vbCrLf & rec(11, "One") & rec(12, "Two") & rec(13, "Three"))
+        Dim tree As TreeView = Fav(2, "opera.adr", "Opera Hotlist version 2.0" & vbCrLf & vbCrLf & AdrLink(11, "One") & AdrLink(12, "Two") & AdrLink(13, "Three"))
         Try
             DeleteTwice(tree, "One", "Three")
-            Assert.Equal(("Opera Hotlist version 2.0" & vbCrLf & vbCrLf & rec(11, "Two")).TrimEnd(), File.ReadAllText(Path.Combine(mDir, "opera.adr")).TrimEnd())
+            Assert.Equal(("Opera Hotlist version 2.0" & vbCrLf & vbCrLf & AdrLink(11, "Two")).TrimEnd(), File.ReadAllText(Path.Combine(mDir, "opera.adr")).TrimEnd())
             Assert.Equal({"Two"}, Texts(tree.Nodes))
         Finally
             Close()
