@@ -43,6 +43,8 @@ Public Class clsSystem
 
     Private Declare Sub Sleep Lib "kernel32" Alias "Sleep" (ByVal dwMilliseconds As Integer)
 
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As System.IntPtr) As Integer
+
     ''' <summary>
     ''' Flags are passed straight to SHGetFileInfo. GetIcon only gets an hIcon when SHGFI_ICON is
     ''' included.
@@ -219,12 +221,15 @@ Public Class clsSystem
                 Select Case ChkI1
                     Case 1
                         ' All comparisons are case-insensitive.
-                        If LCase(CheckProcess.MainModule.ModuleName) = LCase(Target) Then
-                            ' A match returns the main window handle. That handle is 0 when the
-                            ' process has no main window, which is the same value as not found.
-                            IsOpenWindow = CheckProcess.MainWindowHandle
-                            Exit Function
-                        End If
+                        Try
+                            If LCase(CheckProcess.MainModule.ModuleName) = LCase(Target) Then
+                                ' A match returns the main window handle. That handle is 0 when the
+                                ' process has no main window, which is the same value as not found.
+                                IsOpenWindow = CheckProcess.MainWindowHandle
+                                Exit Function
+                            End If
+                        Catch ex As Exception
+                        End Try
                     Case 2
                         If LCase(CheckProcess.MainWindowTitle) = LCase(Target) Then
                             IsOpenWindow = CheckProcess.MainWindowHandle
@@ -421,9 +426,10 @@ Public Class clsSystem
         RetVal = SHGetFileInfo(pszPath, 0, psfi, Marshal.SizeOf(psfi), Param)
 
         If False = RetVal.Equals(IntPtr.Zero) Then
-            ' Icon.FromHandle does not take ownership of hIcon, so disposing the returned Icon
-            ' does not destroy the shell's icon handle.
-            ret = Icon.FromHandle(psfi.hIcon)
+            ' Icon.FromHandle does not take ownership of hIcon, so the icon is copied and the
+            ' shell's icon handle is destroyed here.
+            ret = CType(Icon.FromHandle(psfi.hIcon).Clone(), Icon)
+            DestroyIcon(psfi.hIcon)
 
             GetIcon = ret
         Else
@@ -510,6 +516,7 @@ Public Class clsSystem
 
         ' After a wait, this Id may belong to a process that has already exited.
         ShellEx = proc.Id
+        proc.Dispose()
     End Function
 
 
@@ -589,6 +596,11 @@ Public Class clsSystem
 
         ' GetFolderPath returns an empty string for a folder the system cannot resolve.
         TargetFolder = Environment.GetFolderPath(FolderType)
+
+        If TargetFolder = "" Then
+            GetSpecialFolder = ""
+            Exit Function
+        End If
 
         ' True removes one trailing backslash. False makes sure the path ends with one.
         If CutEndFlg = True Then
