@@ -70,6 +70,11 @@ Public Class ImageViewWin
         'イメージパネルの参照を破棄しておく
         pctlImagePanel = Nothing
 
+        '表示中のイメージを破棄してファイルを解放する
+        Dim imgTemp As Image = Me.ImagePanel.Image
+        Me.ImagePanel.Image = Nothing
+        If imgTemp IsNot Nothing Then imgTemp.Dispose()
+
         '前回保存されているファイルが存在したら消しておく
         If pclsFS.CheckFile(pstrPrevImageFilename) = True Then
             ' Resetting the attributes first keeps a read-only or hidden flag from blocking the
@@ -363,6 +368,7 @@ Public Class ImageViewWin
             Else
                 ' This centres the image in the space left after the margin. A 300-wide panel with
                 ' a 200-wide image leaves (100 - FORMMARGIN_W) / 2 on the left.
+                HBar.Value = 0
                 ImagePanel.Left = CInt((BasePanel.Width - pclsCONTROL.FORMMARGIN_W - ImagePanel.Width) / 2)
                 HBar.Visible = False
             End If
@@ -381,6 +387,7 @@ Public Class ImageViewWin
                 ' which the Down, PageDown and End keys clamp to.
                 VBar.Maximum = VBar.Maximum + VBar.LargeChange
             Else
+                VBar.Value = 0
                 ImagePanel.Top = CInt((BasePanel.Height - pclsCONTROL.FORMMARGIN_W - ImagePanel.Height) / 2)
                 VBar.Visible = False
             End If
@@ -586,7 +593,7 @@ Public Class ImageViewWin
 
                 ' Only the four listed extensions write a file. Any other extension still records
                 ' the folder below.
-                Select Case LCase(Mid(.FileName, intTemp))
+                Select Case LCase(Mid(.FileName, Math.Max(intTemp, 1)))
                     Case ".bmp"
                         Me.ImagePanel.Image.Save(.FileName, System.Drawing.Imaging.ImageFormat.Bmp)
                     Case ".jpg"
