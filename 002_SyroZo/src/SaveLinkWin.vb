@@ -306,7 +306,7 @@ ERROR_EXIT:
                     strMSG = strMSG & "上書きしますか？"
 
                     '上書き時の確認
-                    If vbNo = MsgBox(strMSG, vbYesNo + vbCritical + vbQuestion + vbDefaultButton2, pstrMyName) Then
+                    If vbNo = MsgBox(strMSG, vbYesNo + vbQuestion + vbDefaultButton2, pstrMyName) Then
                         intCNT = InStrRev(pstrSLWFileName, IO.Path.DirectorySeparatorChar)
                         If intCNT <> 0 Then
                             ' The dialog reopens in the declined file's folder with the same name.
