@@ -185,7 +185,7 @@ Module basMainCode
         End If
         Call InfoErrorLog("Call SYROZO:MC:Main(CHECK1)")
 
-        Call InfoErrorLog("HNS:MC:Main(" & strTempMsgString & ")")
+        Call InfoErrorLog("HNS:MC:Main(" & MaskProxyAuthArg(strTempMsgString) & ")")
 
         '先頭のコマンドが空文字の場合には、
         '処理は行わないので、抜けてもらう。
@@ -474,6 +474,9 @@ Module basMainCode
                 ' viewer form is shown.
                 If 0 <> pclsSYS.IsOpenWindow("", pstrMyName, "") Then
                     If Not (pctlImagePanel Is Nothing) Then
+                        Dim imgPrev As Image = pctlImagePanel.Image
+                        pctlImagePanel.Image = Nothing
+                        If Not (imgPrev Is Nothing) Then imgPrev.Dispose()
                         If pclsFS.CheckFile(pstrPrevImageFilename) Then
                             Call SetAttr(pstrPrevImageFilename, vbNormal)
                             Call pclsFS.DeleteFile(pstrPrevImageFilename, clsFileSystem.FILEDELETEMODE.NoMessage)
@@ -684,6 +687,14 @@ Module basMainCode
 
         Exit Function
 
+    End Function
+
+    Private Function MaskProxyAuthArg(ByVal strArg As String) As String
+        Dim arrWork() As String = Split(strArg, ",")
+        If arrWork.Length > 8 AndAlso (arrWork(0) = "/gethttp" Or arrWork(0) = "/regethttp") AndAlso arrWork(6) = "1" Then
+            arrWork(8) = "*"
+        End If
+        Return Join(arrWork, ",")
     End Function
 
     ''' <summary>
