@@ -13,7 +13,7 @@ Public Class clsFileSystem
   Private Const MOVEFILE_COPY_ALLOWED = &H2
   Private Const MOVEFILE_DELAY_UNTIL_REBOOT = &H4
 
-  Private Declare Function MoveFileEx Lib "kernel32" Alias "MoveFileExA" (ByVal lpExistingFileName As String, ByVal lpNewFileName As String, ByVal dwFlags As Long) As Long
+  Private Declare Function MoveFileEx Lib "kernel32" Alias "MoveFileExA" (ByVal lpExistingFileName As String, ByVal lpNewFileName As String, ByVal dwFlags As Integer) As Integer
 
   Public Enum GFIII
     LastWriteTime '更新日時
@@ -132,7 +132,7 @@ Public Class clsFileSystem
       For Each Folder In My.Computer.FileSystem.GetDirectories( _
             ParentFolder)
 
-        ReDim Preserve ar_folderlist(cnt)
+        ReDim Preserve ar_folderlist(cnt - 1)
         ar_folderlist(cnt - 1) = Folder
         cnt += 1
       Next
@@ -163,7 +163,7 @@ Public Class clsFileSystem
           FileIO.SearchOption.SearchTopLevelOnly, _
           FileExt)
 
-      ReDim Preserve ar_fileList(cnt)
+      ReDim Preserve ar_fileList(cnt - 1)
       ar_fileList(cnt - 1) = Folder
       cnt += 1
     Next
@@ -186,6 +186,7 @@ Public Class clsFileSystem
 
     ' VB.NET Framework
     ar_fileCode = My.Computer.FileSystem.ReadAllBytes(Filename)
+    If Err.Number <> 0 Then Return Nothing
 
     Return GetCode(ar_fileCode)
 
@@ -259,7 +260,7 @@ Public Class clsFileSystem
     ' A null new name with MOVEFILE_DELAY_UNTIL_REBOOT schedules deletion at the next restart
     ' instead of a move.
     ret = MoveFileEx(Filename, vbNullString, MOVEFILE_DELAY_UNTIL_REBOOT)
-    If ret = 0 Then Return True
+    If ret <> 0 Then Return True
     Return False
   End Function
 
