@@ -52,7 +52,7 @@ Public Class clsOldFunction
 
     ''' <summary>
     ''' Returns the id of the thread that created the window; the process id comes back through the
-    ''' ByRef argument, which callers here ignore.
+    ''' ByRef argument.
     ''' </summary>
     Private Declare Function GetWindowThreadProcessId Lib "user32" _
                                                       (ByVal hwnd As Integer, _
@@ -78,6 +78,31 @@ Public Class clsOldFunction
     ''' Returns nonzero when the window was brought to the foreground.
     ''' </summary>
     Private Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Integer) As Integer
+
+    Private Declare Function GetCurrentThreadId Lib "kernel32" () As Integer
+
+    Private Declare Function SystemParametersInfoValue Lib "user32" _
+                                                       Alias "SystemParametersInfoA" _
+                                                       (ByVal uiAction As Integer, _
+                                                        ByVal uiParam As Integer, _
+                                                        ByVal pvParam As IntPtr, _
+                                                        ByVal fWinIni As Integer) As Integer
+
+    Private Declare Function OpenProcess Lib "kernel32" _
+                                         (ByVal dwDesiredAccess As Integer, _
+                                          ByVal bInheritHandle As Integer, _
+                                          ByVal dwProcessId As Integer) As Integer
+
+    Private Declare Function GetModuleFileNameEx Lib "psapi" _
+                                                 Alias "GetModuleFileNameExA" _
+                                                 (ByVal hProcess As Integer, _
+                                                  ByVal hModule As Integer, _
+                                                  ByVal lpFileName As String, _
+                                                  ByVal nSize As Integer) As Integer
+
+    Private Declare Function CloseHandle Lib "kernel32" (ByVal hObject As Integer) As Integer
+
+    Private Const PROCESS_QUERY_INFORMATION_VM_READ As Integer = &H410
 
     '################################################################################
     ' 
@@ -195,7 +220,7 @@ Public Class clsOldFunction
         ForegroundthreadId = GetWindowThreadProcessId(hOld, uiDummyPid)
         '
         ' ---このフォアグラウンドプロセスのスレッドIDを取得------------------------------------
-        CurrentThreadId = Threading.Thread.CurrentThread.ManagedThreadId
+        CurrentThreadId = GetCurrentThreadId()
         'フォアグラウンド保護設定
         If (ForegroundthreadId <> CurrentThreadId) Then
             Me.AttachThreadInput(CurrentThreadId, ForegroundthreadId, 1)
@@ -205,9 +230,9 @@ Public Class clsOldFunction
         ret = SystemParametersInfo(SPI_GETFOREGROUNDLOCKTIMEOUT, 0, ost, 0)
         '
         ' ---システムのフォアグラウンドロック時間を０にする----------------------------------
-        ret = SystemParametersInfo(SPI_SETFOREGROUNDLOCKTIMEOUT, _
+        ret = SystemParametersInfoValue(SPI_SETFOREGROUNDLOCKTIMEOUT, _
                              ui, _
-                             0, _
+                             IntPtr.Zero, _
                              ui)
         ' Logs the result of the SET call, where nonzero means success. From here until the
         ' restore below, the lock is off for the whole system, so nothing slow should be added in
@@ -218,9 +243,9 @@ Public Class clsOldFunction
         ret = SetForegroundWindow(hwnd)
         '
         ' ---システムのフォアグラウンドロック時間を復元-------------------------------------
-        ret = SystemParametersInfo(SPI_SETFOREGROUNDLOCKTIMEOUT, _
+        ret = SystemParametersInfoValue(SPI_SETFOREGROUNDLOCKTIMEOUT, _
                              ui, _
-                             ost, _
+                             New IntPtr(ost), _
                              ui)
         ' The condition is the same as for the attach, so a detach happens only when an attach was
         ' made.
@@ -246,9 +271,16 @@ Public Class clsOldFunction
         ' The buffer holds 255 characters; the API writes the path followed by a null char.
         buf = Space(255)
         ' ---インスタンスハンドルを得る--------------------------------------------
-        InstanceHandle = GetWindowWord(hwnd, GWW_HINSTANCE)
+        Dim pid As Integer
+        Dim hProcess As Integer
+        GetWindowThreadProcessId(hwnd, pid)
+        hProcess = OpenProcess(PROCESS_QUERY_INFORMATION_VM_READ, 0, pid)
+        If hProcess = 0 Then
+            Return ""
+        End If
         'EXEフルパス名を得る
-        ret = GetModuleFileName(InstanceHandle, buf, Len(buf))
+        ret = GetModuleFileNameEx(hProcess, InstanceHandle, buf, Len(buf))
+        CloseHandle(hProcess)
         ' 0 means the call failed, and an empty string is returned.
         If ret = 0 Then
             Return ""
