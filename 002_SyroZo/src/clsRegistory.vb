@@ -72,11 +72,12 @@ Public Class clsRegistory
 
 
         rkey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(mstrSubKey, True)
+        If rkey Is Nothing Then Return New String() {}
 
 
         lngCntr = rkey.SubKeyCount
 
-        ReDim returnvalue(lngCntr)
+        ReDim returnvalue(lngCntr - 1)
         lngCntr = 0
 
         For Each strBuf In rkey.GetSubKeyNames
@@ -84,6 +85,7 @@ Public Class clsRegistory
             returnvalue(lngCntr) = strBuf
             lngCntr = lngCntr + 1
         Next
+        rkey.Close()
         Return returnvalue
     End Function
     ''' <summary>
@@ -101,7 +103,7 @@ Public Class clsRegistory
 
         lngCntr = rkey.ValueCount
 
-        ReDim returnvalue(lngCntr)
+        ReDim returnvalue(lngCntr - 1)
         lngCntr = 0
 
         For Each strBuf In rkey.GetValueNames
@@ -109,6 +111,7 @@ Public Class clsRegistory
             returnvalue(lngCntr) = strBuf
             lngCntr = lngCntr + 1
         Next
+        rkey.Close()
         Return returnvalue
         '
     End Function
@@ -162,7 +165,7 @@ Public Class clsRegistory
                 buf1 = vbNullString
                 buf2 = vbNullString
                 ret = WritePrivateProfileString(Section, buf1, buf2, FileName)
-            ElseIf Value = Nothing Then            '値数がNULLならキー項目及び値を削除
+            ElseIf Value Is Nothing Then            '値数がNULLならキー項目及び値を削除
                 buf2 = vbNullString
                 ret = WritePrivateProfileString(Section, key, _
                                                          buf2, FileName)
@@ -178,7 +181,7 @@ Public Class clsRegistory
                 buf2 = vbNullString
                 buf1 = vbNullString
                 ret = WritePrivateProfileString(Section, buf2, buf1, FileName)
-            ElseIf Value = Nothing Then            '値数がNULLならキー項目及び値を削除
+            ElseIf Value Is Nothing Then            '値数がNULLならキー項目及び値を削除
                 buf2 = vbNullString
                 ret = WritePrivateProfileString(Section, key, _
                                                          buf2, FileName)
@@ -229,9 +232,9 @@ Public Class clsRegistory
                 Case VariantType.String
                     buffer = CutQuote(DefBuf)
                 Case VariantType.Boolean
-                    buffer = CBool(CutQuote(DefBuf))
+                    buffer = CutQuote(DefBuf) <> "" AndAlso CBool(CutQuote(DefBuf))
                 Case VariantType.Integer, VariantType.Short
-                    buffer = CInt(CutQuote(DefBuf))
+                    buffer = If(CutQuote(DefBuf) = "", 0, CInt(CutQuote(DefBuf)))
                 Case Else
                     buffer = CutQuote(DefBuf)
             End Select
@@ -361,7 +364,7 @@ Public Class clsRegistory
                 rkey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(mstrSubKey, True)
                 If rkey Is Nothing Then Return False
                 rkey.DeleteValue(buf)
-
+                rkey.Close()
                 rkey = Nothing
                 ' GetValue reads the same hive through HKEY, which returns mhkHKey.
                 If GetValue(buf, buf2, v) Then Return False
@@ -369,6 +372,7 @@ Public Class clsRegistory
                 rkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(mstrSubKey, True)
                 If rkey Is Nothing Then Return False
                 rkey.DeleteValue(buf)
+                rkey.Close()
                 rkey = Nothing
                 If GetValue(buf, buf2, v) Then Return False
         End Select
@@ -449,6 +453,7 @@ L0:
                 ' Opened read-only just to test whether the key exists.
                 RegKey = Registry.CurrentUser.OpenSubKey(buf, False)
                 If RegKey Is Nothing Then Return False
+                RegKey.Close()
                 Registry.CurrentUser.DeleteSubKeyTree(buf)
                 RegKey = Nothing
                 ' Reopened to confirm the delete; a key found here is closed and reported as a
@@ -458,6 +463,7 @@ L0:
             Case REGTOPKEY.HKEY_LOCAL_MACHINE
                 RegKey = Registry.LocalMachine.OpenSubKey(buf, False)
                 If RegKey Is Nothing Then Return False
+                RegKey.Close()
                 Registry.LocalMachine.DeleteSubKeyTree(buf)
                 RegKey = Nothing
                 RegKey = Registry.LocalMachine.OpenSubKey(buf, False)
