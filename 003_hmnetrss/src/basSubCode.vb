@@ -51,6 +51,7 @@ Module basSubCode
         Dim wstr As String = ""
         Dim ix As Integer = 0
         Dim j As Integer = 0
+        Dim ampm As String = ""
 
         wstr = LCase(ADate)
 
@@ -84,7 +85,8 @@ Module basSubCode
             Mid(wstr, 11, 1) = " "
         End If
 
-        ' Cuts everything after the digits that follow the last colon, so a zone name is dropped.
+        ' Cuts everything after the digits that follow the last colon, so a zone name is dropped,
+        ' but an am or pm marker there is kept and added back.
         ' A "+hh:mm" or "-hh:mm" offset is cut at its colon and the text is scanned again. The
         ' offset is removed and never applied to the time.
         ix = InStrRev(wstr, ":")
@@ -94,6 +96,7 @@ Module basSubCode
                 j = j + 1
                 If Mid(wstr, j, 1) Like "[0-9]" Then
                 Else
+                    If (LTrim(Mid(wstr, j)) & " ") Like "[ap]m *" Then ampm = " " & Left(LTrim(Mid(wstr, j)), 2)
                     wstr = Mid(wstr, 1, j - 1)
                     ' A "-" after the first colon can only belong to an offset, because the date's
                     ' hyphens come before it.
@@ -110,6 +113,8 @@ Module basSubCode
                 End If
             Loop
         End If
+
+        wstr = wstr & ampm
 
         ' CDate raises an error if what is left is not a date.
         Return Format(CDate(wstr), "yyyy/MM/dd HH:mm")
