@@ -37,7 +37,7 @@ Public Class clsFileSystem
         NoMessage = 2
     End Enum
 
-    Private Declare Function MoveFileEx Lib "kernel32" Alias "MoveFileExA" (ByVal lpExistingFileName As String, ByVal lpNewFileName As String, ByVal dwFlags As Long) As Long
+    Private Declare Function MoveFileEx Lib "kernel32" Alias "MoveFileExA" (ByVal lpExistingFileName As String, ByVal lpNewFileName As String, ByVal dwFlags As Integer) As Integer
     Private Const MOVEFILE_COPY_ALLOWED As Integer = &H2
     Private Const MOVEFILE_DELAY_UNTIL_REBOOT As Integer = &H4
     Private Const MOVEFILE_REPLACE_EXISTING As Integer = &H1
@@ -299,6 +299,7 @@ ExitProc:
         dstfilename = CopyPath & "\" & FileName
 
         My.Computer.FileSystem.CopyFile(srcfilename, dstfilename, OverWriteFlg)
+        If 0 <> Err.Number Then Return False
         If Not Me.CheckFile(dstfilename) Then Return False
         Return True
 
