@@ -138,7 +138,7 @@ Public Class COMCls
     Public Function RegisterCOM(ByVal DllFilename As String) As Boolean
         On Error Resume Next
 
-        Dim ResultCode As Integer = 0
+        Dim ResultCode As Integer = -1
 
         'ファイルがない場合は失敗
         If CheckFile(DllFilename) = False Then
@@ -192,7 +192,7 @@ Public Class COMCls
     Public Function UnRegisterCOM(ByVal DllFilename As String) As Boolean
         On Error Resume Next
 
-        Dim ResultCode As Integer = 0
+        Dim ResultCode As Integer = -1
 
         'ファイルがない場合は失敗
         If CheckFile(DllFilename) = False Then
