@@ -65,7 +65,7 @@ Public Class clsFileSystem
     Alias "MoveFileExA" ( _
     ByVal lpExistingFileName As String, _
     ByVal lpNewFileName As String, _
-    ByVal dwFlags As Long) As Long
+    ByVal dwFlags As Integer) As Integer
 
     '----------------------------------------------------------------
     'フォルダを別フォルダに移動
@@ -198,7 +198,7 @@ Public Class clsFileSystem
             ' Only direct subfolders are listed, and a missing ParentFolder yields an empty array
             ' without listing.
             For Each FList In My.Computer.FileSystem.GetDirectories(ParentFolder)
-                ReDim Preserve ReturnValue(Cnt)
+                ReDim Preserve ReturnValue(Cnt - 1)
                 ReturnValue(Cnt - 1) = FList
                 Cnt = Cnt + 1
             Next
@@ -230,7 +230,7 @@ Public Class clsFileSystem
                                             FileIO.SearchOption.SearchTopLevelOnly, _
                                             FileExt _
                                             )
-            ReDim Preserve ReturnValue(Cnt)
+            ReDim Preserve ReturnValue(Cnt - 1)
             ReturnValue(Cnt - 1) = FList
             Cnt = Cnt + 1
         Next
@@ -321,14 +321,14 @@ Public Class clsFileSystem
         Dim rtn As Int32 = 0
 
         ''ファイル名に:\がある場合は次へ
-        If 0 <> InStr(1, Filename, ":\") Then Exit Function
+        If 0 = InStr(1, Filename, ":\") Then Exit Function
         ''ファイルがない場合は失敗
         If CheckFile(Filename) = False Then Exit Function
 
         ' The file stays in place until the restart.
         rtn = CInt(MoveFileEx(Filename, Nothing, MOVEFILE_DELAY_UNTIL_REBOOT))
         
-        If rtn = 0 Then
+        If rtn <> 0 Then
             DeleteFileForReboot = True : Exit Function
         End If
 

@@ -538,7 +538,7 @@ FavStep:
             ' Merge step: a folder whose key plus "@" already exists only loses its marker, and
             ' one missing from the saved order is appended. For example, a saved order "A, B"
             ' against disk contents "B, C" keeps B in place, appends C and leaves A marked.
-            For intTemp = 0 To lngFolderCount
+            For intTemp = 0 To lngFolderCount - 1
                 If strFolderList(intTemp) = "" Then Exit For
                 tndTmp = Nothing
                 tndTmp = TreeCtl.Nodes(strFolderList(intTemp) & "@")
@@ -553,7 +553,7 @@ FavStep:
                 End If
             Next
             If Mode = 0 Then
-                For intCount2 = 0 To lngFileCount
+                For intCount2 = 0 To lngFileCount - 1
                     If strFileList(intCount2) = "" Then Exit For
                     tndTmp = Nothing
                     tndTmp = TreeCtl.Nodes(strFileList(intCount2) & "@")
@@ -631,7 +631,7 @@ FavStep:
             Next
             If Mode = 0 Then
                 Dim intCount3 As Integer = 0
-                For intCount3 = 0 To lngFileCount
+                For intCount3 = 0 To lngFileCount - 1
                     If strFileList(intCount3) = "" Then Exit For
                     strTempU = CStr(pclsFS.GetFileInfo(strFileList(intCount3), clsFileSystem.GFIII.Name))
                     intTemp = InStrRev(LCase(strTempU), ".url")
@@ -695,7 +695,7 @@ FavStep:
             End If
         Next
         On Error Resume Next
-        For intTemp = 0 To lngFolderCount
+        For intTemp = 0 To lngFolderCount - 1
             If strFolderList(intTemp) = "" Then Exit For
             strTempU = CStr(pclsFS.GetFileInfo(strFolderList(intTemp), clsFileSystem.GFIII.Name))
             tndTmp = Nothing
@@ -712,7 +712,7 @@ FavStep:
             End If
         Next
         If Mode = 0 Then
-            For intPos = 0 To lngFileCount
+            For intPos = 0 To lngFileCount - 1
                 If strFileList(intPos) = "" Then Exit For
                 strTempU = CStr(pclsFS.GetFileInfo(strFileList(intPos), clsFileSystem.GFIII.Name))
                 tndTmp = Nothing
