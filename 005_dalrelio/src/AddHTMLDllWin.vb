@@ -244,6 +244,11 @@ Public Class AddHTMLDllWin
 
         End If
 
+        If URLText.Items.Contains(URLText.Text) Then
+            URLText.Text = ""
+        End If
+        URLText.Items.Clear()
+
         strBuf = ""
         lngIDX = 0
         ' URLList is read from index 0 up until it returns an empty string, with at most 11
