@@ -105,7 +105,7 @@ Public Class BasicWin
             strOpt = ""
             pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
             pclsREG.SubKey = "Software\Evdeza\DalreLio\Authorization"
-            pclsREG.GetValue(pstrBasicURL, "", strOpt)
+            pclsREG.GetValue(pstrBWURL, "", strOpt)
             pclsREG.GetValue("BasicOpt", 0, intOpt)
             If intOpt = 1 Then
                 BasicOpt.CheckState = CheckState.Checked
@@ -113,9 +113,9 @@ Public Class BasicWin
 
             If strOpt <> "" Then
                 strOpt = ConvPassword(strOpt, CPCM.DECODE)
-                ' The decoded value is expected as "user:password". Only the first two parts of
-                ' the colon split are read.
-                strWRS = Split(strOpt, ":")
+                ' The decoded value is expected as "user:password". It is split at the first colon
+                ' only, so the password may hold colons.
+                strWRS = Split(strOpt, ":", 2)
                 BasicID.Text = strWRS(0)
                 BasicPass.Text = strWRS(1)
                 strOpt = ""
