@@ -409,10 +409,11 @@ L0:
         ' the list may be rebuilt while it is open.
         strName = objFeItem.Name
 
-        pfrmFTPRefWin = Nothing
-        pfrmFTPRefWin = New FTPRefWin
-        pfrmFTPRefWin.Mode = FTPRefWin.REFMODE.FLDS
-        pfrmFTPRefWin.ShowDialog()
+        Using frmRef As New FTPRefWin
+            pfrmFTPRefWin = frmRef
+            frmRef.Mode = FTPRefWin.REFMODE.FLDS
+            frmRef.ShowDialog()
+        End Using
         If strName <> "" Then
             objFeItem = Nothing
             ' Looks the item up by key. Nothing comes back if the entry no longer exists, and then
