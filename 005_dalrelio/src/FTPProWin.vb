@@ -150,7 +150,8 @@ Public Class FTPProWin
                         End If
                     Else
                         ' Answering Yes deletes OAKey, OAKey2 and OAToken2 at once, under the
-                        ' subkey named by the list's current text in lower case. Registry names
+                        ' subkey named by the new title in new mode, or by the list's current
+                        ' text in lower case in edit mode. Registry names
                         ' ignore case, so this is the same key that is later written with Title as
                         ' typed.
                         If SaveOpt.CheckState = CheckState.Unchecked Then
@@ -162,7 +163,7 @@ Public Class FTPProWin
                             If MsgBoxResult.Yes = MsgBox(strWork, MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, pstrMyName) Then
                                 With pclsREG
                                     .HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
-                                    .SubKey = "Software\Evdeza\DalreLio\FTP\" & LCase(pfrmFTPSetupWin.FTPList.Text)
+                                    .SubKey = "Software\Evdeza\DalreLio\FTP\" & If(pintFPWShowMode = 1, Title.Text, LCase(pfrmFTPSetupWin.FTPList.Text))
                                     .DeleteKey("OAKey")
                                     .DeleteKey("OAKey2")
                                     .DeleteKey("OAToken2")
@@ -564,15 +565,17 @@ Public Class FTPProWin
             End If
             .SetValue("ConvAddressOpt", CInt(ConvAddressOpt.CheckState))
 
-            ' Looks for every registered entry whose HostAddress equals HostName2.Text, ignoring
+            ' Looks for every registered entry whose HostAddress equals the entry's address
+            ' (HostName2.Text for Dropbox and OneDrive, HostName.Text for FTP), ignoring
             ' case. For example, with three entries on one address and one of them already using
             ' ConvAddressOpt, IsHitServerCount returns 3. CheckUCACount then returns 2, and
             ' strArray keeps those two names.
             strArray = Nothing
-            If IsHitServerCount(HostName2.Text, strArray) > 1 Then
+            strWork = If(blnIsDropbox Or blnIsSkydrive, HostName2.Text, HostName.Text)
+            If IsHitServerCount(strWork, strArray) > 1 Then
                 If CheckUCACount(strArray) > 0 Then
                     strWork2 = ""
-                    strWork2 &= "　登録されているサーバー内に、" & HostName2.Text & " をドメイン登録"
+                    strWork2 &= "　登録されているサーバー内に、" & strWork & " をドメイン登録"
                     strWork2 &= "している登録サーバーが複数あり、「登録名に変換して運用する」オプション"
                     strWork2 &= "を使用する様に設定されていない登録サーバーが存在します。" & vbCrLf & vbCrLf
                     strWork2 &= "　全ての登録サーバーで、「登録名に変換して運用する」オプションを設定した方が、"
@@ -868,6 +871,7 @@ Public Class FTPProWin
                 If SyncOpt.CheckState = CheckState.Unchecked Then
                     Label10.Enabled = False
                     RDir.Enabled = False
+                    FKey.Enabled = False
                     Label11.Enabled = False
                     SDir.Enabled = False
                 End If
