@@ -29,13 +29,6 @@ Public Class FTPSetupWin
     '***************************************************************
     Private Sub FTPSetupWin_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
 
-        pintTopWindowHwnd = 0
-        ' The show mode is undone only when Load's SetDialogShowMode call returned 1. Load presets
-        ' -1, so an exception in that call leaves nothing to undo.
-        If Me.mintHMWindowMode = 1 Then
-            pclsHM.SetDialogShowMode(HM_HWnd, Me.Handle, False)
-        End If
-
         With pclsREG
             .HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
             .SubKey = "Software\Evdeza\DalreLio\Config"
@@ -115,7 +108,14 @@ Public Class FTPSetupWin
             End If
         End With
 
-        pintTopWindowHwnd = 0
+        If Not e.Cancel Then
+            pintTopWindowHwnd = 0
+            ' The show mode is undone only when Load's SetDialogShowMode call returned 1. Load presets
+            ' -1, so an exception in that call leaves nothing to undo.
+            If Me.mintHMWindowMode = 1 Then
+                pclsHM.SetDialogShowMode(HM_HWnd, Me.Handle, False)
+            End If
+        End If
 
     End Sub
 
