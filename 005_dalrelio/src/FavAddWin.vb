@@ -274,7 +274,7 @@ TYPE_FF_LIST:
 
 TYPE_FILE_LIST:
         ' From here on, error 52 (bad file name) shows the character list and leaves. Any other
-        ' error resumes at the statement after the one that failed.
+        ' error shows its description and leaves.
         On Error GoTo ERROR_HANDLE
 
         strFolderID = FavTree.SelectedNode.Name
@@ -447,7 +447,7 @@ TYPE_IE_LIST:
 
         pclsFS.TextFileWrite(EnvValue.FavFilePath, strData, False, clsFileSystem.FILEENCODETYPE.UTF8)
 
-        FavTree.Nodes.Item(TempStr1).Expand()
+        InputNode.Expand()
         InputNode.EnsureVisible()
         FavTree.SelectedNode = InputNode
 
@@ -612,7 +612,7 @@ TYPE_FF_LIST:
 
         pclsFS.TextFileWrite(EnvValue.FavFilePath, strData, False, clsFileSystem.FILEENCODETYPE.UTF8)
 
-        FavTree.Nodes.Item(TempStr1).Expand()
+        InputNode.Expand()
         InputNode.EnsureVisible()
         FavTree.SelectedNode = InputNode
 
@@ -629,7 +629,8 @@ ERROR_HANDLE:
                 MsgBox(strMessageString, MsgBoxStyle.Critical, pstrMyName)
                 Exit Sub
         End Select
-        Resume Next
+        MsgBox(Err.Description, MsgBoxStyle.Critical, pstrMyName)
+        Exit Sub
 
     End Sub
 
@@ -947,10 +948,10 @@ TYPE_IE_LIST:
         '＜正規化＞END
 
         '   新規項目追加
-        InputNode = FavTree.Nodes(TempStr1).Nodes.Add(TempStr1 & NewFolderID, _
+        InputNode = InputNode.Nodes.Add(TempStr1 & "F" & NewFolderID, _
                 InputFolderName, mstrCloseIcon, mstrOpenIcon)
         SetNodeColor(FavTree, InputNode)
-        FavTree.Nodes(TempStr1).Expand()
+        InputNode.Parent.Expand()
         InputNode.EnsureVisible()
         FavTree.SelectedNode = InputNode
 
@@ -1121,10 +1122,10 @@ TYPE_FF_LIST:
         Next
 
         '   新規項目追加
-        InputNode = FavTree.Nodes(TempStr1).Nodes.Add(TempStr1 & NewFolderID, _
+        InputNode = InputNode.Nodes.Add(TempStr1 & NewFolderID, _
                 InputFolderName, mstrCloseIcon, mstrOpenIcon)
         SetNodeColor(FavTree, InputNode)
-        FavTree.Nodes(TempStr1).Expand()
+        InputNode.Parent.Expand()
         InputNode.EnsureVisible()
         FavTree.SelectedNode = InputNode
 
