@@ -420,10 +420,11 @@ Public Class FavMoveWin
                     MsgBox("移動元と移動先のフォルダが同じです。", MsgBoxStyle.Critical, pstrMyName)
                     Exit Sub
                 End If
-                ' Node names are folder paths, so a destination whose name contains the source's
-                ' name lies inside it. For example, "C:\Fav\A\B" contains "C:\Fav\A". Picking the
+                ' A folder's node name is its parent's name, "F" and its ID, so a destination whose
+                ' name starts with the source's name and "F" lies inside it. For example,
+                ' "FavRootF1F5" lies inside "FavRootF1", but "FavRootF11" does not. Picking the
                 ' source folder itself is refused the same way.
-                If InStr(1, FavTree.SelectedNode.Name, objNode.Name) <> 0 Then
+                If FavTree.SelectedNode.Name = objNode.Name OrElse InStr(1, FavTree.SelectedNode.Name, objNode.Name & "F") = 1 Then
                     MsgBox("移動元フォルダ配下のフォルダへの移動はできません。", MsgBoxStyle.Critical, pstrMyName)
                     Exit Sub
                 End If
@@ -441,7 +442,7 @@ Public Class FavMoveWin
                     MsgBox("移動元と移動先のフォルダが同じです。", MsgBoxStyle.Critical, pstrMyName)
                     Exit Sub
                 End If
-                If InStr(1, FavTree.SelectedNode.Name, objNode.Name) <> 0 Then
+                If FavTree.SelectedNode.Name = objNode.Name OrElse InStr(1, FavTree.SelectedNode.Name, objNode.Name & "F") = 1 Then
                     MsgBox("移動元フォルダ配下のフォルダへの移動はできません。", MsgBoxStyle.Critical, pstrMyName)
                     Exit Sub
                 End If
@@ -462,7 +463,7 @@ Public Class FavMoveWin
                             MsgBox("移動元と移動先のフォルダが同じです。", MsgBoxStyle.Critical, pstrMyName)
                             Exit Sub
                         End If
-                        If InStr(1, FavTree.SelectedNode.Name, objNode.Name) <> 0 Then
+                        If FavTree.SelectedNode.Name = objNode.Name OrElse InStr(1, FavTree.SelectedNode.Name, objNode.Name & "F") = 1 Then
                             MsgBox("移動元フォルダ配下のフォルダへの移動はできません。", MsgBoxStyle.Critical, pstrMyName)
                             Exit Sub
                         End If
@@ -478,7 +479,7 @@ Public Class FavMoveWin
                             MsgBox("移動元と移動先のフォルダが同じです。", MsgBoxStyle.Critical, pstrMyName)
                             Exit Sub
                         End If
-                        If InStr(1, FavTree.SelectedNode.Name, objNode.Name) <> 0 Then
+                        If FavTree.SelectedNode.Name = objNode.Name OrElse InStr(1, FavTree.SelectedNode.Name, objNode.Name & "F") = 1 Then
                             MsgBox("移動元フォルダ配下のフォルダへの移動はできません。", MsgBoxStyle.Critical, pstrMyName)
                             Exit Sub
                         End If
