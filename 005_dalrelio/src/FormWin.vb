@@ -434,7 +434,7 @@ Public Class FormWin
             .Visible = True
             ' The bar spans the editor window width taken on load (mrectHM.Width), not the panel
             ' width.
-            .SetBounds(0, NowLine * HTML_LINE_HIGHT + (HTML_LINE_HIGHT - .Width) / 2, Me.mrectHM.Width, 6)
+            .SetBounds(0, NowLine * HTML_LINE_HIGHT + (HTML_LINE_HIGHT - 6) / 2, Me.mrectHM.Width, 6)
             NowLI = Me.TagList.Items.Add(.Name)
             Me.marrControls(NowLI.Index) = HTMLHR(ObjectIndex)
         End With
@@ -463,6 +463,8 @@ Public Class FormWin
                     For i = 0 To Me.TagList.Items.Count - 1
                         If HTMLRadio(i).Name = Me.TagList.Items(Me.TagList.Items.Count - 1).Text Then Exit For
                     Next
+                Else
+                    Exit Sub
                 End If
                 If HTMLRadio.Length > i Then
                     ' Only text directly after the label tag is taken. When a tag follows instead,
@@ -541,7 +543,7 @@ Public Class FormWin
             If InStr(1, LCase(TempTag), "disabled", CompareMethod.Text) = 0 Then .Enabled = True Else .Enabled = False
             Dim pos As Integer = 0
             Dim strTempText1 As String = ""
-            If InStr(1, LCase(TempTag), "readonly", CompareMethod.Text) = 0 Then .Enabled = True Else .Enabled = False
+            If InStr(1, LCase(TempTag), "readonly", CompareMethod.Text) <> 0 Then .ReadOnly = True
             ' A saved non-empty value wins over the content between the tags.
             pos = InStr(1, LCase(FormBuf), "</textarea>", CompareMethod.Text)
             strTemp = Mid(FormBuf, 1, pos - 1)
@@ -1159,7 +1161,7 @@ Public Class FormWin
         If strTempText <> "" Then
             HTMLText(ObjectIndex).Text = strTempText
         Else
-            HTMLText(ObjectIndex).Text = CheckHTMLTag(GetTagElement(TempTag, "value="))
+            HTMLText(ObjectIndex).Text = CheckHTMLTag(GetTagElement(TempTag, "value=")).Replace("&&", "&")
         End If
         strTempText = GetTagElement(TempTag, "size=")
         If strTempText = "" Then strTempText = "30"
@@ -2766,7 +2768,7 @@ Public Class FormWin
                                 strTempSubmitBtnStr = Mid(strTempSubmitBtnStr, intCont + 1)
                                 intRetValue = CInt(Mid(strTempSubmitBtnStr, 1, InStr(1, strTempSubmitBtnStr, ")", CompareMethod.Text) - 1))
                             Else
-                                intRetValue = CInt(Mid(strTempSubmitBtnStr, Len("HTML_Button") + 1))
+                                intRetValue = CInt(Mid(strTempSubmitBtnStr, Len(TAGNAME_HTMLBUTTON) + 1))
                             End If
                             Exit For
                         Else
@@ -2778,7 +2780,7 @@ Public Class FormWin
         End If
         If intRetValue <> -1 Then
             Dim TempButton As Button = Nothing
-            TempButton = CType(marrControls(intCount), Button)
+            TempButton = CType(marrControls(j), Button)
             TempButton.Focus()
             Application.DoEvents()
             HTMLButton_Click(TempButton, New System.EventArgs)
@@ -2805,14 +2807,20 @@ Public Class FormWin
                         If Me.marrControls(i) Is Nothing Then Exit Select
                         OPPanel = CType(Me.marrControls(i).Parent, Panel)
                         OPPanel.Controls.Remove(Me.marrControls(i))
+                        Me.marrControls(i).Dispose()
                         Me.marrControls(i) = Nothing
                         If OPPanel.Controls.Count = 0 Then
                             HTMLPanel.Controls.Remove(OPPanel)
+                            OPPanel.Dispose()
                         End If
                 End Select
                 If Me.marrControls(i) Is Nothing Then Exit For
                 HTMLPanel.Controls.Remove(Me.marrControls(i))
+                Me.marrControls(i).Dispose()
                 Me.marrControls(i) = Nothing
+            Next
+            For i = HTMLPanel.Controls.Count - 1 To 0 Step -1
+                HTMLPanel.Controls(i).Dispose()
             Next
             HTMLPanel.Controls.Clear()
         End If
