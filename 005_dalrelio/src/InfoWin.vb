@@ -57,13 +57,14 @@ Public Class InfoWin
         ' Wraps the message by growing a prefix in the hidden auto-size DLabel. When the prefix
         ' gets too wide, a newline goes before its last character and the scan restarts from the
         ' beginning.
-        For pintCount = 0 To Len(pstrWork)
+        Do While pintCount <= Len(pstrWork)
             Me.DLabel.Text = Mid(pstrWork, 1, pintCount)
             If Me.DLabel.Width > pintWindowWidth Then
                 pstrWork = Mid(pstrWork, 1, pintCount - 1) & vbNewLine & Mid(pstrWork, pintCount)
                 pintCount = 0
             End If
-        Next
+            pintCount += 1
+        Loop
 
         Me.Label1.Text = pstrWork
 
