@@ -249,7 +249,7 @@ PASS_CHECK:
                 If pstrIWCFolder = "" Then GoTo REENT_CREATENEWFOLDER
 
                 'Check The Specified Folder
-                If pclsFS.CheckFile(pstrIWCFolder & "\" & Me.FolderName.Text) = True Then
+                If pclsFS.CheckFolder(pstrIWCFolder & "\" & Me.FolderName.Text) = True Then
                     MsgBox("既に同名のフォルダが存在します。", MsgBoxStyle.Critical, pstrMyName)
                     Me.FolderName.Focus()
                     Exit Sub
