@@ -123,6 +123,9 @@ Public Class LoginWin
         Next
         '
         pintLIWKeycode = -1
+        '
+        'F1キーをフォームで受け取る
+        Me.KeyPreview = True
         UserName.Text = pstrLIWUserName
         Password.Text = pstrLIWPassword
         '
