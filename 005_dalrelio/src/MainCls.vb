@@ -678,9 +678,10 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                     LoadFile = ""
                     Exit Function
                 End If
-                ' The copy is written in the code page the source was detected in, so the host
-                ' reads it with the same encoding.
+                ' The copy is written in the code page the source was detected in, or Shift_JIS
+                ' when none is detected, so the host reads it with the same encoding.
                 clsDT = pclsFS.CheckFileCode(strTempfile)
+                If clsDT Is Nothing Then clsDT = System.Text.Encoding.GetEncoding(932)
                 strTempfile = pclsFS.TextFileReadAll(strTempfile, clsDT.CodePage)
                 ' Any existing target is deleted first so the output holds only this copy.
                 If pclsFS.CheckFile(FileName) = True Then pclsFS.DeleteFile(FileName, clsFileSystem.FILEDELETEMODE.NoMessage)
@@ -1451,7 +1452,7 @@ FTPDIALOGEXIT:
         lngWork = 0
 
         ' The scan stops at the first empty key name.
-        For intCnt = 0 To varParam.Length
+        For intCnt = 0 To varParam.Length - 1
             If varParam(intCnt) = "" Then
                 Exit For
             End If
@@ -2600,6 +2601,7 @@ FTPDIALOGEXIT:
                         ' Busy state and history handling match LoadFile, repeated here because
                         ' the post bypasses LoadFile.
                         pintAccessMode = strpFtp.Protcol
+                        intCode = pintAccessMode
 
                         Select Case intCode
                             Case 0, 2, 4, 5 'ローカルファイル、http、http(post）、file
@@ -2629,8 +2631,8 @@ FTPDIALOGEXIT:
                                     pbolAnalysis = .Analysis
                                 End With
                                 pstrTrueURL = strTrueURL
-                                If pclsFS.CheckFile(FileName) = True Then
-                                    pstrPageTitle = GetPageTitle(ParentHwnd, FileName)
+                                If pclsFS.CheckFile(FileName2) = True Then
+                                    pstrPageTitle = GetPageTitle(ParentHwnd, FileName2)
                                     If pstrPageTitle = "" Then
                                         pstrPageTitle = pstrTrueURL
                                     End If
@@ -2712,6 +2714,7 @@ FTPDIALOGEXIT:
                         End If
 
                         pintAccessMode = strpFtp2.Protcol
+                        intCode = pintAccessMode
 
                         Select Case intCode
                             Case 0, 2, 4, 5 'ローカルファイル、http、http(post）、file
@@ -2724,7 +2727,7 @@ FTPDIALOGEXIT:
                                     .RemoteDir = strpFtp2.RemoteDir
                                     .FileName = strpFtp2.Filename
                                     .Query = strpFtp2.Query
-                                    .QueryString = strQueryString
+                                    .QueryString = strFormValue
                                     .Fragment = strpFtp2.Fragment
                                     .URL = strTrueURL
                                     .ActiveFlg = True
@@ -2741,8 +2744,8 @@ FTPDIALOGEXIT:
                                     pbolAnalysis = .Analysis
                                 End With
                                 pstrTrueURL = strTrueURL
-                                If pclsFS.CheckFile(FileName) = True Then
-                                    pstrPageTitle = GetPageTitle(ParentHwnd, FileName)
+                                If pclsFS.CheckFile(FileName2) = True Then
+                                    pstrPageTitle = GetPageTitle(ParentHwnd, FileName2)
                                     If pstrPageTitle = "" Then
                                         pstrPageTitle = pstrTrueURL
                                     End If
@@ -2768,6 +2771,9 @@ FTPDIALOGEXIT:
                                 Cursor.Current = Cursors.Default
                                 Call Application.DoEvents()
                         End Select
+                        UnEnabledControl(1)
+                        RefreshControl(0)
+                        IconMove(3002)
                         objU = Nothing
                         ShowForm = strTrueURL
                     End If
@@ -2927,6 +2933,7 @@ FTPDIALOGEXIT:
                             End If
 
                             pintAccessMode = strpFtp.Protcol
+                            intCode = pintAccessMode
 
                             Select Case intCode
                                 Case 0, 2, 4, 5 'ローカルファイル、http、http(post）、file
@@ -2956,8 +2963,8 @@ FTPDIALOGEXIT:
                                         pbolAnalysis = .Analysis
                                     End With
                                     pstrTrueURL = strTrueURL
-                                    If pclsFS.CheckFile(FileName) = True Then
-                                        pstrPageTitle = GetPageTitle(ParentHwnd, FileName)
+                                    If pclsFS.CheckFile(FileName2) = True Then
+                                        pstrPageTitle = GetPageTitle(ParentHwnd, FileName2)
                                         If pstrPageTitle = "" Then
                                             pstrPageTitle = pstrTrueURL
                                         End If
@@ -2987,6 +2994,7 @@ FTPDIALOGEXIT:
                     Case 2 '   確定
                         strTrueURL = LoadFile(ParentHwnd, strTrueURL, FileName2)
                 End Select
+                UnEnabledControl(1)
                 RefreshControl(0)
                 IconMove(3002)
                 ShowForm = strTrueURL
@@ -3139,10 +3147,10 @@ FTPDIALOGEXIT:
         ' An existing file is not overwritten. A counter in brackets goes before the extension,
         ' for example report.pdf becomes report[0].pdf, or report[1].pdf if that exists too.
         If pclsFS.CheckFile(strFixFilename) = True Then
-            intPos = InStrRev(strFixFilename, "/")
+            intPos = Math.Max(InStrRev(strFixFilename, "/"), InStrRev(strFixFilename, "\"))
             intCode = InStrRev(strFixFilename, ".")
             If intCode Then
-                ' A dot counts as an extension only when it comes after the last "/".
+                ' A dot counts as an extension only when it comes after the last "/" or "\".
                 If intPos < intCode Then 'ファイル名に.があった時の対応
                     strExt = Mid(strFixFilename, intCode)
                     strFixFilename = Mid(strFixFilename, 1, intCode - 1)
