@@ -46,8 +46,8 @@ Partial Module MainCode
         '/*  ツールバーのアイテムを取得                   */
         '/* --------------------------------------------- */
         For i = 0 To CShort(ToolbarCtl.Items.Count - 1)
-            ' Items whose name is not listed here, such as the SPACE separators, add nothing to
-            ' the saved string.
+            ' SPACE separators are saved as a single-space token. Other items whose name is not
+            ' listed here add nothing to the saved string.
             Select Case ToolbarCtl.Items(i).Name
                 Case TB_HTTP_PREV
                     strBuffer = strBuffer & "PREV,"
@@ -73,6 +73,10 @@ Partial Module MainCode
                     strBuffer = strBuffer & "ADDRESS,"
                 Case TB_HTTP_SEARCHBOX
                     strBuffer = strBuffer & "SEARCHBOX,"
+                Case Else
+                    If ToolbarCtl.Items(i).Name.StartsWith("SPACE") Then
+                        strBuffer = strBuffer & " ,"
+                    End If
             End Select
         Next
 
