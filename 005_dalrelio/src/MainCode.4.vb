@@ -170,7 +170,7 @@ Partial Module MainCode
                                         ' Only a node with the "ICON:RSS" image key reloads the
                                         ' feed. Any other node, or a closed side window, reloads
                                         ' the page instead.
-                                        Select Case pfrmFavWin.FavTree.SelectedNode.ImageKey
+                                        Select Case If(pfrmFavWin.FavTree.SelectedNode Is Nothing, "", pfrmFavWin.FavTree.SelectedNode.ImageKey)
                                             Case "ICON:RSS"
                                                 RSSReload()
                                             Case Else
@@ -334,9 +334,10 @@ Partial Module MainCode
                     If AControl.name = "RegKey" Then
                         ' A new window is built each time. ShowDialog is modal, so the handler
                         ' waits here until it closes.
-                        pfrmSWInfoWin = Nothing
-                        pfrmSWInfoWin = New SWInfoWin
-                        pfrmSWInfoWin.ShowDialog()
+                        Using frmSWInfo As New SWInfoWin
+                            pfrmSWInfoWin = frmSWInfo
+                            frmSWInfo.ShowDialog()
+                        End Using
                         MainKeyEvent = True
                     End If
                 End If
