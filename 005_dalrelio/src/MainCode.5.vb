@@ -78,7 +78,11 @@ RSSDllNothing:
         End If
         '------------------------------------------------------------------
         '②dllがレジストリに登録されているかどうか
-        usatoro = CreateObject("hmnetrss.extend")
+        Try
+            usatoro = CreateObject("hmnetrss.extend")
+        Catch ex As Exception
+            usatoro = Nothing
+        End Try
         If usatoro Is Nothing Then
             'レジストリに登録されていない
             'RegisterToolが存在するか調べる
@@ -98,7 +102,11 @@ RSSDllNothing:
                     ' tried again.
                     pclsSYS.ShellEx(pstrRegistToolPath, prgstr, clsSystem.SHEX.shexWSHidden, True)
                     '再度作成してチェック
-                    usatoro = CreateObject("hmnetrss.extend")
+                    Try
+                        usatoro = CreateObject("hmnetrss.extend")
+                    Catch ex As Exception
+                        usatoro = Nothing
+                    End Try
                     If usatoro Is Nothing Then
                         MsgBox("RSSフィード解析用のWEB整形モジュールのレジストリへの登録に" _
                                & "失敗しました。" & vbCrLf _
