@@ -241,7 +241,7 @@ TO_CONT:
 			Else
 				If Mid(prot, posColon + 1, 1) Like "[0-9]" Then
 					' ポート指定がある場合の値確定
-					PortNo = CShort(Mid(prot, posColon + 1))
+					PortNo = CInt(Mid(prot, posColon + 1))
 				Else
 					' 適当な":"がある場合やポート番号以外が
 					' 入力されている場合の値確定
