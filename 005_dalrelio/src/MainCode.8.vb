@@ -276,6 +276,9 @@ Partial Module MainCode
 					End If
 					Dir1 = RemoteDir
 					'***********************************************************************************************************
+				Else
+					LocalSave = False
+					Exit Function
 				End If
 
 				'Dir1の取得
@@ -507,9 +510,13 @@ Partial Module MainCode
 
 				'アップ先のリモートディレクトリーを解析する
 				CheckURL(SaveURL, URLP)
-				' Here URLP.Filename is not appended; the file name must already be the last
-				' segment of URLP.RemoteDir.
-				RemoteDir = URLP.RemoteDir
+				' The file name is re-appended as in the branch above so the split on the last
+				' "/" works the same either way.
+				If URLP.Filename = "" Then
+					RemoteDir = URLP.RemoteDir
+				Else
+					RemoteDir = URLP.RemoteDir & "/" & URLP.Filename
+				End If
 				tDir = InStrRev(RemoteDir, "/", , CompareMethod.Binary)
 				tFilename = Mid(RemoteDir, tDir + 1)
 				RemoteDir = Left(RemoteDir, tDir - 1)
@@ -541,6 +548,9 @@ Partial Module MainCode
 					End If
 					Dir1 = RemoteDir
 					'***********************************************************************************************************
+				Else
+					LocalSave = False
+					Exit Function
 				End If
 
 				If BackupPath <> "" Then
@@ -587,6 +597,7 @@ Partial Module MainCode
 				End If
 		'************************************************************************************************************************'
 		End Select
+		LocalSave = True
 	End Function
 
 End Module
