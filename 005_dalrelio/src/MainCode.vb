@@ -109,7 +109,8 @@ Partial Module MainCode
 ErrorHandle:
         InfoErrorLog("MainCode:Error(" & CStr(Err.Number) & ":" & Err.Description & ")")
         Err.Clear()
-        Resume Next
+        pbolCheckMain = False
+        Exit Sub
     End Sub
 
 End Module
