@@ -240,7 +240,7 @@ Public Class RSSAddWin
         ' The same Unix time is used for ADD_DATE and for the new ID "I" & UE.
         UE = pclsOF.UnixTime(Now, clsOldFunction.UTM.DECODE)
 
-        strHTML = Space(lngIndex + 4) & "<DT><A HREF=""" & RSSURL.Text & """ ADD_DATE=""" & UE & """>" & RSSTitle.Text & "</A>"
+        strHTML = Space(lngIndex + 4) & "<DT><A HREF=""" & RSSURL.Text.Replace("""", "%22") & """ ADD_DATE=""" & UE & """>" & RSSTitle.Text.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace("""", "&quot;") & "</A>"
 
         'ﾚｲﾔｰ情報を再構築する
         Dim strNewArea(10000) As RSSINFO
