@@ -92,7 +92,7 @@ Public Class RSSInfoWin
 
         ' Walks up from the selected node to the first node whose image key is the fourth key in
         ' the image list. Selection and expansion are restored to it at the end.
-        Do While 2 = 2
+        Do While ptvn IsNot Nothing
             If ptvn.ImageKey = pfrmFavWin.FavTree.ImageList.Images.Keys(3) Then
                 Exit Do
             End If
@@ -102,7 +102,7 @@ Public Class RSSInfoWin
             End If
         Loop
 
-        bolExpanded = ptvn.IsExpanded
+        If ptvn IsNot Nothing Then bolExpanded = ptvn.IsExpanded
 
         ' The bar's maximum counts only top-level nodes with the RSS icon.
         For i = 0 To pfrmFavWin.FavTree.Nodes.Count - 1
@@ -193,7 +193,7 @@ Public Class RSSInfoWin
         Next
         pfrmFavWin.FavTree.SelectedNode = ptvn
         pfrmToolbarWin.AddressBar.Text = "http://"
-        pfrmFavWin.URL = FavTree_NodeClick(ptvn)
+        If ptvn IsNot Nothing Then pfrmFavWin.URL = FavTree_NodeClick(ptvn)
         If (bolExpanded = True) Then
             ptvn.Expand()
         End If
