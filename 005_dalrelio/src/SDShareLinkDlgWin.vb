@@ -474,14 +474,6 @@ FUPLOADEXIT:
         Dim strSaveHome As String
         Dim intLoop As Integer
 
-        'Check Server List
-        If SList.Items.Count = 0 Then
-            MsgBox("" & pstrMyName & "にOneDriveアクセス用のサーバー設定が見つかりませんでした。" & vbCrLf &
-                    "サーバーの設定からOneDriveアクセス用のサーバーを登録してください。" & vbCrLf,
-                     MsgBoxStyle.Information, pstrMyName)
-            Exit Sub
-        End If
-
         strSaveHome = pclsHMM.HomeDir
         If strSaveHome = "" Then
             MsgBox("秀丸メールのホームディレクトリが取得できませんでした。", MsgBoxStyle.Critical, pstrMyName)
@@ -501,6 +493,14 @@ FUPLOADEXIT:
         mstrSaveFileName = strSaveHome & "\sd_sharelink.txt"
         If pclsFS.CheckFile(mstrSaveFileName) = True Then
             Call pclsFS.DeleteFile(mstrSaveFileName, clsFileSystem.FILEDELETEMODE.NoMessage)
+        End If
+
+        'Check Server List
+        If SList.Items.Count = 0 Then
+            MsgBox("" & pstrMyName & "にOneDriveアクセス用のサーバー設定が見つかりませんでした。" & vbCrLf &
+                    "サーバーの設定からOneDriveアクセス用のサーバーを登録してください。" & vbCrLf,
+                     MsgBoxStyle.Information, pstrMyName)
+            Exit Sub
         End If
 
         pfrmFTPRefWin = Nothing
@@ -716,7 +716,7 @@ FUPLOADEXIT:
             tnParent = tnTarget.Parent
 
             Select Case tnTarget.ImageKey
-                Case mstrCloseIconKey, mstrOpenIconKey
+                Case mstrCloseIconKey, mstrOpenIconKey, ""
                     ' A folder with no parent is the root and cannot be deleted.
                     If tnParent Is Nothing Then
                         MsgBox("指定のフォルダは削除する事が出来ません。", MsgBoxStyle.Critical, pstrMyName)
