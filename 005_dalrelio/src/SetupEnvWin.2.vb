@@ -324,6 +324,7 @@ Partial Public Class SetupEnvWin
 			'Hm34.S
 			wChildNode = Nothing
 			wChildNode = wNode.Nodes.Add(TREENODEKEY_HTTPKEYPANEL, "ショートカットキーの設定")
+			SetNodeColor(EnvTree, wChildNode)
 			'Hm34.E
 			HTTPKeyPanel.Text = "ショートカットキーの設定"
 			HTTPKeyPanel.Width = 350 * pclsCONTROL.SIZEPARAM
