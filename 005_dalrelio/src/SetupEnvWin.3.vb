@@ -508,6 +508,7 @@ Partial Public Class SetupEnvWin
             UpKey.Enabled = False
             DownKey.Enabled = False
         Else
+            EditHTMLDLLKey.Enabled = True
             EraseHTMLDLLKey.Enabled = True
             SetupHTMLDLLKey.Enabled = True
             HelpHTMLDLLKey.Enabled = True
@@ -638,6 +639,8 @@ Partial Public Class SetupEnvWin
 
         nPos = CShort(pclsCONTROL.GetListViewSelectIndex(HTMLDLLList))
 
+        If nPos = 0 Then Exit Sub
+
         '１行、上にコピーする
         ListA = HTMLDLLList.Items(nPos)
         strWord = ListA.Text
@@ -675,6 +678,8 @@ Partial Public Class SetupEnvWin
         Dim ListA As System.Windows.Forms.ListViewItem
 
         nPos = CShort(pclsCONTROL.GetListViewSelectIndex(HTMLDLLList))
+
+        If nPos >= HTMLDLLList.Items.Count - 1 Then Exit Sub
 
         '１行、下にコピーする
         ListA = HTMLDLLList.Items(nPos)
