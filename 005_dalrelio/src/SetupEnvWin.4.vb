@@ -18,6 +18,7 @@ Partial Public Class SetupEnvWin
         Dim iLoop As Integer
         Dim varHTTPKeyValue As String
         Dim ArrHTTPKeyValue() As String
+        Dim intOldFavType As Integer
 
         ' On failed validation nothing is written and the dialog stays open.
         If CheckSetupValue() = False Then Exit Sub
@@ -163,6 +164,7 @@ Partial Public Class SetupEnvWin
         Else
             pclsREG.SetValue("FavType", CInt(0))
         End If
+        intOldFavType = EnvValue.FavType
         pclsREG.GetValue("FavType", 0, EnvValue.FavType)
         pclsREG.GetValue("FavSubType", 0, EnvValue.FavSubType)
         'V2.54L01◆↑
@@ -359,6 +361,8 @@ Partial Public Class SetupEnvWin
         If EnvValue.ErrorLogOpt = 1 Then
             pclsSD.OutputLog = True
             pclsSD.ErrorLogFileName = EnvValue.LogDir & "\sk.lib.err"
+        Else
+            pclsSD.OutputLog = False
         End If
         'V2.49L17◆↑
 
@@ -431,7 +435,7 @@ Partial Public Class SetupEnvWin
             Select Case pintFavViewMode
                 Case FVM.FAV
                     'V2.42L45③↓
-                    If mintOldFV <> EnvValue.FavType Then
+                    If intOldFavType <> EnvValue.FavType Then
                         pfrmFavWin.FavTree.Nodes.Clear()
                         'V2.54L01◆↓
                         If EnvValue.FavType = 3 Then
@@ -508,6 +512,7 @@ Partial Public Class SetupEnvWin
                             'V2.54L01◆↓
                             pstrFavPath = EnvValue.FavFilePath
                             'V2.54L01◆↑
+                            basFavCode.ReadFavItem(pfrmFavWin.FavTree, Nothing, EnvValue.FavType, 0)
                         Else
                             pstrFavPath = pclsSYS.GetSpecialFolder(clsSystem.GSF.Favorites, True)
                             basFavCode.ReadFavItem(pfrmFavWin.FavTree, Nothing, EnvValue.FavType, 0)
