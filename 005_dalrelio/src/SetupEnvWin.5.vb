@@ -130,6 +130,7 @@ Partial Public Class SetupEnvWin
                     MsgBox("WEB整形モジュールのヘルプファイルが見つかりません。", MsgBoxStyle.Critical, pstrMyName)
                     Exit Sub
                 End If
+                Help.ShowHelp(New Control, strHelpFile)
             End If
         End If
 
