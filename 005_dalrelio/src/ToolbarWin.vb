@@ -30,8 +30,6 @@ Public Class ToolbarWin
         If m.Msg = &HF Then
             MainCode.RefreshControl(0)
         End If
-
-        MyBase.WndProc(m)
     End Sub
 
     Private Sub ToolbarWin_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
