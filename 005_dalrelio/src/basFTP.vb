@@ -475,7 +475,7 @@ Module basFTP
                 ' far.
                 sNode = sRootFolder.Nodes.Item(sFolderPath)
                 If sNode Is Nothing Then
-                    sNode = sRootFolder.Nodes.Add(sFolderPath, strFolders(sI), pfrmDialogWin.DirImage.Images.Keys(2))
+                    sNode = sRootFolder.Nodes.Add(sFolderPath, strFolders(sI), If(pbolSDShareLinkMode = True, pfrmSDShareLinkWin.FileImage.Images.Keys(0), pfrmDialogWin.DirImage.Images.Keys(2)))
                     '展開して子ノードを作成
                     pbolNotClearNode = True
                     sRootFolder.Expand()
@@ -483,7 +483,7 @@ Module basFTP
                     '子ノードに切り替える
                     sRootFolder = sNode
                     '新しい子ノードを作成
-                    sNode = sRootFolder.Nodes.Add(sRootFolder.Name & "?Dummy?", "?Dummy?")
+                    sRootFolder.Nodes.Add(sRootFolder.Name & "?Dummy?", "?Dummy?")
                 End If
                 sRootFolder = sNode
                 sRootFolder.Expand()
@@ -762,9 +762,11 @@ Module basFTP
                                         sFolderItem = pfrmDialogWin.DirView.Items.Add(ArrFolderList(sI).FullName, ArrFolderList(sI).Name, strFolderImageKey2)
                                         sFolderItem.SubItems.Add("<dir>")
                                         ' The date column is filled only for plausible dates. An
-                                        ' unset Date, which is year 1, is skipped.
+                                        ' unset Date, which is year 1, gets an empty cell.
                                         If ArrFolderList(sI).LastDate.Year >= 1600 Then
                                             sFolderItem.SubItems.Add(Format(ArrFolderList(sI).LastDate, "yyyy/MM/dd HH:mm:ss"))
+                                        Else
+                                            sFolderItem.SubItems.Add("")
                                         End If
                                         sFolderItem.SubItems.Add(ArrFolderList(sI).PermissionChar)
                                     Next
