@@ -430,7 +430,7 @@ Module basFTPClient
                     ReDim Preserve DriveItem(ArrayCount)
                     With DriveItem(ArrayCount)
                         .Name = Drive.Name
-                        .FullName = Drive.VolumeLabel                   'FullNameにはラベルが入ってしまっている
+                        .FullName = If(Drive.IsReady, Drive.VolumeLabel, "")                   'FullNameにはラベルが入ってしまっている
                         .DriveType = Drive.DriveType
                     End With
                     ArrayCount += 1
