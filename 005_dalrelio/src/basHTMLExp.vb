@@ -136,7 +136,7 @@ Module basHTMLExp
 			' panel, so they are removed from that panel, and the panel goes once it is empty.
 			' Hidden items never had a control.
 			For intIndex = 0 To UBound(pfrmFormWin.marrControls)
-				If pfrmFormWin.TagList.Items.Count - 1 = intIndex Then
+				If pfrmFormWin.TagList.Items.Count = intIndex Then
 					Exit For
 				End If
 
@@ -149,10 +149,12 @@ Module basHTMLExp
 						Else
 							objDelOpt = pfrmFormWin.marrControls(intIndex).Parent
 							objDelOpt.Controls.Remove(pfrmFormWin.marrControls(intIndex))
+							pfrmFormWin.marrControls(intIndex).Dispose()
 							pfrmFormWin.marrControls(intIndex) = Nothing
 
 							If objDelOpt.Controls.Count = 0 Then
 								pfrmFormWin.HTMLPanel.Controls.Remove(objDelOpt)
+								objDelOpt.Dispose()
 							End If
 						End If
 
@@ -163,6 +165,7 @@ Module basHTMLExp
 							Exit For
 						Else
 							pfrmFormWin.HTMLPanel.Controls.Remove(pfrmFormWin.marrControls(intIndex))
+							pfrmFormWin.marrControls(intIndex).Dispose()
 							pfrmFormWin.marrControls(intIndex) = Nothing
 						End If
 
@@ -293,7 +296,7 @@ Module basHTMLExp
 							' Walks back from the newest item to find two things: the last
 							' control in the panel, used for placement, and the nearest radio,
 							' whose name is searched ahead.
-							For intIndex = pfrmFormWin.TagList.Items.Count - 1 To 1 Step -1
+							For intIndex = pfrmFormWin.TagList.Items.Count - 1 To 0 Step -1
 								If (pfrmFormWin.marrControls(intIndex) Is Nothing = False) Then
 									If pfrmFormWin.marrControls(intIndex).Parent Is objOpt Then
 										If ctlLastCon Is Nothing Then
@@ -346,12 +349,15 @@ Module basHTMLExp
 									' The link text up to "</a>" is consumed here; the href is
 									' kept in subitem 4.
 									intLast = InStr(1, LCase(pstrSource), "</a>", CompareMethod.Text)
+									If intLast = 0 Then
+										intLast = Len(pstrSource) + 1
+									End If
 									pstrtran = Mid(pstrSource, 1, intLast - 1)
 									pstrSource = Mid(pstrSource, intLast + Len("</a>"))
 
 									'中のデータを確認
+									pstrtran = CutHTMLTag(pstrtran)
 									pstrtran = CheckHTMLTag(pstrtran)
-									pstrtran = CutHTMLTag(CheckHTMLTag(pstrtran))
 									.Text = pstrtran
 
 									' Inside a panel, the label follows the last control on
@@ -410,12 +416,15 @@ Module basHTMLExp
 
 									'------------------------------------------
 									intLast = InStr(1, LCase(pstrSource), "</a>", CompareMethod.Text)
+									If intLast = 0 Then
+										intLast = Len(pstrSource) + 1
+									End If
 									pstrtran = Mid(pstrSource, 1, intLast - 1)
 									pstrSource = Mid(pstrSource, intLast + Len("</a>"))
 
 									'中のデータを確認
+									pstrtran = CutHTMLTag(pstrtran)
 									pstrtran = CheckHTMLTag(pstrtran)
-									pstrtran = CutHTMLTag(CheckHTMLTag(pstrtran))
 									'----------------------------------------
 									.Text = pstrtran
 									.SetBounds(pintXPos, pintLine * HTML_LINE_HIGHT + (HTML_LINE_HIGHT - .Height) / 2, .Width, .Height)
@@ -643,7 +652,7 @@ Module basHTMLExp
 							.Visible = True
 							' The divider is a label HTML_LINE_WIDTH pixels high that spans
 							' the whole screen width and takes a row of its own.
-							.SetBounds(0, pintLine * HTML_LINE_HIGHT + (HTML_LINE_HIGHT - .Width) / 2, pfrmFormWin.mrectHM.Width, HTML_LINE_WIDTH)
+							.SetBounds(0, pintLine * HTML_LINE_HIGHT + (HTML_LINE_HIGHT - HTML_LINE_WIDTH) / 2, pfrmFormWin.mrectHM.Width, HTML_LINE_WIDTH)
 
 							'リストビューにタグの情報を登録する
 							'タグ名
@@ -675,9 +684,10 @@ Module basHTMLExp
 						pstrtran = GetTagElement(pstrTemp, "for=")
 						' A label only matters directly after a radio button, where its text
 						' becomes that radio's caption.
-						Select Case CInt(pfrmFormWin.TagList.Items.Item(pfrmFormWin.TagList.Items.Count - 1).SubItems(1).Text)
+						Select Case GetLastTagType()
 							Case TAGTYPE_RADIO
 
+								intIndex = optHTML.Length
 								If pstrtran = "" Then
 									'直前のタグを確認
 									For intIndex = 0 To pfrmFormWin.TagList.Items.Count - 1
@@ -1392,8 +1402,8 @@ Module basHTMLExp
 								.Enabled = False
 							End If
 
-							' This readonly check runs last, so it alone decides Enabled.
-							If InStr(1, LCase(pstrTemp), "readonly", CompareMethod.Text) = 0 Then
+							' This check runs last, so Enabled stays True only without readonly or disabled.
+							If InStr(1, LCase(pstrTemp), "readonly", CompareMethod.Text) = 0 And InStr(1, LCase(pstrTemp), "disabled", CompareMethod.Text) = 0 Then
 								.Enabled = True
 							Else
 								.Enabled = False
@@ -2126,7 +2136,9 @@ Module basHTMLExp
 		IsNewOpt = False
 		IsDefaultbtn = False
 		IsCancelSet = False
-		pintOp = 0
+		pintOp = -1
+		pfrmFormWin.AcceptButton = Nothing
+		pfrmFormWin.mctlFirstControl = Nothing
 
 		' Errors from here to the end are ignored, so a missing control in the button pass
 		' does not stop the sizing.
@@ -2169,7 +2181,7 @@ Module basHTMLExp
 				' pintOp keeps the first plain button, used as AcceptButton when there is no
 				' submit.
 				Case TAGTYPE_BUTTON
-					If pintOp = 0 Then
+					If pintOp = -1 Then
 						pintOp = intIndex
 					End If
 					If Not IsNewOpt Then
@@ -2182,7 +2194,7 @@ Module basHTMLExp
 			End If
 		Next
 
-		If Not IsDefaultbtn And pintOp <> 0 Then
+		If Not IsDefaultbtn And pintOp <> -1 Then
 			pfrmFormWin.AcceptButton = pfrmFormWin.marrControls(pintOp)
 		End If
 		' Content width is the widest row end plus 8, and the window is never narrower than
@@ -2297,6 +2309,20 @@ Module basHTMLExp
 	End Function
 
 	''' <summary>
+	''' Type of the newest TagList item, or 0 when there is none or it has no type subitem.
+	''' </summary>
+	Private Function GetLastTagType() As Integer
+		Dim intCount As Integer = pfrmFormWin.TagList.Items.Count
+		If intCount = 0 Then
+			Return 0
+		End If
+		If pfrmFormWin.TagList.Items.Item(intCount - 1).SubItems.Count < 2 Then
+			Return 0
+		End If
+		Return CInt(pfrmFormWin.TagList.Items.Item(intCount - 1).SubItems(1).Text)
+	End Function
+
+	''' <summary>
 	''' Turns inline markup into plain text. Each img tag becomes its alt text, or " IMG " when
 	''' it has none, then every remaining "&lt;...&gt;" is removed.
 	''' </summary>
@@ -2381,8 +2407,8 @@ Module basHTMLExp
 			pfrmFormWin.mFormValue.Action = BaseURL
 		End If
 
-		pfrmFormWin.mFormValue.Method = "GET"
 		pfrmFormWin.mFormValue.Method = GetTagElement(TagString, "method=")
+		If pfrmFormWin.mFormValue.Method = "" Then pfrmFormWin.mFormValue.Method = "GET"
 
 		pfrmFormWin.mFormValue.FormName = GetTagElement(TagString, "name=")
 
@@ -2482,7 +2508,7 @@ Module basHTMLExp
 
 		pbytSource = pclsSYS.StringToBytes(BaseString, CType(datacode.CodePage, clsSystem.STRINGENCODETYPE))
 
-		ReDim pbytDest(pbytSource.Length)
+		ReDim pbytDest(pbytSource.Length * 2)
 
 		IsTextArea = False
 		pstrTemp = ""
@@ -2720,7 +2746,11 @@ Module basHTMLExp
 			pintLoopL = InStrRev(pstrDllFileName, ".")
 			pstrDllFileName = Left(pstrDllFileName, pintLoopL - 1)
 
-			DllObject = CreateObject(pstrDllFileName & ".extend")
+			Try
+				DllObject = CreateObject(pstrDllFileName & ".extend")
+			Catch
+				DllObject = Nothing
+			End Try
 			InfoErrorLog("HE:SU(HIT:" & pstrDllFileName & ".elrozo)")
 			If DllObject Is Nothing Then
 				InfoErrorLog("HE:SU(CreateObject:NG)")
