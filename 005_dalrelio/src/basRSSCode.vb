@@ -293,6 +293,7 @@ Module basRSSCode
                         End If
                     End If
                     ' RSS date sources are tried in this order: dc:date, pubDate, date.
+                    pstrMDate = ""
                     lngPtr = InStr(1, pstrSource, "<dc:date", vbTextCompare)
                     If lngPtr <> 0 Then
                         lngPtr = InStr(lngPtr + 1, pstrSource, ">", vbTextCompare) + 1
@@ -357,8 +358,6 @@ Module basRSSCode
                     Else
                         ' With neither title nor description, the URL is used as the label.
                         AddRssItem(TreeCtl, ParentNode, ConvSPText(pstrURL), pstrMDate, pstrURL)
-                        pnodX = ParentNode.Nodes.Add(pstrURL, "[" & pstrMDate & "]" & " " & pstrURL, pstrItemIcon, pstrItemIcon)
-                        SetNodeColor(TreeCtl, pnodX)
 
                         pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
                         pclsREG.SubKey = pstrSub
@@ -453,7 +452,7 @@ Module basRSSCode
                     lngPtr2 = InStr(lngPtr + 1, pstrSource, "href=" & Chr(34), vbTextCompare) + Len("href=" & Chr(34))
                     If lngPtr2 - Len("href=" & Chr(34)) = 0 Then
                         lngPtr = InStr(lngPtr + 1, pstrSource, "href=" & Chr(39), vbTextCompare) + Len("href=" & Chr(39))
-                        lngPtr2 = InStr(lngPtr, pstrSource, Chr(39), vbTextCompare)
+                        lngPtr2 = InStr(lngPtr, pstrSource, Chr(39), vbTextCompare) - 1
                     Else
                         lngPtr = lngPtr2
                         ' The 1 is subtracted so the value stops before the closing double quote.
@@ -467,6 +466,7 @@ Module basRSSCode
                 End If
                 ' Date sources are tried in this order: published, issued, dc:date, updated,
                 ' modified.
+                pstrMDate = ""
                 lngPtr = InStr(1, pstrSource, "<published", vbTextCompare)
                 If lngPtr <> 0 Then
                     lngPtr = InStr(lngPtr + 1, pstrSource, ">", vbTextCompare) + 1
@@ -566,6 +566,7 @@ Module basRSSCode
         ' GetNodeCount(False) counts only the direct children, so the number is the count of items
         ' just added.
         ParentNode.Text = Left(ParentNode.Text, lngPtr - 1) & "(" & ParentNode.GetNodeCount(False) & ") " & pstrLoadDate
+        ReadRSS = True
 
     End Function
     ''' <summary>
@@ -778,7 +779,7 @@ SKIP11:
                 Else
                     ' A child key is the parent path plus its own key, so "F100F250" is folder
                     ' F250 inside folder F100.
-                    pnodX = TreeCtl.Nodes(pstrParent).Nodes.Add(pstrParent & pstrLine, pstrSource, pstrFolderIcon, pstrFolderExpandIcon)
+                    pnodX = TreeCtl.Nodes.Find(pstrParent, True)(0).Nodes.Add(pstrParent & pstrLine, pstrSource, pstrFolderIcon, pstrFolderExpandIcon)
                     SetNodeColor(TreeCtl, pnodX)
                 End If
                 parrstrRSS(i).ID = pnodX.Name
@@ -814,12 +815,13 @@ SKIP11:
                 pstrSource = ConvSPText(Left(pstrSource, lngPtr - 1))
 
                 ' Bookmark keys are "I" plus the tick count, with no parent prefix.
+                pnodX = Nothing
                 If Mode = 0 Then
                     pstrNode = "I" & CStr(GetTickCount)
                     On Error Resume Next  'ツリービューに同一キーが存在するか調べる
 RETRY12:
                     pnodX = Nothing
-                    pnodX = TreeCtl.Nodes(pstrNode)
+                    pnodX = TreeCtl.Nodes.Find(pstrNode, True)(0)
                     If pnodX Is Nothing Then
                         GoTo SKIP12
                     End If
@@ -831,7 +833,7 @@ SKIP12:
                         pnodX = TreeCtl.Nodes.Add(pstrNode, pstrSource, pstrURLIcon, pstrURLIcon)
                         SetNodeColor(TreeCtl, pnodX)
                     Else
-                        pnodX = TreeCtl.Nodes(pstrParent).Nodes.Add(pstrNode, pstrSource, pstrURLIcon, pstrURLIcon)
+                        pnodX = TreeCtl.Nodes.Find(pstrParent, True)(0).Nodes.Add(pstrNode, pstrSource, pstrURLIcon, pstrURLIcon)
                         SetNodeColor(TreeCtl, pnodX)
                     End If
                     ' Cached items sit under the registry key named by the feed URL, in the same
@@ -866,7 +868,9 @@ SKIP12:
                         End If
                     End If
                 End If
-                parrstrRSS(i).ID = pnodX.Name
+                If Not pnodX Is Nothing Then
+                    parrstrRSS(i).ID = pnodX.Name
+                End If
                 parrstrRSS(i).Parent = pstrParent
                 parrstrRSS(i).Title = pstrSource
                 parrstrRSS(i).URL = pstrURL
