@@ -359,8 +359,8 @@ Public Class clsDropbox
     Public Function RefreshOAuthToken() As Boolean
 
         Dim tickCurrent As Integer = Environment.TickCount
-        If tickAccessTokenRetrieved = 0 Or (tickCurrent - tickAccessTokenRetrieved >= 3480000) Or strUserAddressTokenRetrieved <> UserAddress Then
-            ' The time is recorded before the request is sent.
+        If tickAccessTokenRetrieved = 0 Or (((CLng(tickCurrent) - tickAccessTokenRetrieved) And &HFFFFFFFFL) >= 3480000) Or strUserAddressTokenRetrieved <> UserAddress Then
+            ' The time is recorded before the request is sent and cleared again if the refresh fails.
             tickAccessTokenRetrieved = tickCurrent
             ' 0 means "never refreshed", so a tick count that happens to be 0 is stored as 1.
             If tickAccessTokenRetrieved = 0 Then tickAccessTokenRetrieved = 1
@@ -382,10 +382,16 @@ Public Class clsDropbox
         mclsOAuth.SetProxy(request)
 
         Dim resp As Net.HttpWebResponse = GetResponseSub(request)
-        If resp Is Nothing Then Return False
+        If resp Is Nothing Then
+            tickAccessTokenRetrieved = 0
+            Return False
+        End If
 
         Dim strReq As String = ReadJsonResponse(resp)
-        If strReq Is Nothing Then Return False
+        If strReq Is Nothing Then
+            tickAccessTokenRetrieved = 0
+            Return False
+        End If
 
         Dim arrTag() As String = Nothing
         Dim arrData() As String = Nothing
@@ -403,7 +409,10 @@ Public Class clsDropbox
             End Select
         Next
 
-        If OAuthAccessToken = "" Or OAuthRefreshToken = "" Then Return False
+        If OAuthAccessToken = "" Or OAuthRefreshToken = "" Then
+            tickAccessTokenRetrieved = 0
+            Return False
+        End If
 
         ' Saves all three values again, so the registry holds the new access token.
         If OAKeySave = True Then
@@ -446,6 +455,7 @@ Public Class clsDropbox
             If Me.FolderExists(strFolder) Then
                 Me.CurrentFolder = strFolder
             Else
+                Me.CurrentFolder = strOldFolder
                 Return 0
             End If
         End If
@@ -543,6 +553,7 @@ Public Class clsDropbox
             Me.CurrentFolder = strCurrentFolder
             Return False
         Else
+            Me.CurrentFolder = strCurrentFolder
             Return False
         End If
 
@@ -626,6 +637,7 @@ Public Class clsDropbox
             ' It maps them as a FILES command whatever the call was.
             If resp.StatusCode <> Net.HttpStatusCode.OK Then
                 mstrErrorMessage = GetErrorString(resp.StatusCode, DropBoxCommand.FILES)
+                resp.Close()
                 Return Nothing
             End If
         Catch exWeb As Net.WebException
@@ -645,6 +657,7 @@ Public Class clsDropbox
             Dim strResult As String = New String(buffer, 0, ret)
             exWeb.Response.Close()
             mstrErrorMessage = "Dropboxからエラーが返りました。" & vbCrLf & strResult
+            reader.Close()
             Return Nothing
         Catch ex As Exception
             mstrErrorMessage = ex.Message
@@ -820,18 +833,20 @@ Public Class clsDropbox
         Try
             Const BUFF_SZ As Integer = 8192
 
-            Dim infile As New System.IO.FileStream(PostFileName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
-            Dim reqst As System.IO.Stream = request.GetRequestStream
-            Dim buffer(BUFF_SZ - 1) As Byte
-            Dim lngByteRead As Long
-            Do
-                lngByteRead = infile.Read(buffer, 0, buffer.Length)
-                If lngByteRead = 0 Then Exit Do
-                reqst.Write(buffer, 0, lngByteRead)
-                lngTransferDataSize += lngByteRead
-            Loop
-            reqst.Close()
-            infile.Close()
+            Using infile As New System.IO.FileStream(PostFileName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+                Using reqst As System.IO.Stream = request.GetRequestStream
+                    Dim buffer(BUFF_SZ - 1) As Byte
+                    Dim lngByteRead As Long
+                    Do
+                        lngByteRead = infile.Read(buffer, 0, buffer.Length)
+                        If lngByteRead = 0 Then Exit Do
+                        reqst.Write(buffer, 0, lngByteRead)
+                        lngTransferDataSize += lngByteRead
+                    Loop
+                    reqst.Close()
+                End Using
+                infile.Close()
+            End Using
         Catch exp As Exception
             mstrErrorMessage = exp.Message
             lngTransferDataSize = 0
@@ -876,17 +891,18 @@ Public Class clsDropbox
                 If My.Computer.FileSystem.FileExists(SaveFileName) Then
                     My.Computer.FileSystem.DeleteFile(SaveFileName)
                 End If
-                Dim outStream As New System.IO.FileStream(SaveFileName, System.IO.FileMode.Create, System.IO.FileAccess.Write)
-                Const BUFF_SZ As Integer = 8192
-                Dim buffer(BUFF_SZ - 1) As Byte
-                Dim lngReadSize As Long
-                Do
-                    lngReadSize = strm.Read(buffer, 0, buffer.Length)
-                    If lngReadSize = 0 Then Exit Do
-                    outStream.Write(buffer, 0, lngReadSize)
-                    lngTransferDataSize += lngReadSize
-                Loop
-                outStream.Close()
+                Using outStream As New System.IO.FileStream(SaveFileName, System.IO.FileMode.Create, System.IO.FileAccess.Write)
+                    Const BUFF_SZ As Integer = 8192
+                    Dim buffer(BUFF_SZ - 1) As Byte
+                    Dim lngReadSize As Long
+                    Do
+                        lngReadSize = strm.Read(buffer, 0, buffer.Length)
+                        If lngReadSize = 0 Then Exit Do
+                        outStream.Write(buffer, 0, lngReadSize)
+                        lngTransferDataSize += lngReadSize
+                    Loop
+                    outStream.Close()
+                End Using
                 strm.Close()
             End Using
         Catch exp As Exception
