@@ -119,6 +119,10 @@ Public Class clsFTP
             mstrErrorMessage = "パスワードが指定されていません。"
         End If
 
+        If mstrErrorMessage <> "" Then
+            Return False
+        End If
+
         If mlInternetHandle = 0 Then
             mlInternetHandle = OpenInternetSession()
         End If
@@ -151,7 +155,7 @@ Public Class clsFTP
 
         ' A port of 0 is INTERNET_INVALID_PORT_NUMBER, for which WinINet uses the service's
         ' default port.
-        lngPort = miPortNo
+        lngPort = mintPortNo
 
         ' A second connect is refused while mbolConnectFlg is set. In that case 0 is returned with
         ' an error message, so the caller sees a failure.
