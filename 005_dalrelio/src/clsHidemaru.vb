@@ -370,16 +370,16 @@ Exit_Err:
         RectY = lpRect.Top
 
         RectW = lpRect.Right - lpRect.Left
-        If RectW > System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width * 75 Then
-            RectW = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width * 75
+        If RectW > System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width * 3 \ 4 Then
+            RectW = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width * 3 \ 4
         End If
         If RectW < 400 Then
             RectW = 400
         End If
 
         RectH = lpRect.Bottom - lpRect.Top
-        If RectH > System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height * 75 Then
-            RectH = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height * 75
+        If RectH > System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height * 3 \ 4 Then
+            RectH = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height * 3 \ 4
         End If
         If RectH < 266 Then
             RectH = 266
@@ -453,7 +453,7 @@ Exit_Err:
     End Function
 
     ''' <summary>
-    ''' Returns the characters after the first three; for versions below 650 they are read as hex.
+    ''' Returns the characters after the first three; for versions below 650 they are returned as a number.
     ''' </summary>
     ReadOnly Property Revision()
         Get
@@ -461,7 +461,7 @@ Exit_Err:
 
             strVersion = GetVersion()
             If 650 > CShort(Left(strVersion, 3)) Then
-                Return Val("&H" & Mid(strVersion, 4))
+                Return Val(Mid(strVersion, 4))
             Else
                 Return Mid(strVersion, 4)
             End If
