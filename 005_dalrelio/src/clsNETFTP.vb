@@ -332,7 +332,7 @@ Public Class clsNETFTP
                     strPath = strPath & "/"
                 End If
 
-                Dim objUriCheck As New Uri("ftp://" & mstrServer & strPath)
+                Dim objUriCheck As New Uri("ftp://" & If(mstrServer = "", "localhost", mstrServer) & strPath)
                 'URIで解析
                 mstrRemoteDir = objUriCheck.AbsolutePath
                 MakeURI()
@@ -376,6 +376,7 @@ Public Class clsNETFTP
     '------------------------------------------------------------------
     Private Sub MakeURI()
     '------------------------------------------------------------------
+        If mstrServer = "" Then Return
         muriFTPURI = New Uri("ftp://" & mstrServer & ":" & mintPortNo & mstrRemoteDir & mstrFileName)
     End Sub
 
