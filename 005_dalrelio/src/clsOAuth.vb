@@ -86,7 +86,7 @@ Public Class clsOAuth
         Me.AppendOAuthInfo(webReq, param, Me.OAuthToken, Me.OAuthAccessToken)
 
         'ファイルを読み込むFileStreamの作成
-        Dim fs As New System.IO.FileStream(PostFilename, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+        Using fs As New System.IO.FileStream(PostFilename, System.IO.FileMode.Open, System.IO.FileAccess.Read)
 
         'POST送信するデータの長さを指定
 
@@ -97,7 +97,7 @@ Public Class clsOAuth
 
 
         'Stream取得
-        Dim newStream As System.IO.Stream = webReq.GetRequestStream()
+        Using newStream As System.IO.Stream = webReq.GetRequestStream()
         'ファイルを読み込みながら送信
         Dim readBytes(8191) As Byte
         While True
@@ -105,6 +105,8 @@ Public Class clsOAuth
             If readSize = 0 Then Exit While
             newStream.Write(readBytes, 0, readSize)
         End While
+        End Using
+        End Using
 
         ' The reply body is not read here, and ResultContent is left as it was.
         Return GetResponse(webReq, headerInfo, False)
@@ -133,7 +135,7 @@ Public Class clsOAuth
         InfoErrorLog("OACLS:GC(CHECK1(" & mobjWebElement.UseUnsafeHeaderParsing & "))")
 
 
-        Dim webReq As System.Net.HttpWebRequest = CreateRequest(strMethod, RequestURL, param, False)
+        Dim webReq As System.Net.HttpWebRequest = CreateRequest(strMethod, RequestURL, If(HTTPMethod = HTTPMethodMode.HTTPPOST, Nothing, param), False)
         If HTTPMethod = HTTPMethodMode.HTTPPOST And postData IsNot Nothing Then
             webReq.ContentType = "application/json"
         End If
@@ -145,6 +147,8 @@ Public Class clsOAuth
 
         If postData IsNot Nothing Then
             WritePostData(webReq, postData)
+        ElseIf HTTPMethod = HTTPMethodMode.HTTPPOST AndAlso param IsNot Nothing AndAlso param.Count > 0 Then
+            WritePostData(webReq, Me.CreateQueryString(param))
         End If
         InfoErrorLog("OACLS:GC(CHECK3)")
 
@@ -185,9 +189,12 @@ Public Class clsOAuth
                 ' is guessed from the bytes via a temp file, which is deleted afterwards.
                 If SaveFilename = "" Then
                     Dim Tempfilename As String = My.Computer.FileSystem.GetTempFileName
-                    My.Computer.FileSystem.WriteAllBytes(Tempfilename, bin, False)
-                    contentText = My.Computer.FileSystem.ReadAllText(Tempfilename, Me.CheckFileCode(Tempfilename))
-                    My.Computer.FileSystem.DeleteFile(Tempfilename)
+                    Try
+                        My.Computer.FileSystem.WriteAllBytes(Tempfilename, bin, False)
+                        contentText = My.Computer.FileSystem.ReadAllText(Tempfilename, Me.CheckFileCode(Tempfilename))
+                    Finally
+                        My.Computer.FileSystem.DeleteFile(Tempfilename)
+                    End Try
                 Else
                     ' An existing file is removed first, so the reply fully replaces it.
                     If My.Computer.FileSystem.FileExists(SaveFilename) Then
@@ -294,8 +301,7 @@ Public Class clsOAuth
 
         If UCase(HTTPMethod) = "POST" Or UCase(HTTPMethod) = "PUT" Then
             InfoErrorLog("OACLS:CR(CHECK2)")
-            ' Errors while writing the body are only logged. The request is still returned to the
-            ' caller.
+            ' Errors while writing the body are logged and then passed on to the caller.
             Try
                 Dim strBODY As String = Me.CreateQueryString(param)
                 InfoErrorLog("OACLS:CR(CHECK3A(" & strBODY.Length & "))")
@@ -313,8 +319,10 @@ Public Class clsOAuth
             Catch wex As System.Net.WebException
                 InfoErrorLog("OACLS:CR(CHECK3E(" & wex.Message & "))")
                 InfoErrorLog("OACLS:CR(CHECK3F(" & wex.Status & "))")
+                Throw
             Catch ex As Exception
                 InfoErrorLog("OACLS:CR(CHECK3G(" & ex.Message & "))")
+                Throw
             End Try
         End If
 
@@ -372,8 +380,8 @@ Public Class clsOAuth
         If token = "" Or tokenSecret = "" Then Exit Sub
 
         webRequest.Headers.Add(System.Net.HttpRequestHeader.Authorization, "Bearer " & tokenSecret)
-        ' Every param entry is also sent as a request header, on top of its query or body use in
-        ' CreateRequest.
+        ' Every param entry is also sent as a request header, on top of its query use in
+        ' CreateRequest or its POST body in GetContent.
         If Not query Is Nothing Then
             For Each q As KeyValuePair(Of String, String) In query
                 webRequest.Headers.Add(q.Key, q.Value)
@@ -480,8 +488,9 @@ Public Class clsOAuth
             End Using
         Catch ex As WebException
             If ex.Status = WebExceptionStatus.ProtocolError Then
-                Dim httpRes As HttpWebResponse = DirectCast(ex.Response, HttpWebResponse)
-                Return httpRes.StatusCode
+                Using httpRes As HttpWebResponse = DirectCast(ex.Response, HttpWebResponse)
+                    Return httpRes.StatusCode
+                End Using
             Else
                 ' The 3-argument overload never reads the body. Only the status and the requested
                 ' headers come back.
@@ -498,7 +507,7 @@ Public Class clsOAuth
                 For Each key As String In keys
                     ' The keys were copied into an array first because assigning headerInfo(key)
                     ' while enumerating headerInfo.Keys would throw.
-                    If Array.IndexOf(Of String)(webResponse.Headers.AllKeys, key) > -1 Then
+                    If webResponse.Headers(key) IsNot Nothing Then
                         headerInfo(key) = webResponse.Headers(key)
                     Else
                         headerInfo(key) = ""
@@ -688,8 +697,8 @@ Public Class clsOAuth
     ''' <param name="postData">送信するデータ</param>
     Public Sub WritePostData(ByRef webReq As System.Net.HttpWebRequest, ByVal postData As String)
         ' ContentLength counts the encoded bytes. It must be set before GetRequestStream, and
-        ' ASCII gives one byte per character.
-        Dim sendBytes As Byte() = System.Text.Encoding.ASCII.GetBytes(postData)
+        ' UTF-8 may give several bytes per character.
+        Dim sendBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(postData)
 
         'Requestを書き込む
         webReq.ContentLength = sendBytes.Length
