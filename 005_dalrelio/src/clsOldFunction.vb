@@ -12,6 +12,7 @@ Public Class clsOldFunction
     Private Declare Function GetWindowThreadProcessId Lib "user32" (ByVal hwnd As Integer, ByRef lpdwProcessId As Integer) As Integer
     Private Declare Function AttachThreadInput Lib "user32" (ByVal idAttach As Integer, ByVal idAttachTo As Integer, ByVal fAttach As Integer) As Integer
     Private Declare Function SystemParametersInfo Lib "user32" Alias "SystemParametersInfoA" (ByVal uiAction As Integer, ByVal uiParam As Integer, ByRef pvParam As Integer, ByVal fWinIni As Integer) As Integer
+    Private Declare Function SystemParametersInfoValue Lib "user32" Alias "SystemParametersInfoA" (ByVal uiAction As Integer, ByVal uiParam As Integer, ByVal pvParam As Integer, ByVal fWinIni As Integer) As Integer
     Private Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Integer) As Integer
     Private Declare Function GetWindowText Lib "user32" Alias "GetWindowTextA" (ByVal hwnd As Integer, ByVal lpstring As String, ByVal cch As Integer) As Integer
     Private Declare Function GetDesktopWindow Lib "user32" () As Integer
@@ -118,9 +119,9 @@ Public Class clsOldFunction
         ' The current lock timeout is read into PBeforTime before it is changed.
         Ret = SystemParametersInfo(SPI_GETFOREGROUNDLOCKTIMEOUT, 0, PBeforTime, 0)
         ' PTime is never assigned, so this sets the foreground lock timeout to 0.
-        Ret = SystemParametersInfo(SPI_SETFOREGROUNDLOCKTIMEOUT, PTime, 0, 0)
+        Ret = SystemParametersInfoValue(SPI_SETFOREGROUNDLOCKTIMEOUT, 0, PTime, 0)
         Ret = SetForegroundWindow(hwnd)
-        Ret = SystemParametersInfo(SPI_SETFOREGROUNDLOCKTIMEOUT, 0, PBeforTime, 0)
+        Ret = SystemParametersInfoValue(SPI_SETFOREGROUNDLOCKTIMEOUT, 0, PBeforTime, 0)
         ' Detach under the same condition as the attach, so the input queues are never left
         ' joined.
         If ftid <> ctid Then
@@ -140,7 +141,19 @@ Public Class clsOldFunction
         Buf = Space(255)
         '実行ファイル名の取得
         Try
-            Ret = GetModuleFileName(GetWindowWord(hwnd, GWW_HINSTANCE), Buf, Len(Buf))
+            Dim Pid As Integer
+            Call GetWindowThreadProcessId(hwnd, Pid)
+            Try
+                Buf = System.Diagnostics.Process.GetProcessById(Pid).MainModule.FileName & vbNullChar
+            Catch
+                ' MainModule fails across 32/64-bit processes; the process name still names the exe.
+                Try
+                    Buf = System.Diagnostics.Process.GetProcessById(Pid).ProcessName & ".exe" & vbNullChar
+                Catch
+                    Buf = ""
+                End Try
+            End Try
+            Ret = Len(Buf)
         Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
             ' Without user32/kernel32, only a window of this process is known: its exe is this
             ' program's.
