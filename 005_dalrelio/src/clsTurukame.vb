@@ -105,16 +105,16 @@ Public Class clsTuruKame
         mTargetX = mTargetRect.Left
         mTargetY = mTargetRect.Top
         mTargetW = mTargetRect.Right - mTargetRect.Left
-        If mTargetW > Screen.PrimaryScreen.Bounds.Width * 75 Then
-            mTargetW = Screen.PrimaryScreen.Bounds.Width * 75
+        If mTargetW > Screen.PrimaryScreen.Bounds.Width * 75 \ 100 Then
+            mTargetW = Screen.PrimaryScreen.Bounds.Width * 75 \ 100
         End If
         ' Minimum size, so a tiny or zero rect still gives a sensible position.
         If mTargetW < 400 Then
             mTargetW = 400
         End If
         mTargetH = mTargetRect.Bottom - mTargetRect.Top
-        If mTargetH > Screen.PrimaryScreen.Bounds.Height * 75 Then
-            mTargetH = Screen.PrimaryScreen.Bounds.Height * 75
+        If mTargetH > Screen.PrimaryScreen.Bounds.Height * 75 \ 100 Then
+            mTargetH = Screen.PrimaryScreen.Bounds.Height * 75 \ 100
         End If
         If mTargetH < 266 Then
             mTargetH = 266
@@ -569,7 +569,7 @@ Public Class clsTuruKame
             ' Skips the last Split piece, which is the empty string when the file ends with CRLF.
             For msCNT = 0 To mstrSubDIRs.Length - 2
                 For mCNT4 = 0 To mstrAccountPath.Length - 1
-                    If mstrSubDIRs(msCNT) = mstrAccountPath(mCNT4) Then
+                    If mstrSubDIRs(msCNT) <> "" AndAlso mstrSubDIRs(msCNT) = mstrAccountPath(mCNT4) Then
                         ArrAccountList(mCNT3) = mstrAccountPath(mCNT4)
                         mCNT3 = mCNT3 + 1
                         ' Blanking the slot keeps the second pass from adding the name again, and
