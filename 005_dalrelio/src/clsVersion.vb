@@ -123,7 +123,9 @@ Public Class clsVersion
             .ErrorDialog = True
             .WindowStyle = CType(WindowStyle, System.Diagnostics.ProcessWindowStyle)
         End With
-        mNewProc = System.Diagnostics.Process.Start(mNewProc.StartInfo)
+        Dim mStartInfo As System.Diagnostics.ProcessStartInfo = mNewProc.StartInfo
+        mNewProc.Dispose()
+        mNewProc = System.Diagnostics.Process.Start(mStartInfo)
         If mNewProc Is Nothing Then Return 0
         If WaitFlg = True Then
             If WaitTime = 0 Then
@@ -133,7 +135,9 @@ Public Class clsVersion
             End If
         End If
 
-        Return mNewProc.Id
+        Dim mProcId As Integer = mNewProc.Id
+        mNewProc.Dispose()
+        Return mProcId
 
     End Function
 
