@@ -11,7 +11,7 @@ Public Class frmDropBoxWin
     Public HelpContent As String = ""
     Public DebugFlg As Boolean = False
 
-    Private mbolCloseFlg As Boolean = True                      '終了フラグ
+    Private mbolCloseFlg As Boolean = False                     '終了フラグ
     Private mintParentWindowMode As Int32 = -1                  '親のウインドウモード（-1=不明）
 
     '追加処理
