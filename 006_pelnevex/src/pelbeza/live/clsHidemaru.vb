@@ -84,11 +84,16 @@ Public Class clsHidemaru
 
 Public Sub SetClientFocus(ByVal HMHandle As Integer)
         Dim ClientWindowHwnd As Integer = 0
-        ' The client window is searched for among the children of the handle's parent. The 32-bit
-        ' class name is tried first, then the 64-bit one.
-        ClientWindowHwnd = SearchWindow(GetParent(HMHandle), "HM32CLIENT")
+        Dim SearchParentHwnd As Integer = GetParent(HMHandle)
+        ' The client window is searched for among the children of the handle's parent, or of the
+        ' handle itself when it is top-level. The 32-bit class name is tried first, then the
+        ' 64-bit one.
+        If SearchParentHwnd = 0 Then
+            SearchParentHwnd = HMHandle
+        End If
+        ClientWindowHwnd = SearchWindow(SearchParentHwnd, "HM32CLIENT")
         If ClientWindowHwnd = 0 Then
-            ClientWindowHwnd = SearchWindow(GetParent(HMHandle), "HM64CLIENT")
+            ClientWindowHwnd = SearchWindow(SearchParentHwnd, "HM64CLIENT")
         End If
         If ClientWindowHwnd <> 0 Then
             ClientWindowHwnd = ApiSetFocus(ClientWindowHwnd)
