@@ -25,6 +25,8 @@ Namespace pelbeza.live
         ByRef psfi As SHFILEINFO, ByVal cbFileInfo As Integer, _
         ByVal uFlags As Integer) As IntPtr
 
+        Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Integer
+
         Public Enum GSF As Integer
             Desktop = 0
             Favorites = 6
@@ -399,7 +401,8 @@ Namespace pelbeza.live
 
             If Not hImg.Equals(IntPtr.Zero) Then
                 'アイコンのハンドルを渡して、Iconを作成する
-                Dim icon As Drawing.Icon = Drawing.Icon.FromHandle(shInfo.hIcon)
+                Dim icon As Drawing.Icon = CType(Drawing.Icon.FromHandle(shInfo.hIcon).Clone(), Drawing.Icon)
+                DestroyIcon(shInfo.hIcon)
                 Return icon
             Else
                 Return Nothing
