@@ -224,13 +224,13 @@ Module MainCode
 
         'ContentLengthプロパティを設定
         reqHTTP.ContentLength = bytPostData.Length
-        'データをPOST送信するためのStreamを取得
-        Dim stReqst As Stream = reqHTTP.GetRequestStream()
-        '送信するデータを書き込む
-        stReqst.Write(bytPostData, 0, bytPostData.Length)
-        stReqst.Close()
-
         Try
+            'データをPOST送信するためのStreamを取得
+            Using stReqst As Stream = reqHTTP.GetRequestStream()
+                '送信するデータを書き込む
+                stReqst.Write(bytPostData, 0, bytPostData.Length)
+            End Using
+
             'サーバーからの応答を受信するためのWebResponseオブジェクトを取得
             Using resHTTP As HttpWebResponse = CType(reqHTTP.GetResponse(), HttpWebResponse)
                 statusCode = resHTTP.StatusCode
@@ -413,9 +413,10 @@ Module MainCode
             '1件区切りだけで行分割
             aryData = Split(strSrcText, ("},{id:"))
             For intPos1 = 0 To aryData.Length - 1
-                If (0 Mod (intPos1 / 2)) <> 0 Then
+                If intPos1 < aryData.Length - 1 Then
                     aryData(intPos1) = aryData(intPos1) & "}"
-                Else
+                End If
+                If intPos1 > 0 Then
                     aryData(intPos1) = "{id:" & aryData(intPos1)
                 End If
 
