@@ -164,12 +164,12 @@ Public Class clsNETHTTP
 
             ' The file is opened anew on every pass, so a retry after token renewal sends the
             ' whole file again from the start.
-            Dim inFs As New FileStream(FileName, FileMode.Open, FileAccess.Read)
+            Using inFs As New FileStream(FileName, FileMode.Open, FileAccess.Read)
             ' The request declares exactly the file's length, so the loop below must write that
             ' many bytes.
             webReq.ContentLength = inFs.Length
 
-            Dim reqStream As Stream = webReq.GetRequestStream()
+            Using reqStream As Stream = webReq.GetRequestStream()
 
             ' VB array bounds are inclusive, so this buffer holds 4097 bytes.
             Dim Dtext() As Byte = New Byte(4096) {}
@@ -187,6 +187,8 @@ Public Class clsNETHTTP
 
             inFs.Close()
             reqStream.Close()
+            End Using
+            End Using
 
             resStatus = 0
             resStatus = GetResponse(webReq, ResultContent, "", headerInfo, False)
@@ -423,10 +425,11 @@ Public Class clsNETHTTP
                         ' The decoded error body also becomes the shared error message.
                         MainCode.mstrErrorMessage = contentText
                     Else
-                        If My.Computer.FileSystem.FileExists(SaveFilename) Then
-                            My.Computer.FileSystem.DeleteFile(SaveFilename)
-                        End If
-                        My.Computer.FileSystem.WriteAllBytes(SaveFilename, binaryData, False)
+                        Dim TempFilename As String
+                        TempFilename = My.Computer.FileSystem.GetTempFileName()
+                        My.Computer.FileSystem.WriteAllBytes(TempFilename, binaryData, False)
+                        contentText = My.Computer.FileSystem.ReadAllText(TempFilename, CheckFileCode(TempFilename))
+                        My.Computer.FileSystem.DeleteFile(TempFilename)
                     End If
                 End If
 
@@ -470,11 +473,13 @@ Public Class clsNETHTTP
     Private Function CheckFileCode(ByVal Filename As String) As Encoding
         Dim data() As Byte
 
-        ' If the file cannot be read, data stays an empty array and GetCode returns code page 932.
+        ' If the file cannot be read, data stays an empty array and GetCode returns code page 932;
+        ' 932 is also taken when GetCode gives Nothing.
         On Error Resume Next 'ファイルなしエラーを回避する(0バイトファイルになる)
         ReDim data(-1)
         data = My.Computer.FileSystem.ReadAllBytes(Filename)
         CheckFileCode = GetCode(data)
+        If CheckFileCode Is Nothing Then CheckFileCode = System.Text.Encoding.GetEncoding(932)
 
     End Function
 
@@ -622,7 +627,6 @@ Public Class clsNETHTTP
     End Function
 
     Private Function ReadBinaryData(ByVal st As Stream) As Byte()
-        On Error Resume Next
         ' Holds 32769 bytes because VB array bounds are inclusive. Each chunk read is added to
         ' mlngTransferDataSize.
         Dim buf As Byte() = New Byte(32768) {}
