@@ -12,9 +12,10 @@ Partial Public Class SetupEnvWin
     End Sub
     Private Sub RegKey_Click(eventSender As System.Object, eventArgs As System.EventArgs)
         ' Each opening builds a new dialog instead of reusing the last one.
-        pfrmSWInfoWin = Nothing
-        pfrmSWInfoWin = New SWInfoWin
-        pfrmSWInfoWin.ShowDialog()
+        Using frmSWInfo As New SWInfoWin
+            pfrmSWInfoWin = frmSWInfo
+            frmSWInfo.ShowDialog()
+        End Using
     End Sub
     Private Sub RssItemViewOpt_GotFocus(sender As Object, e As EventArgs) Handles RssItemViewOpt.GotFocus
     End Sub

@@ -301,9 +301,10 @@ TWLoadERR:
     Private Sub SwDlgMenuClick()
         ' SW登録メニュー
 
-        pfrmSWInfoWin = Nothing
-        pfrmSWInfoWin = New SWInfoWin()
-        pfrmSWInfoWin.ShowDialog()
+        Using frmSWInfo As New SWInfoWin()
+            pfrmSWInfoWin = frmSWInfo
+            frmSWInfo.ShowDialog()
+        End Using
 
     End Sub
 
