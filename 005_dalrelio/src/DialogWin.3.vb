@@ -532,11 +532,12 @@ Partial Public Class DialogWin
 
     ' Runs one FTPRefWin list mode (modal progress window) on the dialog's views.
     Private Sub ShowRefWin(ByVal Mode As FTPRefWin.REFMODE, Optional ByVal ANode As TreeNode = Nothing)
-        pfrmFTPRefWin = Nothing
-        pfrmFTPRefWin = New FTPRefWin
-        pfrmFTPRefWin.Mode = Mode
-        pfrmFTPRefWin.ANode = ANode
-        pfrmFTPRefWin.ShowDialog()
+        Using frmRef As New FTPRefWin
+            pfrmFTPRefWin = frmRef
+            frmRef.Mode = Mode
+            frmRef.ANode = ANode
+            frmRef.ShowDialog()
+        End Using
     End Sub
 
     ' In tree view the selected node is the folder whose files are shown; expanding another node
