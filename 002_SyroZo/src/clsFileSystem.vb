@@ -249,7 +249,7 @@ Public Class clsFileSystem
 
     Dim ret As Integer = 0
 
-    If InStr(1, Filename, ":\") <> 0 Then
+    If InStr(1, Filename, ":\") = 0 Then
       Return False
     End If
     '# ファイルの存在チェック

@@ -95,10 +95,8 @@ Public Class clsFileSystem
         If Me.CheckFolder(ParentFolder) Then
             wcnt = 1
             For Each wstr In My.Computer.FileSystem.GetDirectories(ParentFolder)
-                ' The upper bound is set to the count, so the array holds one element more than
-                ' there are folders and the last one stays Nothing. Three folders give length 4. A
-                ' missing folder gives an empty array.
-                ReDim Preserve wlist(wcnt)
+                ' A missing folder gives an empty array.
+                ReDim Preserve wlist(wcnt - 1)
                 wlist(wcnt - 1) = wstr
                 wcnt += 1
             Next
@@ -116,10 +114,9 @@ Public Class clsFileSystem
 
         wcnt = 1
         ' The folder is not checked first, so a missing folder raises an error to the caller.
-        ' FileExt is a wildcard pattern such as "*.txt". As above, the last element is left
-        ' Nothing.
+        ' FileExt is a wildcard pattern such as "*.txt".
         For Each wstr In My.Computer.FileSystem.GetFiles(ParentFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, FileExt)
-            ReDim Preserve wlist(wcnt)
+            ReDim Preserve wlist(wcnt - 1)
             wlist(wcnt - 1) = wstr
             wcnt += 1
         Next
@@ -179,8 +176,8 @@ Public Class clsFileSystem
 
         Dim ret As Integer = 0
 
-        ' Names containing ":\" are refused.
-        If 0 <> InStr(1, Filename, ":\") Then Return False
+        ' Only a full local path (with ":\") can be queued.
+        If 0 = InStr(1, Filename, ":\") Then Return False
         If Not Me.CheckFile(Filename) Then Return False
         ' With no new name and the delay flag, Windows deletes the file at the next restart
         ' instead of moving it.
