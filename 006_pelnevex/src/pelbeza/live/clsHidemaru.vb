@@ -434,7 +434,7 @@ ErrorHandler:
             RetValue = GetVersion()
             ' Revision is everything after the first three characters of the version string.
             If 650 > CShort(Left(RetValue, 3)) Then
-                Return Val("&H" & Mid(RetValue, 4))
+                Return Val(Mid(RetValue, 4))
             Else
                 Return Mid(RetValue, 4)
             End If

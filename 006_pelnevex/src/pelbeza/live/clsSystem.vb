@@ -456,7 +456,9 @@ Namespace pelbeza.live
                     p.WaitForExit(WaitTime)
                 End If
             End If
-            Return p.Id
+            Dim Id As Integer = p.Id
+            p.Dispose()
+            Return Id
         End Function
         ''' <summary>
         ''' 自プログラムのファイル情報を取得する
@@ -512,6 +514,7 @@ Namespace pelbeza.live
             ' The GSF values 0, 6, 26 and 37 equal Environment.SpecialFolder Desktop, Favorites,
             ' ApplicationData and System, so the cast keeps the folder.
             Dim strBuf As String = Environment.GetFolderPath(FolderType)
+            If strBuf = "" Then Return ""
             ' True drops one trailing backslash. False adds one if absent, for example
             ' C:\Users\x\Desktop becomes C:\Users\x\Desktop\.
             If CutEndFlg = True Then
