@@ -347,6 +347,7 @@ Module basMainCode
                 putCurrentDir = pstrHMR_TempDir & "\" & strSDWork & ".sdf"
 
                 fseCode = pclsFS.CheckFileCode(putCurrentDir)
+                If fseCode Is Nothing Then fseCode = System.Text.Encoding.GetEncoding(932)
                 putCaches = pclsFS.TextFileReadAll(putCurrentDir, fseCode.CodePage)
                 ' Trailing NUL characters are trimmed, e.g. "a=1" & Chr(0) & Chr(0) becomes "a=1".
                 Do

@@ -72,6 +72,7 @@ Public Class clsNETHTTP
 
             sdfFile = pstrHMR_TempDir & "\" & ExeKey & ".sdf"
             enc = pclsFS.CheckFileCode(sdfFile)
+            If enc Is Nothing Then enc = System.Text.Encoding.GetEncoding(932)
             sdf = pclsFS.TextFileReadAll(sdfFile, enc.CodePage)
             ' ASCII encoding turns every non-ASCII character into '?', so the .sdf text must
             ' already be URL-encoded.

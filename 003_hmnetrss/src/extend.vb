@@ -53,6 +53,7 @@ Public Class extend
 
 		' 素材の文字コードを調べる
 		enc = pclsFS.CheckFileCode(SourceFileName)
+		If enc Is Nothing Then enc = System.Text.Encoding.GetEncoding(932)
 
 		' 素材ファイルの内容を取得
 		Result = pclsFS.TextFileReadAll(SourceFileName, enc.CodePage)

@@ -109,6 +109,7 @@ Public Class RSSAddWin
 
         '読込用ﾃﾝﾎﾟﾗﾘﾌｧｲﾙのエンコードを取得する
         objEncode = pclsFS.CheckFileCode(strHEUFilename)
+        If objEncode Is Nothing Then objEncode = System.Text.Encoding.GetEncoding(932)
 
         '読込用ﾃﾝﾎﾟﾗﾘﾌｧｲﾙから1行読み込む
         strText = pclsFS.TextFileReadAll(strHEUFilename, objEncode.CodePage)

@@ -755,6 +755,7 @@ IEStep:
         End If
         ReDim bytTmp(FileLen(strIniFile))
         encOutput = pclsFS.CheckFileCode(strIniFile)
+        If encOutput Is Nothing Then encOutput = System.Text.Encoding.GetEncoding(932)
 
         strRf = pclsFS.TextFileReadAll(strIniFile, encOutput.CodePage)
 
@@ -919,6 +920,7 @@ FireFoxStep:
         End If
         ReDim bytTmp(FileLen(strIniFile))
         encOutput = pclsFS.CheckFileCode(strIniFile)
+        If encOutput Is Nothing Then encOutput = System.Text.Encoding.GetEncoding(932)
 
         strRf = pclsFS.TextFileReadAll(strIniFile, encOutput.CodePage)
 

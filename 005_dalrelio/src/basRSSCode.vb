@@ -45,6 +45,7 @@ Module basRSSCode
 
 
         pudtEC = pclsFS.CheckFileCode(FileName)
+        If pudtEC Is Nothing Then pudtEC = System.Text.Encoding.GetEncoding(932)
         pstrSource = pclsFS.TextFileReadAll(FileName, pudtEC.CodePage)
 
         If CheckRSSFormat(FileName) = True Then
@@ -116,6 +117,7 @@ Module basRSSCode
         Dim pstrSource As String = ""
 
         pudtEC = pclsFS.CheckFileCode(RSSFilename)
+        If pudtEC Is Nothing Then pudtEC = System.Text.Encoding.GetEncoding(932)
         pstrSource = pclsFS.TextFileReadAll(RSSFilename, pudtEC.CodePage)
 
         If InStr(1, pstrSource, "<?xml ", vbTextCompare) = 0 And InStr(1, pstrSource, "<feed ", vbTextCompare) = 0 Then
@@ -700,6 +702,7 @@ Module basRSSCode
         End If
         'コードの確認する
         pudtEC = pclsFS.CheckFileCode(pstrFile)
+        If pudtEC Is Nothing Then pudtEC = System.Text.Encoding.GetEncoding(932)
         ' 65001 is UTF-8. Any other encoding is rewritten as UTF-8 once, so the read below can
         ' assume UTF-8.
         If pudtEC.CodePage <> 65001 Then

@@ -535,6 +535,7 @@ Public Class clsOAuth
 
         byts = My.Computer.FileSystem.ReadAllBytes(Filename)
         CheckFileCode = Me.GetCode(byts)
+        If CheckFileCode Is Nothing Then CheckFileCode = System.Text.Encoding.GetEncoding(932)
     End Function
 
     Private Shared Function GetCode(ByVal byts As Byte()) As System.Text.Encoding
