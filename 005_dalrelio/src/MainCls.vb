@@ -1533,7 +1533,7 @@ FTPDIALOGEXIT:
         ' Errors are ignored for the whole method, including a failed CrackURL.
         On Error Resume Next
 
-        Call InfoErrorLog("MC:SaveLink(" & ParentHwnd & ", " & URL & ", " & FileName & ", " & ProxyParam & ")")
+        Call InfoErrorLog("MC:SaveLink(" & ParentHwnd & ", " & URL & ", " & FileName & ", " & If(ProxyParam = "", "", "*") & ")")
 
         If pbolCheckMain = False Then
             SaveLink = ""
