@@ -99,6 +99,7 @@ Public Class clsRegistory
 
 
         rkey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(mstrSubKey, True)
+        If rkey Is Nothing Then Return New String() {}
 
 
         lngCntr = rkey.ValueCount

@@ -376,14 +376,15 @@ Public Class clsRegistory
         If RetLen = 0 Then
             ' The conversion follows the type the caller's variable already holds, so set it to an
             ' Integer or Boolean before the call to get that type back. An unset variable gets a
-            ' string. Text that CInt or CBool cannot parse throws, and nothing here catches it.
+            ' string. Empty text gives 0 or False; other text that CInt or CBool cannot parse
+            ' throws, and nothing here catches it.
             Select Case VarType(buffer)
                 Case VariantType.Short, VariantType.Integer
-                    buffer = CInt(CutQuote(FindBuffer))
+                    buffer = If(CutQuote(FindBuffer) = "", 0, CInt(CutQuote(FindBuffer)))
                 Case VariantType.String
                     buffer = CutQuote(FindBuffer)
                 Case VariantType.Boolean
-                    buffer = CBool(CutQuote(FindBuffer))
+                    buffer = CutQuote(FindBuffer) <> "" AndAlso CBool(CutQuote(FindBuffer))
                 Case Else
 
                     buffer = CutQuote(FindBuffer)
@@ -713,6 +714,7 @@ ErrHandler:
                     Exit Function
                 End If
 
+                rk.Close()
                 Registry.CurrentUser.DeleteSubKeyTree(strKeyPath)
                 rk = Nothing
                 ' Reopening the path confirms the tree is gone.
@@ -731,6 +733,7 @@ ErrHandler:
                     Exit Function
                 End If
 
+                rk2.Close()
                 Registry.LocalMachine.DeleteSubKeyTree(strKeyPath)
                 rk2 = Nothing
                 rk2 = Registry.LocalMachine.OpenSubKey(strKeyPath, False)
