@@ -352,7 +352,7 @@ Public Class SetupToolbarWin
                     '-----------------------------
                     'ボタンを文字列とする
                     '-----------------------------
-                    strGetUrl = strGetUrl & tmpFav.Name & ","
+                    strGetUrl = strGetUrl & If(tmpFav.Name.StartsWith("SPACE"), " ", tmpFav.Name) & ","
 
                     '-----------------------------
                     'インスタンス解放
