@@ -341,8 +341,8 @@ SEPALATOR:
         ''メインウィンドウにタグジャンプ
         If (GetFormObject(0, "FavWin") Is Nothing) Then Exit Sub
         typTEMPNODE = pfrmFavWin.FavTree.SelectedNode
-        ' SelectedNode must be set here; only nodes keyed "ICON:RSS" are reloaded.
-        If (typTEMPNODE.ImageKey = "ICON:RSS") Then
+        ' Only a selected node keyed "ICON:RSS" is reloaded.
+        If typTEMPNODE IsNot Nothing AndAlso typTEMPNODE.ImageKey = "ICON:RSS" Then
             strURL = GetRSSURL(typTEMPNODE.Name)
             If (strURL <> "") Then
                 pbolRSSLoad = True
