@@ -311,11 +311,12 @@ RSSDllNothing:
             EnvValue.LogDir = pstrDataFolder
         End If
 
-        ' Only the value 1 turns on error logging; for any other value the pclsSD settings are
-        ' left as they are.
+        ' Only the value 1 turns on error logging; any other value turns it off.
         If EnvValue.ErrorLogOpt = 1 Then
             pclsSD.OutputLog = True
             pclsSD.ErrorLogFileName = EnvValue.LogDir & "\sk.lib.err"
+        Else
+            pclsSD.OutputLog = False
         End If
 
         Exit Sub
