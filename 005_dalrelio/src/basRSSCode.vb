@@ -768,7 +768,7 @@ Module basRSSCode
 ' the same tick wait for the next one.
 RETRY11:
                 pnodX = Nothing
-                pnodX = TreeCtl.Nodes(pstrParent & pstrLine)
+                pnodX = TreeCtl.Nodes.Find(pstrParent & pstrLine, True)(0)
                 If pnodX Is Nothing Then
                     GoTo SKIP11
                 End If
