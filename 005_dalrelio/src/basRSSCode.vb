@@ -1032,6 +1032,7 @@ ERROREND:
         Dim pstrBuf As String = ""
         Dim lngPtr As Integer = 0
         Dim lngPtrWK As Integer = 0
+        Dim strAmPm As String = ""
 
         ' The text is lowercased so the patterns below only need lowercase letters.
         pstrBuf = LCase(ADate)
@@ -1054,13 +1055,15 @@ ERROREND:
 
         ' The scan walks the digits after the last ":". If a "+" or a later "-" remains, that ":"
         ' belonged to a zone such as "+09:00", so the text is cut back and the scan repeats.
-        ' "hh:mm:ss+09:00" ends as "hh:mm:ss".
+        ' "hh:mm:ss+09:00" ends as "hh:mm:ss". An am or pm marker after the digits is kept and
+        ' added back.
         lngPtr = InStrRev(pstrBuf, ":")
         If lngPtr <> 0 Then
             lngPtrWK = lngPtr
             Do While 1
                 lngPtrWK = lngPtrWK + 1
                 If Not Mid(pstrBuf, lngPtrWK, 1) Like "[0-9]" Then
+                    If (LTrim(Mid(pstrBuf, lngPtrWK)) & " ") Like "[ap]m *" Then strAmPm = " " & Left(LTrim(Mid(pstrBuf, lngPtrWK)), 2)
                     pstrBuf = Left(pstrBuf, lngPtrWK - 1)
                     If InStr(1, pstrBuf, "+", vbTextCompare) = 0 Then
                         lngPtrWK = InStr(1, pstrBuf, ":", vbTextCompare)
@@ -1075,7 +1078,7 @@ ERROREND:
             Loop
         End If
 
-        CDateTime = Format(ParseDateTimeExact(pstrBuf), "yyyy/MM/dd HH:mm")
+        CDateTime = Format(ParseDateTimeExact(pstrBuf & strAmPm), "yyyy/MM/dd HH:mm")
     End Function
     ''' <summary>
     ''' Replaces every case-insensitive match of TargetString. Only one character is cut at each
