@@ -380,7 +380,7 @@ Public Class FormWin
         strName = GetTagElement(TempTag, "name=")
 
         'タグのvalueを取得
-        strValue = GetTagElement(TempTag, "value=")
+        strValue = GetTagElement(TempTag, "value=").Replace("&&", "&")
 
         '取得したパラメータをタグリストに登録する
         NowLI = TagList.Items.Add("NONE")
@@ -555,7 +555,7 @@ Public Class FormWin
             If strTempText1 <> "" Then
                 .Text = strTempText1
             Else
-                .Text = CheckHTMLTag(strTemp)
+                .Text = CheckHTMLTag(strTemp).Replace("&&", "&")
             End If
             NowCols = .Left + .Width + 6
             If NowCols > MaxCols Then MaxCols = NowCols
@@ -802,7 +802,7 @@ Public Class FormWin
             Me.marrControls(NowLI.Index) = HTMLRadio(ObjectIndex)
             NowLI.SubItems.Add(CStr(TAGTYPE_RADIO))
             NowLI.SubItems.Add(GetTagElement(TempTag, "name="))
-            NowLI.SubItems.Add(GetTagElement(TempTag, "value="))
+            NowLI.SubItems.Add(GetTagElement(TempTag, "value=").Replace("&&", "&"))
             NowLI.SubItems.Add(GetTagElement(TempTag, "id="))
         End With
         ' The caption is the text up to the next '<'. When a tag follows directly, the radio has
@@ -957,7 +957,7 @@ Public Class FormWin
             Me.marrControls(NowLI.Index) = HTMLCheck(ObjectIndex)
             NowLI.SubItems.Add(CStr(TAGTYPE_CHECK))
             NowLI.SubItems.Add(GetTagElement(TempTag, "name="))
-            NowLI.SubItems.Add(GetTagElement(TempTag, "value="))
+            NowLI.SubItems.Add(GetTagElement(TempTag, "value=").Replace("&&", "&"))
             NowLI.SubItems.Add(GetTagElement(TempTag, "id="))
             .Text = ""
             strTempLabel = GetTagElement(TempTag, "size=")
@@ -1095,7 +1095,7 @@ Public Class FormWin
 
             End Select
             NowLI.SubItems.Add(GetTagElement(TempTag, "name="))
-            NowLI.SubItems.Add(GetTagElement(TempTag, "value="))
+            NowLI.SubItems.Add(GetTagElement(TempTag, "value=").Replace("&&", "&"))
             If ButtonType = BUTTON_TYPE.BUTTON Then
                 Dim strTempption As String = ""
                 strTempption = GetTagElement(TempTag, "location=")
@@ -1268,10 +1268,10 @@ Public Class FormWin
                         ' Link text runs to </a>. Inner tags are removed by CutHTMLTag, and an
                         ' image inside shows its alt text. The href is kept in SubItems(4).
                         intPos = InStr(1, LCase(FormBuf), "</a>", CompareMethod.Text)
+                        If intPos = 0 Then intPos = Len(FormBuf) + 1
                         strTempText = Mid(FormBuf, 1, intPos - 1)
                         FormBuf = Mid(FormBuf, intPos + Len("</a>"))
-                        strTempText = CheckHTMLTag(strTempText)
-                        strTempText = CutHTMLTag(CheckHTMLTag(strTempText))
+                        strTempText = CheckHTMLTag(CutHTMLTag(strTempText))
                     Else
                         NowLI.SubItems.Add(CStr(TAGTYPE))
                         NowLI.SubItems.Add("")
@@ -1332,10 +1332,10 @@ Public Class FormWin
                         NowLI.SubItems.Add("")
                         NowLI.SubItems.Add(GetTagElement(TempTag, "href="))
                         intPos = InStr(1, LCase(FormBuf), "</a>", CompareMethod.Text)
+                        If intPos = 0 Then intPos = Len(FormBuf) + 1
                         strTempText = Mid(FormBuf, 1, intPos - 1)
                         FormBuf = Mid(FormBuf, intPos + Len("</a>"))
-                        strTempText = CheckHTMLTag(strTempText)
-                        strTempText = CutHTMLTag(CheckHTMLTag(strTempText))
+                        strTempText = CheckHTMLTag(CutHTMLTag(strTempText))
                         .Text = strTempText
                         .SetBounds(NowCols, NowLine * HTML_LINE_HIGHT + (HTML_LINE_HIGHT - .Height) / 2, .Width, .Height)
                         DLabel.Text = strTempText
@@ -1857,7 +1857,7 @@ Public Class FormWin
         End Select
         s = pclsSYS.StringToBytes(BaseString, CType(encEncoding.CodePage, clsSystem.STRINGENCODETYPE))
 
-        ReDim ChBuffer(s.Length)
+        ReDim ChBuffer(s.Length * 2)
         bolTextArea = False
         baseStr = ""
         ls = 0
@@ -2799,7 +2799,7 @@ Public Class FormWin
             ' go. HTMLPanel is cleared at the end, and marrControls and TagList are emptied so row
             ' indices restart at 0.
             For i = 0 To UBound(Me.marrControls)
-                If Me.TagList.Items.Count - 1 = i Then Exit For
+                If Me.TagList.Items.Count = i Then Exit For
                 NowLI = Me.TagList.Items(i)
                 Select Case CInt(NowLI.SubItems(1).Text)
                     Case TAGTYPE_COMBO, TAGTYPE_LIST, TAGTYPE_TEXT, TAGTYPE_BUTTON, TAGTYPE_CHECK, TAGTYPE_RESET, TAGTYPE_SUBMIT, TAGTYPE_HIDDEN, TAGTYPE_IMAGEBUTTON
@@ -2833,12 +2833,13 @@ Public Class FormWin
         Dim TextControl As Boolean = False
         Dim SubmitControl As Boolean = False
         Dim ResetControl As Boolean = False
-        Dim ButtonIndex As Integer = 0
+        Dim ButtonIndex As Integer = -1
         Dim i As Integer = 0
 
+        Me.AcceptButton = Nothing : Me.mctlFirstControl = Nothing
         ' The first field or button becomes the first focus. The first submit or image button is
         ' AcceptButton and sets mintDBIndex, and the first reset button is CancelButton. Without a
-        ' submit button, the first plain button becomes AcceptButton, but row 0 counts as none.
+        ' submit button, the first plain button becomes AcceptButton.
         For i = 0 To Me.TagList.Items.Count - 1
             Select Case CShort(Me.TagList.Items(i).SubItems(1).Text)
                 Case TAGTYPE_TEXT, TAGTYPE_RADIO, TAGTYPE_CHECK, TAGTYPE_LIST, TAGTYPE_COMBO             '基本コントロールの設定
@@ -2856,13 +2857,13 @@ Public Class FormWin
                     If TextControl = False Then Me.mctlFirstControl = marrControls(i) : TextControl = True
                     If ResetControl = False Then Me.CancelButton = CType(marrControls(i), IButtonControl) : ResetControl = True
                 Case TAGTYPE_BUTTON
-                    If ButtonIndex = 0 Then ButtonIndex = i
+                    If ButtonIndex = -1 Then ButtonIndex = i
                     If TextControl = False Then Me.mctlFirstControl = marrControls(i) : TextControl = True
             End Select
             '終了判定
             If TextControl = True And SubmitControl = True And ResetControl = True Then Exit For
         Next
-        If SubmitControl = False And ButtonIndex <> 0 Then
+        If SubmitControl = False And ButtonIndex <> -1 Then
             Me.AcceptButton = CType(marrControls(ButtonIndex), System.Windows.Forms.IButtonControl)
         End If
     End Sub

@@ -786,7 +786,7 @@ Module basHTMLExp
 									If pstrtran <> "" Then
 										.Text = pstrtran
 									Else
-										.Text = CheckHTMLTag(GetTagElement(pstrTemp, "value="))
+										.Text = CheckHTMLTag(GetTagElement(pstrTemp, "value=")).Replace("&&", "&")
 									End If
 
 									pstrtran = GetTagElement(pstrTemp, "size=")
@@ -1311,7 +1311,7 @@ Module basHTMLExp
 									If pstrtran <> "" Then
 										.Text = pstrtran
 									Else
-										.Text = CheckHTMLTag(GetTagElement(pstrTemp, "value="))
+										.Text = CheckHTMLTag(GetTagElement(pstrTemp, "value=")).Replace("&&", "&")
 									End If
 
 									pstrtran = GetTagElement(pstrTemp, "size=")
