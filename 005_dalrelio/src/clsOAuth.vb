@@ -217,9 +217,12 @@ Public Class clsOAuth
                 End Using
                 If SaveFilename = "" Then
                     Dim Tempfilename As String = My.Computer.FileSystem.GetTempFileName
-                    My.Computer.FileSystem.WriteAllBytes(Tempfilename, bin, False)
-                    contentText = My.Computer.FileSystem.ReadAllText(Tempfilename, Me.CheckFileCode(Tempfilename))
-                    My.Computer.FileSystem.DeleteFile(Tempfilename)
+                    Try
+                        My.Computer.FileSystem.WriteAllBytes(Tempfilename, bin, False)
+                        contentText = My.Computer.FileSystem.ReadAllText(Tempfilename, Me.CheckFileCode(Tempfilename))
+                    Finally
+                        My.Computer.FileSystem.DeleteFile(Tempfilename)
+                    End Try
                 Else
                     If My.Computer.FileSystem.FileExists(SaveFilename) Then
                         My.Computer.FileSystem.DeleteFile(SaveFilename)
