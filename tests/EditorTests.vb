@@ -12,6 +12,10 @@ Public Class EditorTests
         Dim output As String = RunProgram("hidemaru.exe", "LoadFile file://" & source & " " & target)
         Assert.Contains("result: file://" & source, output)
         Assert.Equal("日本語のテキスト", File.ReadAllText(target, Encoding.GetEncoding(932)))
+        ' A control character leaves no encoding to detect: the text is copied as Shift_JIS.
+        File.WriteAllText(source, "abc" & ChrW(1) & "def")
+        Assert.Contains("result: file://" & source, RunProgram("hidemaru.exe", "LoadFile file://" & source & " " & target))
+        Assert.Equal("abc" & ChrW(1) & "def", File.ReadAllText(target))
     End Sub
 
     <Fact>

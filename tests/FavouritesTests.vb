@@ -218,6 +218,19 @@ Public Class FavouritesTests
             Add()
             Assert.Equal(html, File.ReadAllText(Path.Combine(mDir, "bookmark.htm.bak")))
             Assert.Contains("<DT><A HREF=""http://added.example/""", File.ReadAllText(Path.Combine(mDir, "bookmark.htm")))
+
+            ' A folder made in FavAddWin takes the page.
+            SetG("pstrTrueURL", "http://infolder.example/") : SetG("pstrPageTitle", "InFolder")
+            Drive("InputWin", Sub(f)
+                                  Ctl(f, "FolderName").Text = "New"
+                                  CType(Ctl(f, "OkKey"), Button).PerformClick()
+                              End Sub)
+            Drive("FavAddWin", Sub(f)
+                                   CType(Ctl(f, "NewFolderKey"), Button).PerformClick()
+                                   CType(Ctl(f, "OkKey"), Button).PerformClick()
+                               End Sub)
+            Call_("MainCode", "MainKeyEvent", tree, CShort(Keys.X), CShort(4))
+            Assert.Matches(">New</H3>\s*<DL><p>\s*<DT><A HREF=""http://infolder.example/""", File.ReadAllText(Path.Combine(mDir, "bookmark.htm")))
         Finally
             Close()
         End Try

@@ -35,7 +35,7 @@ Public Class FormTests
         Dim page As String = Path.Combine(Dir, "page.htm")
         File.WriteAllText(page, "<html><head><base href=""http://127.0.0.1:" & S.Port & "/""></head><body>" &
             "<form action=""post"" method=""get"">Q <input type=""text"" name=""q"" value=""" & text & """> <select name=""s""><option value=""a"">A</option><option value=""b""" & selected & ">B</option></select> <input type=""submit"" name=""go"" value=""Go""></form>" &
-            "<form action=""post"" method=""post""><textarea name=""t"">line1" & vbLf & "line2</textarea> <input type=""checkbox"" name=""c"" value=""yes"" checked> <input type=""submit"" value=""Send""></form></body></html>")
+            "<form action=""post"" method=""post""><textarea name=""t"">line1" & vbLf & "line2" & vbLf & "line3</textarea> <input type=""checkbox"" name=""c"" value=""yes&amp;no"" checked> <input type=""submit"" value=""Send""></form></body></html>")
         Dim clicker As Task = Task.Run(Sub()
                                            For Each name As String In clicks
                                                Click(name)
@@ -78,6 +78,7 @@ Public Class FormTests
     Public Sub PostFormOfTheNextPageSendsItsFields()
         Dim output As String = ShowForm(1, "first", "", "~Go", "次のフォーム(&N)", "Send")
         Assert.Contains("result: http://127.0.0.1:" & S.Port & "/post" & Environment.NewLine, output)
-        Assert.Equal("POST:t=line1%0d%0aline2&c=yes", File.ReadAllText(Path.Combine(Dir, "answer.htm")))
+        ' Lines that end in a bare LF go as CR LF, and &amp; as one &.
+        Assert.Equal("POST:t=line1%0d%0aline2%0d%0aline3&c=yes%26no", File.ReadAllText(Path.Combine(Dir, "answer.htm")))
     End Sub
 End Class

@@ -27,6 +27,7 @@ Public Class HmnetrssTests
     <Fact>
     Public Sub RssBecomesHtmlList()
         Assert.Equal(1, Convert("<?xml version=""1.0""?><rss version=""2.0""><channel><title>Sample Feed</title>" & vbLf &
+            "<item><title>Evening</title><link>http://example.com/pm</link><pubDate>Tue, 09 Nov 2004 08:30 PM</pubDate></item>" & vbLf &
             "<item><title>First</title><link>http://example.com/a</link><pubDate>Thu, 05 Jan 2006 23:42:03 JST</pubDate></item>" & vbLf &
             "<item><title>Second</title><link>http://example.com/b?x=1</link><pubDate>Fri, 06 Jan 2006 08:05:00 GMT</pubDate></item>" & vbLf &
             "<item><title>Undated</title><link>http://example.com/c</link></item>" & vbLf &
@@ -34,6 +35,7 @@ Public Class HmnetrssTests
         Assert.Equal("<HTML>" & vbCrLf & "<HEAD>" & vbCrLf & "<TITLE>Sample Feed</TITLE>" & vbCrLf &
             "<META HTTP-EQUIV=""Content-type"" CONTENT=""text/html;charset=UTF-8"">" & vbCrLf & "</HEAD>" & vbCrLf &
             "<BODY BGCOLOR=#FFFFFF TEXT=#000000 TOPMARGIN=0 LEFTMARGIN=0 MARGINHEIGHT=0 MARGINWIDTH=0>" & vbCrLf & "<UL>" & vbCrLf &
+            "<LI>[2004/11/09 20:30] <A HREF=""http://example.com/pm"">Evening</A>" & vbCrLf &
             "<LI>[2006/01/05 23:42] <A HREF=""http://example.com/a"">First</A>" & vbCrLf &
             "<LI>[2006/01/06 08:05] <A HREF=""http://example.com/b?x=1"">Second</A>" & vbCrLf &
             "<LI>[] <A HREF=""http://example.com/c"">Undated</A>" & vbCrLf &

@@ -54,6 +54,12 @@ Public Class ImageViewTests
         Dim bytes() As Byte = IO.File.ReadAllBytes(target)
         Assert.Equal({&HFF, &HD8}, bytes.Take(2).Select(Function(x) CInt(x)))
         Assert.Equal(Dir, CStr(Registry.GetValue(ConfigKey, "SaveFolder", "")))
+        ' A name without an extension writes nothing, but its folder is kept.
+        Dim bare As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Dir, "bare")).FullName, "copy")
+        DriveModal(Sub(f) If f.GetType().Name = "DialogForm" Then AnswerFileDialog(f, bare),
+                   Sub() Click(w, "TB_SaveAs"))
+        Assert.False(IO.File.Exists(bare))
+        Assert.Equal(Path.GetDirectoryName(bare), CStr(Registry.GetValue(ConfigKey, "SaveFolder", "")))
         w.Close()
         Assert.False(IO.File.Exists(file))
     End Sub

@@ -28,6 +28,11 @@ Public Class ModuleTests
               End Sub, Sub() C(Of Button)(w, "AddHTMLDLLKey").PerformClick())
         Dim row As ListViewItem = C(Of ListView)(w, "HTMLDLLList").Items(0)
         Assert.Equal(pattern & " hmnetrss.dll", row.Text & " " & row.SubItems(1).Text)
+        ' The only row can go neither up nor down.
+        row.Selected = True
+        C(Of Button)(w, "UpKey").PerformClick()
+        C(Of Button)(w, "DownKey").PerformClick()
+        Assert.Equal({pattern}, C(Of ListView)(w, "HTMLDLLList").Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
         C(Of Button)(w, "OkKey").PerformClick()
 
         Dim started As New dalrelio.MainCls()
