@@ -229,6 +229,7 @@ Public Class clsFileSystem
 
     ' VB.NET Framework
     My.Computer.FileSystem.CopyFile(Foldername, Newfoldername, OverWriteFlg)
+    If Err.Number <> 0 Then Return False
 
     '# Check again
     If CheckFile(Newfoldername) = True Then Return True
@@ -407,6 +408,7 @@ J:
 
     ' VB.NET Framework
     My.Computer.FileSystem.CopyFile(Foldername, Newfoldername, OverWriteFlg)
+    If Err.Number <> 0 Then Return False
 
     '# Check again
     If CheckFile(Newfoldername) = True Then Return True

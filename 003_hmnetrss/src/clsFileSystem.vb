@@ -151,8 +151,7 @@ Public Class clsFileSystem
     End Function
 
     ''' <summary>
-    ''' Copies within BasePath under a new name. Success is judged only by the destination existing
-    ''' afterwards.
+    ''' Copies within BasePath under a new name.
     ''' </summary>
     Public Function CopyFile2(ByVal Filename As String, ByVal NewFilename As String, ByVal BasePath As String, ByVal OverWriteFlg As Boolean) As Boolean
 
@@ -165,6 +164,7 @@ Public Class clsFileSystem
         dstfilename = BasePath & "\" & NewFilename
 
         My.Computer.FileSystem.CopyFile(srcfilename, dstfilename, OverWriteFlg)
+        If 0 <> Err.Number Then Return False
         If Not Me.CheckFile(dstfilename) Then Return False
         Return True
 

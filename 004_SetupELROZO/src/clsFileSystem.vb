@@ -303,7 +303,7 @@ Public Class clsFileSystem
         BaseFILE = BasePath & "\" & Filename
         NewFILE = BasePath & "\" & NewFilename
         My.Computer.FileSystem.CopyFile(BaseFILE, NewFILE, OverWriteFlg)
-        ' Success only means the target exists afterwards, whether or not this call wrote it.
+        If Err.Number <> 0 Then Exit Function
         If CheckFile(NewFILE) = True Then CopyFile2 = True : Exit Function
         CopyFile2 = False
 
@@ -496,10 +496,10 @@ L1:
         Dim NewFILE As String
 
         BaseFILE = BasePath & "\" & FileName
-        ' The file keeps its name; only the folder changes. Success again only means the target
-        ' exists afterwards.
+        ' The file keeps its name; only the folder changes.
         NewFILE = CopyPath & "\" & FileName
         My.Computer.FileSystem.CopyFile(BaseFILE, NewFILE, OverWriteFlg)
+        If Err.Number <> 0 Then Exit Function
         If CheckFile(NewFILE) = True Then CopyFile = True : Exit Function
         CopyFile = False
 
