@@ -2,7 +2,7 @@ Imports Xunit
 Imports System.IO
 Imports System.Reflection
 
-' 005's windows of issue 9. Their inputs and results are the module globals of MainCode
+' 005's FTPInfoWin and FavWin. Their inputs and results are the module globals of MainCode
 ' (a Friend module), reached here by reflection as the program's callers set them.
 Public Class DalrelioWindowsTests
     Implements IClassFixture(Of FtpServers)

@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports Xunit
 
-' Web page modules (issue 17): hmnetrss.dll added on SetupEnvWin's module page through
+' Web page modules: hmnetrss.dll added on SetupEnvWin's module page through
 ' AddHTMLDllWin, stored by OK, read back by the next MainCls start, and run on a matching page
 ' that hidemaru.exe loads from PageServer (HTTPTests).
 Public Class ModuleTests

@@ -25,7 +25,7 @@ Friend Module SetupWindows
     End Function
 End Module
 
-' ShowSetup's SetupEnvWin (issue 18): OK stores the pages and the next MainCls start reads them;
+' ShowSetup's SetupEnvWin: OK stores the pages and the next MainCls start reads them;
 ' OK's validation; About's licence state.
 Public Class SettingsTests
     Implements IDisposable
