@@ -843,9 +843,7 @@ Public Class clsDropbox
                         reqst.Write(buffer, 0, lngByteRead)
                         lngTransferDataSize += lngByteRead
                     Loop
-                    reqst.Close()
                 End Using
-                infile.Close()
             End Using
         Catch exp As Exception
             mstrErrorMessage = exp.Message
@@ -901,7 +899,6 @@ Public Class clsDropbox
                         outStream.Write(buffer, 0, lngReadSize)
                         lngTransferDataSize += lngReadSize
                     Loop
-                    outStream.Close()
                 End Using
                 strm.Close()
             End Using

@@ -184,9 +184,6 @@ Public Class clsNETHTTP
                 mlngTransferDataSize = mlngTransferDataSize + rlen
                 reqStream.Write(Dtext, 0, rlen)
             Loop
-
-            inFs.Close()
-            reqStream.Close()
             End Using
             End Using
 
@@ -414,23 +411,16 @@ Public Class clsNETHTTP
                 End Using
 
                 If Not binaryData Is Nothing Then
-                    If SaveFilename = "" Then
-                        ' 出来上がったファイルを削除
-                        Dim TempFilename As String
-                        TempFilename = My.Computer.FileSystem.GetTempFileName()
-                        My.Computer.FileSystem.WriteAllBytes(TempFilename, binaryData, False)
-                        ' 内容を読み込む
-                        contentText = My.Computer.FileSystem.ReadAllText(TempFilename, CheckFileCode(TempFilename))
-                        My.Computer.FileSystem.DeleteFile(TempFilename)
-                        ' The decoded error body also becomes the shared error message.
-                        MainCode.mstrErrorMessage = contentText
-                    Else
-                        Dim TempFilename As String
-                        TempFilename = My.Computer.FileSystem.GetTempFileName()
-                        My.Computer.FileSystem.WriteAllBytes(TempFilename, binaryData, False)
-                        contentText = My.Computer.FileSystem.ReadAllText(TempFilename, CheckFileCode(TempFilename))
-                        My.Computer.FileSystem.DeleteFile(TempFilename)
-                    End If
+                    ' 出来上がったファイルを削除
+                    Dim TempFilename As String
+                    TempFilename = My.Computer.FileSystem.GetTempFileName()
+                    My.Computer.FileSystem.WriteAllBytes(TempFilename, binaryData, False)
+                    ' 内容を読み込む
+                    contentText = My.Computer.FileSystem.ReadAllText(TempFilename, CheckFileCode(TempFilename))
+                    My.Computer.FileSystem.DeleteFile(TempFilename)
+                    ' Without a target file, the decoded error body also becomes the shared error
+                    ' message.
+                    If SaveFilename = "" Then MainCode.mstrErrorMessage = contentText
                 End If
 
                 mlngTransferDataSize = 0
