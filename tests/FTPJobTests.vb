@@ -131,9 +131,14 @@ Public Class FTPJobTests
                            C(Of TextBox)(f, "HostName").Text = "127.0.0.1"
                            C(Of TextBox)(f, "UserName").Text = "tkuser"
                            C(Of TextBox)(f, "Password").Text = "tkpass"
-                           C(Of TextBox)(f, "PortNo").Text = CStr(S.UserPort)
+                           C(Of TextBox)(f, "PortNo").Text = ""
                            C(Of CheckBox)(f, "SaveOpt").Checked = True
-                           f.BeginInvoke(Sub() C(Of Button)(f, "OkKey").PerformClick())
+                           ' OK with no port number first.
+                           f.BeginInvoke(Sub()
+                                             C(Of Button)(f, "OkKey").PerformClick()
+                                             C(Of TextBox)(f, "PortNo").Text = CStr(S.UserPort)
+                                             C(Of Button)(f, "OkKey").PerformClick()
+                                         End Sub)
                        ElseIf f.GetType().Name = "DialogForm" Then
                            AnswerFileDialog(f, file)
                        End If
@@ -160,6 +165,7 @@ Public Class FTPJobTests
         MainCode.GetField("pfrmFTPSetupWin").SetValue(Nothing, Nothing)
         MainCode.GetField("pintFPWShowMode").SetValue(Nothing, 1)
         Drive(backup, messages, Sub() Call New dalrelio.FTPProWin().ShowDialog())
+        Assert.Equal("ポート番号が正しくありません。", messages(0))
         Assert.Equal(0, MainCode.GetField("pintFPWKeyCode").GetValue(Nothing))
         Assert.Equal("tkpass", New pelbeza.live.clsSystem().ConvPassword2(CStr(Registry.GetValue(key, "HostKey", "")), pelbeza.live.clsSystem.CPCM.DECODE))
         Assert.Equal(S.UserPort, Registry.GetValue(key, "PortNo", 0))

@@ -173,6 +173,28 @@ Public Class FavouritesTests
         End Try
     End Sub
 
+    ' .lnk shortcuts in the saved order of the pane's top level, new on disk, and in a folder.
+    <Fact>
+    Public Sub LnkShortcutsAreListedInTheSavedOrderAndInFolders()
+        Const Order As String = "HKEY_CURRENT_USER\Software\Evdeza\DalreLio\HTTP\Fav"
+        Dim gamma As String = Path.Combine(mDir, "Gamma.lnk"), delta As String = Path.Combine(mDir, "Delta.lnk")
+        Dim folder As String = Directory.CreateDirectory(Path.Combine(mDir, "Sub")).FullName
+        For Each f As String In {gamma, delta, Path.Combine(folder, "Eps.lnk")}
+            File.WriteAllText(f, "")
+        Next
+        ' The saved order holds Gamma and Beta; Sub and Delta come after them.
+        Microsoft.Win32.Registry.SetValue(Order, "FavRoot", gamma & ChrW(1) & Path.Combine(mDir, "Beta.url"))
+        Dim tree As TreeView = Fav(0, "Beta.url", "[InternetShortcut]" & vbCrLf & "URL=http://beta.example/" & vbCrLf)
+        Try
+            Assert.Equal({gamma, Path.Combine(mDir, "Beta.url"), folder, delta}, tree.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Name))
+            tree.Nodes(2).Expand()
+            Assert.Equal({"Eps"}, Texts(tree.Nodes(2).Nodes))
+        Finally
+            Close()
+            Microsoft.Win32.Registry.SetValue(Order, "FavRoot", "")
+        End Try
+    End Sub
+
     ' The pane's add button: OK in FavAddWin, and in RSSAddWin, lists the new entry at once;
     ' Cancel leaves the tree as it was.
     <Fact>

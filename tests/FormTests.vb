@@ -11,6 +11,8 @@ Public Class FormTests
     Private ReadOnly S As PageServer
     Private ReadOnly Dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "form-" & Guid.NewGuid().ToString("N"))).FullName
     Private ReadOnly OldLogDir As Object = Microsoft.Win32.Registry.GetValue(Config, "LogDir", Nothing)
+    ' Tags put into the first form before its button.
+    Private Filler As String = ""
 
     Public Sub New(server As PageServer)
         S = server
@@ -34,7 +36,7 @@ Public Class FormTests
     Private Function ShowForm(formIndex As Integer, text As String, selected As String, ParamArray clicks As String()) As String
         Dim page As String = Path.Combine(Dir, "page.htm")
         File.WriteAllText(page, "<html><head><base href=""http://127.0.0.1:" & S.Port & "/""></head><body>" &
-            "<form action=""post"" method=""get"">Q <input type=""text"" name=""q"" value=""" & text & """> <select name=""s""><option value=""a"">A</option><option value=""b""" & selected & ">B</option></select> <input type=""submit"" name=""go"" value=""Go""></form>" &
+            "<form action=""post"" method=""get"">Q <input type=""text"" name=""q"" value=""" & text & """> <select name=""s""><option value=""a"">A</option><option value=""b""" & selected & ">B</option></select> " & Filler & "<input type=""submit"" name=""go"" value=""Go""></form>" &
             "<form action=""post"" method=""post""><textarea name=""t"">line1" & vbLf & "line2" & vbLf & "line3</textarea> <input type=""checkbox"" name=""c"" value=""yes&amp;no"" checked> <input type=""submit"" value=""Send""></form></body></html>")
         Dim clicker As Task = Task.Run(Sub()
                                            For Each name As String In clicks
@@ -70,7 +72,8 @@ Public Class FormTests
         Dim url As String = "http://127.0.0.1:" & S.Port & "/post?q=first&s=b&go=Go"
         Assert.Contains("result: " & url & Environment.NewLine, output)
         Assert.Equal("GET:?q=first&s=b&go=Go", File.ReadAllText(Path.Combine(Dir, "answer.htm")))
-        ' Next open: the page says otherwise, the saved values win.
+        ' Next open: the page says otherwise, the saved values win. Its form has more than 501 rows.
+        Filler = String.Concat(Enumerable.Repeat("<input type=""hidden"">", 510))
         Assert.Contains("result: " & url & Environment.NewLine, ShowForm(1, "second", "", "Go"))
     End Sub
 

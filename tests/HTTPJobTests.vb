@@ -107,5 +107,14 @@ Public Class HTTPJobTests
         Dim output As String = RunProgram("hidemaru.exe", "hmnetast.dalrelio.RequestURL " & Url("redir") & " """" agent " & f & " 0")
         Assert.Contains("result: " & Url("page") & Environment.NewLine, output)
         Assert.Equal(Body, File.ReadAllText(f))
+        ' A server that takes the connection and never answers: after its wait, no URL.
+        Dim silent As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        silent.Start()
+        Try
+            output = RunProgram("hidemaru.exe", "hmnetast.dalrelio.RequestURL http://127.0.0.1:" & CType(silent.LocalEndpoint, Net.IPEndPoint).Port & "/ """" agent " & f & " 0")
+        Finally
+            silent.Stop()
+        End Try
+        Assert.Contains("result: " & Environment.NewLine, output)
     End Sub
 End Class

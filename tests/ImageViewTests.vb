@@ -69,6 +69,8 @@ Public Class ImageViewTests
         Registry.SetValue(ConfigKey, "ImgShowTop", 0)
         Dim w As SyroZo.ImageViewWin = Show(Path.Combine(Dir, "a.tmp"), "http://127.0.0.1/a.png")
         Assert.False(w.TopMost)
+        ' The separator before the buttons does nothing.
+        Click(w, "Sep1")
         Click(w, "TB_ShowTop")
         Assert.True(w.TopMost)
         w.Close()

@@ -106,6 +106,14 @@ Public Class OneDriveTests
         Assert.Equal(CLng(New FileInfo(local).Length), SD.FileList()(0).Size)
         SD.CurrentFolder = "/h20/"
         Assert.Equal({"/h20/sub/"}, SD.FolderList.Select(Function(f) f.FullName))
+        Assert.Null(SD.FileList("*.txt"))
+        ' More files than one page of the listing holds: a.txt comes on the second page.
+        For i As Integer = 0 To 199
+            File.WriteAllText(Path.Combine(S.Drive, "h20", "sub", i.ToString("000") & ".txt"), "")
+        Next
+        SD.CurrentFolder = "/h20/sub/"
+        Assert.Equal(201, SD.FileList("*.txt").Length)
+        Assert.Equal({"a.txt"}, SD.FileList("a*").Select(Function(f) f.Name))
 
         File.Delete(local)
         Assert.True(SD.GetFile("/h20/sub/a.txt", local), SD.ErrorMessage)

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports Microsoft.Win32
 Imports Xunit
 
@@ -62,12 +63,64 @@ Public Class SyroZoTests
         Assert.Equal({url, "text/html", "-1"}, {result(0), result(1), result(3)})
     End Sub
 
-    ' The data is the temp folder's <key>.sdf, as HTTPPost leaves it there.
+    ' The data is the temp folder's <key>.sdf, as HTTPPost leaves it there. A proxy that asks for
+    ' the proxy user and password of the settings gets the data again with them.
     <Fact>
     Public Sub PostHttpSendsSdfData()
         File.WriteAllText(mSdf, "a=1&b=%E3%81%82")
         Run("/posthttp", "http://127.0.0.1:" & S.Port & "/post", "post")
         Assert.Equal("POST:a=1&b=%E3%81%82", File.ReadAllText(mFile))
+
+        SetProxyUser("puser", New pelbeza.live.clsSystem().ConvPassword2("ppass", pelbeza.live.clsSystem.CPCM.ENCODE))
+        Dim proxy As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        proxy.Start()
+        Task.Run(Sub() AskForProxyUser(proxy))
+        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & CType(proxy.LocalEndpoint, Net.IPEndPoint).Port)
+        Try
+            Run("/posthttp", "http://proxied.example/post", "post")
+        Finally
+            Environment.SetEnvironmentVariable("http_proxy", Nothing)
+            proxy.Stop()
+            SetProxyUser("", "")
+        End Try
+        Assert.Equal("proxied:a=1&b=%E3%81%82", File.ReadAllText(mFile))
+    End Sub
+
+    ' Mono writes registry changes out seconds later unless flushed; syrozo.exe starts sooner.
+    Private Shared Sub SetProxyUser(user As String, key As String)
+        Using k As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Evdeza\DalreLio\Config")
+            k.SetValue("ProxyUserName", user)
+            k.SetValue("ProxyHostKey", key)
+            k.Flush()
+        End Using
+    End Sub
+
+    ' A proxy that answers 407 until a request brings puser:ppass, and then "proxied:" and the data.
+    Private Shared Sub AskForProxyUser(proxy As Net.Sockets.TcpListener)
+        Dim user As String = "Proxy-Authorization: Basic " & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("puser:ppass"))
+        Do
+            Using c As Net.Sockets.TcpClient = proxy.AcceptTcpClient(), s As Net.Sockets.NetworkStream = c.GetStream()
+                Dim head As String = ""
+                Do Until head.EndsWith(vbCrLf & vbCrLf)
+                    head &= ChrW(s.ReadByte())
+                Loop
+                Dim length As Match = Regex.Match(head, "Content-Length: *(\d+)", RegexOptions.IgnoreCase)
+                Dim data(If(length.Success, CInt(length.Groups(1).Value), 0) - 1) As Byte
+                Dim got As Integer = 0
+                Do While got < data.Length
+                    got += s.Read(data, got, data.Length - got)
+                Loop
+                Dim answer As String = "HTTP/1.1 407 Proxy Authentication Required" & vbCrLf & "Proxy-Authenticate: Basic realm=""proxy""" & vbCrLf
+                Dim page As String = ""
+                If head.Contains(user) Then
+                    page = "proxied:" & Text.Encoding.ASCII.GetString(data)
+                    answer = "HTTP/1.1 200 OK" & vbCrLf & "Content-Type: text/html" & vbCrLf
+                End If
+                answer &= "Content-Length: " & page.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf & page
+                Dim bytes() As Byte = Text.Encoding.ASCII.GetBytes(answer)
+                s.Write(bytes, 0, bytes.Length)
+            End Using
+        Loop
     End Sub
 
     ' With the editor handle in field 7 syrozo stays while its viewer is open, and Timer1 runs a

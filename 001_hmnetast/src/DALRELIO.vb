@@ -391,6 +391,8 @@ Imports System.Windows.Forms
         pclsREG.HKEY = clsRegistory.REGTOPKEY.HKEY_CURRENT_USER
         pclsREG.SubKey = REGSUBKEY_TEMP
         pclsREG.DeleteKey(strKey)
+        ' No answer within the wait, or END: nothing was fetched.
+        If strSourceHtml = "" Or strSourceHtml = "END" Then Exit Function
 
         If SFlg = 1 Then
             strSourceFilePath = TempPath & "\HET" & HM_HWnd & ".tmp"

@@ -496,7 +496,9 @@ Public Class ImageViewWin
         '--------------------------------------------------------------------------------
         Dim mbutTemp As ToolStripButton = Nothing
 
-        mbutTemp = CType(e.ClickedItem, ToolStripButton)
+        ' The separator is an item too, but no button.
+        mbutTemp = TryCast(e.ClickedItem, ToolStripButton)
+        If mbutTemp Is Nothing Then Exit Sub
         Select Case mbutTemp.Name
             Case TBKEY_CLOSE
                 Call mfClose_Click(mfClose, New System.EventArgs())

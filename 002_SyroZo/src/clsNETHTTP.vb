@@ -92,7 +92,7 @@ Public Class clsNETHTTP
 
             End If
 
-' This is reached again once after a 407, with the proxy credentials set.
+' This is reached again once after a 407, with a new request whose proxy has the credentials.
 CREATE_RESULT:
 
             With req
@@ -121,7 +121,12 @@ CREATE_RESULT:
             Dim res As HttpWebResponse
 
             REM 接続して HTTP ストリームを受け取る.
-            res = CType(req.GetResponse(), HttpWebResponse)
+            Try
+                res = CType(req.GetResponse(), HttpWebResponse)
+            Catch exProxy As WebException When TypeOf exProxy.Response Is HttpWebResponse AndAlso CType(exProxy.Response, HttpWebResponse).StatusCode = HttpStatusCode.ProxyAuthenticationRequired
+                ' A 407 comes as an exception; its response goes on to the proxy sign-in below.
+                res = CType(exProxy.Response, HttpWebResponse)
+            End Try
 
             If res Is Nothing Then
 
@@ -151,8 +156,12 @@ CREATE_RESULT:
 
                     REM PROXYサーバーの認証を行う
                     REM PROXY認証
-                    Dim myproxy As New WebProxy(ActionURL)
+                    ' A sent request cannot be sent again: a new one goes through the same proxy,
+                    ' which now has the user's credentials.
+                    Dim myproxy As IWebProxy = req.Proxy
                     myproxy.Credentials = New NetworkCredential(pEnvValue.ProxyUserName, pEnvValue.ProxyPassword)
+                    res.Close()
+                    req = WebRequest.Create(ActionURL)
                     req.Proxy = myproxy
 
                     IsProxyAuth = True

@@ -129,6 +129,15 @@ Public Class FTPProWin
             HostName.Focus()
             Exit Sub
         End If
+        ' The port number is converted with CInt for the connection test and for saving.
+        If blnIsDropbox = False And blnIsSkydrive = False And Not IsNumeric(PortNo.Text) Then
+            MsgBox("ポート番号が正しくありません。", MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, pstrMyName)
+            If STree.SelectedNode.Index <> 0 Then
+                STree.SelectedNode = STree.Nodes(0)
+            End If
+            PortNo.Focus()
+            Exit Sub
+        End If
 
         Select Case LoginOpt.CheckState
             Case CheckState.Unchecked
@@ -414,8 +423,8 @@ Public Class FTPProWin
                     .UserName = UserName.Text
                     .Password = Password.Text
                     .Domain = HostName.Text
-                    ' PortNo must hold an integer, e.g. "21" gives 21. CInt raises an exception on
-                    ' text it cannot convert, and the same conversion runs again when saving.
+                    ' PortNo holds a number (checked above), e.g. "21" gives 21. The same conversion
+                    ' runs again when saving.
                     .PortNo = CInt(PortNo.Text)
                     If Not .Connect() Then
                         Me.Text = strWork

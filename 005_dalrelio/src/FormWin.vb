@@ -24,8 +24,8 @@ Public Class FormWin
     Public mrectHM As HMRECT = Nothing
     ''' <summary>
     ''' Runs parallel to the TagList rows: element i holds the control built for row i, and hidden
-    ''' fields leave their element Nothing. The array has 501 slots (0 to 500) and is never
-    ''' enlarged, so every row index must stay inside that range.
+    ''' fields leave their element Nothing. The array has 501 slots (0 to 500), enlarged before a
+    ''' longer form is built to one slot for each of its characters, as each row takes at least one.
     ''' </summary>
     Public marrControls(500) As Control
 
@@ -189,6 +189,7 @@ Public Class FormWin
             pfrmFormDWin.PBar.Maximum = Len(mstrFormBuf)
         End If
 
+        If UBound(marrControls) < Len(mstrFormBuf) Then ReDim Preserve marrControls(Len(mstrFormBuf))
         Do Until mstrFormBuf = ""
 
             If RefreshFlg = False Then

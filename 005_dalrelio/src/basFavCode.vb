@@ -495,12 +495,12 @@ FavStep:
                             strTempU = Mid(strFavFiles(intCount2), intTemp + 1)
                             intTemp = InStrRev(strTempU, ".url")
                             If intTemp = 0 Then
-                                intTemp = InStrRev(LCase(strFavFiles(intCount2)), ".lnk")
+                                intTemp = InStrRev(LCase(strTempU), ".lnk")
                                 If intTemp = 0 Then
                                 Else
-                                    strTempU = Left(strFavFiles(intCount2), intTemp - 1)
+                                    strTempU = Left(strTempU, intTemp - 1)
                                     ' ファイル検出 / URL
-                                    tndTmp = TreeCtl.Nodes.Add(strFavFiles(intTemp) & "@", strTempU, strImageKeyUrl, strImageKeyUrl)
+                                    tndTmp = TreeCtl.Nodes.Add(strFavFiles(intCount2) & "@", strTempU, strImageKeyUrl, strImageKeyUrl)
                                     SetNodeColor(TreeCtl, tndTmp)
                                 End If
                             Else
@@ -566,7 +566,7 @@ FavStep:
                             Else
                                 strTempU = Left(strTempU, intTemp - 1)
                                 ' ファイル検出 / URL
-                                tndTmp = TreeCtl.Nodes.Add(strFileList(intTemp), strTempU, strImageKeyUrl, strImageKeyUrl)
+                                tndTmp = TreeCtl.Nodes.Add(strFileList(intCount2), strTempU, strImageKeyUrl, strImageKeyUrl)
                                 SetNodeColor(TreeCtl, tndTmp)
                             End If
                         Else
@@ -639,7 +639,7 @@ FavStep:
                         intTemp = InStrRev(LCase(strTempU), ".lnk")
                         If intTemp = 0 Then
                         Else
-                            strTempU = Left(strFileList(intCount3), intTemp - 1)
+                            strTempU = Left(strTempU, intTemp - 1)
                             ' ファイル検出 / URL
                             tndTmp = ParentNode.Nodes.Add(strFileList(intCount3), strTempU, strImageKeyUrl, strImageKeyUrl)
                             SetNodeColor(TreeCtl, tndTmp)

@@ -300,7 +300,7 @@ Public Class clsHTTP
         'GetKeyStateでAltとF4が同時に入力されたかを調べる
         If CheckAltF4() = True Then
             blnCancel = True
-            ResultCode = 2
+            ResultCode = 1
         End If
         If blnCancel = True Then
             'キーボードメッセージをクリア

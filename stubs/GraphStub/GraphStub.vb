@@ -159,11 +159,16 @@ Module Server
             Case "GET "
                 Reply(ctx, 200, Item(target2))
             Case "GET children"
+                ' 200 children a page, as Graph gives by default; @odata.nextLink names the next page.
+                Dim entries As String() = Directory.GetFileSystemEntries(full).OrderBy(Function(e) e).ToArray()
+                Dim skip As Integer = CInt(Val(req.QueryString("$skiptoken")))
                 Dim list As New JArray()
-                For Each entry As String In Directory.GetFileSystemEntries(full).OrderBy(Function(e) e)
+                For Each entry As String In entries.Skip(skip).Take(200)
                     list.Add(Item(Child(target2, Path.GetFileName(entry))))
                 Next
-                Reply(ctx, 200, New JObject From {{"value", list}})
+                Dim page As New JObject From {{"value", list}}
+                If skip + 200 < entries.Length Then page("@odata.nextLink") = BaseUrl & "/v1.0/me/drive/items/" & parts(0) & "/children?$skiptoken=" & (skip + 200)
+                Reply(ctx, 200, page)
             Case "GET content"
                 ReplyBytes(ctx, 200, File.ReadAllBytes(full))
             Case "POST children"

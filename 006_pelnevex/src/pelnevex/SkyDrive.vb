@@ -1601,8 +1601,15 @@ Public Class SkyDrive
 
         Try
             jsn_obj = JsonConvert.DeserializeObject(strGetResult)
+            ' A folder with more children than one page holds is listed over several pages, each
+            ' naming the next in @odata.nextLink: their "value" arrays are joined to the first.
+            Dim jsn_page As JObject = jsn_obj
+            Do While jsn_page("@odata.nextLink") IsNot Nothing
+                If GetContentV450(CStr(jsn_page("@odata.nextLink")), strGetResult) <> HttpStatusCode.OK Then Return False
+                jsn_page = JsonConvert.DeserializeObject(strGetResult)
+                CType(jsn_obj("value"), JArray).Merge(jsn_page("value"))
+            Loop
             If ((jsn_obj("value") IsNot Nothing) And (jsn_obj("value").Type = JTokenType.Array)) Then
-                ' Only the "value" array of this one response is read.
                 For Each jsn_item As JToken In jsn_obj("value")
                     Dim strItemID As String
                     Dim strItemName As String
@@ -2399,9 +2406,9 @@ Public Class SkyDrive
     ''' <param name="SeaString">ファイル名の検索パターン（Like形式）。空文字の場合は全件</param>
     Public ReadOnly Property FileList(Optional ByVal SeaString As String = "") As SkyDriveFileItem()
         Get
-            ' With no pattern, the internal array itself is returned, which is Nothing when the
-            ' last listing had no files.
-            If SeaString = "" Then
+            ' With no pattern, or when the last listing had no files, the internal array itself is
+            ' returned, which is then Nothing.
+            If SeaString = "" OrElse marrSDFI Is Nothing Then
                 Return marrSDFI
             End If
 
